@@ -1,0 +1,5 @@
+''' <summary>
+''' Splash Screen
+''' </summary>
+Public NotInheritable Class FrmSplashScreen
+End Class
