@@ -1,6 +1,6 @@
 Imports LorriNo
 Imports LorriNo.LicenseLib
-Imports MG2S_ClassLib.Objets
+Imports IXVINOR_ClassLib.Objets
 Imports B1_CrystalBox_Tools
 
 Partial Public Class frmPlanif
@@ -20,7 +20,7 @@ Partial Public Class frmPlanif
     Private Sub frmPlanif_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         ' A failed licence check only warns, and loading goes on. LicForReadingCnx is set only
         ' when the check passes.
-        If LicenseLib.CheckLicense(en_StorageType.File_) <> enLicenseStatut.OK Then
+        If LicenseLib.CheckLicense(en_StorageType.Registre) <> enLicenseStatut.Valid Then
             MsgBox("Veuillez vérifier votre licence B1-CrystalBox")
         Else
             B1CrystalBox_Tools.LicForReadingCnx = LicenseLib.Options.Contains("READING_CONN")
@@ -99,7 +99,7 @@ Partial Public Class frmPlanif
 
                 ' A failure here is swallowed, which leaves the list empty. The reselect below
                 ' still runs.
-                Dim oS As MG2S_GeneralServiceSettings.clsGeneralSetting = B1_CrystalBox_Tools.B1CrystalBox_Tools.GetGeneralSetting
+                Dim oS As IXVINOR_GeneralServiceSettings.clsGeneralSetting = B1_CrystalBox_Tools.B1CrystalBox_Tools.GetGeneralSetting
                 For index As Integer = 0 To oS.DBCount - 1
                     cbDatabase.Items.Add(oS.DBItem(index).name)
                 Next

@@ -40,14 +40,14 @@ Partial Public Class frmPlanif
                     'EachMode
                     Select Case cbEachMode.SelectedItem
                         Case "Une fois"
-                            pPlanif.EachMode = enPlanifEachMode.eUneFois
+                            pPlanif.EachMode = enPlanifEachMode.OneShot
                             ' The one-shot date is stored as text in dd/MM/yyyy form, e.g.
                             ' 05/03/2025.
                             pPlanif.Value2 = dtpOneShot.Value.ToString("dd/MM/yyyy")
                         Case "Chaque jour"
-                            pPlanif.EachMode = enPlanifEachMode.eChaqueJour
+                            pPlanif.EachMode = enPlanifEachMode.Day
                         Case "Chaque semaine"
-                            pPlanif.EachMode = enPlanifEachMode.eChaqueSemaine
+                            pPlanif.EachMode = enPlanifEachMode.Week
                             If cbLundi.Checked Or cbMardi.Checked Or cbMercredi.Checked Or cbJeudi.Checked Or cbVendredi.Checked Or cbSamedi.Checked Or cbDimanche.Checked Then
                                 pPlanif.Monday = cbLundi.Checked
                                 pPlanif.Tuesday = cbMardi.Checked
@@ -63,7 +63,7 @@ Partial Public Class frmPlanif
                                 Return enRet.checkError
                             End If
                         Case "Chaque mois"
-                            pPlanif.EachMode = enPlanifEachMode.eChaqueMois
+                            pPlanif.EachMode = enPlanifEachMode.Month
                             'Value2
                             If cbValue2.Text <> "" Then
                                 pPlanif.Value2 = cbValue2.Text

@@ -333,7 +333,7 @@ Partial Public Class frmPlanif
             ' The service is only started when the license stored in the database is OK. Otherwise
             ' the status value itself is shown.
             Dim oLic As LorriNo.LicenseLib.enLicenseStatut = CheckLicense(LorriNo.LicenseLib.en_StorageType.Database)
-            If oLic <> LorriNo.LicenseLib.enLicenseStatut.OK Then
+            If oLic <> LorriNo.LicenseLib.enLicenseStatut.Valid Then
                 MsgBox(oLic, vbCritical, Me.Text)
             Else
                 'Service

@@ -12,6 +12,56 @@ Partial Public Class frmParams
   End Sub
 
 #Region " FORM EVENTS "
+  ''' <summary>
+  ''' Fills every field from the saved settings (clsParams.load) and sets which connection fields
+  ''' can be edited.
+  ''' </summary>
+  Private Sub frmParams_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Dim params As CrystalBox_Viewer.clsParams = CrystalBox_Viewer.clsParams.load()
+    cDefaultMode.SelectedItem = params.DefaultMode
+    cReplaceLogin.Checked = params.Cnx_ReplaceLogin
+    tServer.Text = params.Cnx_Server
+    tLogin.Text = params.Cnx_Login
+    tPassword.Text = params.Cnx_Password()
+    tBase.Text = params.Cnx_Base
+    cAuthWin.Checked = params.Cnx_AuthWin
+    tServeurSMTP.Text = params.Mail_ServeurSMTP
+    cUseSSL.Checked = params.Mail_UseSSL
+    cSMTPAuth.Checked = params.Mail_AuthSMTP
+    tLoginSMTP.Text = params.Mail_LoginSMTP
+    tPasswordSMTP.Text = params.Mail_PasswordSMTP()
+    tExpediteur.Text = params.Mail_Expediteur
+    cFormatMail.SelectedItem = params.Mail_Format
+    cReplaceLogin_CheckedChanged(sender, e)
+    If cReplaceLogin.Checked Then cAuthWin_CheckedChanged(sender, e)
+  End Sub
+  ''' <summary>
+  ''' Saves every field under the "Params" section that clsParams.load reads, the passwords
+  ''' encrypted with CrystalBox_Viewer.K, then closes the dialog.
+  ''' </summary>
+  Private Sub bOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Try
+      Dim sApp As String = CrystalBox_Viewer.AppName
+      Objets.GlobalSaveSetting(sApp, "Params", "cDefaultMode", If(cDefaultMode.SelectedItem, "MSSQL"), Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "cReplaceLogin", cReplaceLogin.Checked, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "tServer", tServer.Text, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "tLogin", tLogin.Text, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "tPassword", Objets.StrCrypt(tPassword.Text, CrystalBox_Viewer.K), Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "tBase", tBase.Text, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "cAuthWin", cAuthWin.Checked, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "tServeurSMTP", tServeurSMTP.Text, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "cUseSSL", cUseSSL.Checked, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "cSMTPAuth", cSMTPAuth.Checked, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "tLoginSMTP", tLoginSMTP.Text, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "tPasswordSMTP", Objets.StrCrypt(tPasswordSMTP.Text, CrystalBox_Viewer.K), Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "tExpediteur", tExpediteur.Text, Nothing)
+      Objets.GlobalSaveSetting(sApp, "Params", "cFormatMail", If(cFormatMail.SelectedItem, "PDF"), Nothing)
+      Me.DialogResult = DialogResult.OK
+      Me.Close()
+    Catch ex As Exception
+      MsgBox("Erreur lors de l'enregistrement des paramètres : " & ex.Message, MsgBoxStyle.Critical, Me.Text)
+    End Try
+  End Sub
 #End Region
 
 #Region " CONTROLS EVENTS "

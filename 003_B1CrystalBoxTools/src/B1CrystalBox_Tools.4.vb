@@ -450,7 +450,7 @@ Partial Public Class B1CrystalBox_Tools
                             formParamCnx.tbPass.Text = StrDecrypt(rs.Fields.Item("U_Password").Value, K)
 
 
-                            ADODBcnX = GetAdocnParams(formParamCnx.tServerName.Text, Str2ServerType(formParamCnx.cbServerType.Text), formParamCnx.cbCnxSec.Checked, formParamCnx.tbLog.Text, formParamCnx.tbLog.Text, False)
+                            ADODBcnX = GetAdocnParams(formParamCnx.tServerName.Text, Str2ServerType(formParamCnx.cbServerType.Text), formParamCnx.cbCnxSec.Checked, formParamCnx.tbLog.Text, formParamCnx.tbPass.Text, False)
                         Catch ex As Exception
                             ADODBcnX = Nothing
                         End Try

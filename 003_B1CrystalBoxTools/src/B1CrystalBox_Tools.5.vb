@@ -340,7 +340,7 @@ Partial Public Class B1CrystalBox_Tools
 
         Try
             ' The history comes from a table function that takes the export code as its argument.
-            Dim strSQL As String = "SELECT * FROM " & """OPT1_B1CB_fnGetHistory""(" & pExportCode.ToString & ")"
+            Dim strSQL As String = "SELECT * FROM " & """SYMETIX_B1CB_fnGetHistory""(" & pExportCode.ToString & ")"
             Dim Col1Title As String = "# Log"
             Dim Col2Title As String = "Date de l'export"
             Dim Col3Title As String = "Temps d'execution (s)"

@@ -3,7 +3,6 @@ Imports System.Windows.Forms
 
 Partial Public Class B1CrystalBox_Tools
 
-    Public Const DatabaseName As String = "MG2S_CrystalParams"
     ''' <summary>
     ''' Hashtable keys hold two names joined by this separator. Both names are placeholders for the
     ''' same value.
@@ -41,7 +40,7 @@ Partial Public Class B1CrystalBox_Tools
                     If pExportCode > -1 Then
                         ' Only external recipients of this export (no UserSAP) are read. An
                         ' address that is not in ExternalEmails is added as a new row.
-                        Dim dt As DataTable = MG2S_ClassLib.ADOTools.QueryToDataTable(AdocnParams, "SELECT u.* FROM ""CRUsers"" u " _
+                        Dim dt As DataTable = IXVINOR_ClassLib.ADOTools.QueryToDataTable(AdocnParams, "SELECT u.* FROM ""CRUsers"" u " _
                         & "INNER JOIN ""CRExports"" e ON e.""Code"" = u.""CRExportCode"" AND e.""Code"" = " + pExportCode.ToString + " " _
                         & "AND u.""UserSAP"" IS NULL", "")
                         For Each dr As DataRow In dt.Rows
@@ -168,16 +167,16 @@ Partial Public Class B1CrystalBox_Tools
     ''' </summary>
     Private Shared Function GetAdocnParams(Optional ByVal ConnectOnlyServer As Boolean = False) As ADODB.Connection
         Try
-            Dim CnxStr As String = MG2S_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLServer", "", Nothing)
+            Dim CnxStr As String = IXVINOR_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLServer", "", Nothing)
 
             If CnxStr = "" Then
                 Throw New Exception("Serveur de base de données non paramétré.")
             Else
                 Return GetAdocnParams(CnxStr,
-                                        LorriNo.SBOTools.Str2ServerType(MG2S_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "ServerType", "MSSQL", Nothing)),
-                                        MG2S_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLShared", False, Nothing),
-                                        MG2S_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLLogin", "sa", Nothing),
-                                        MG2S_ClassLib.Objets.StrDecrypt(MG2S_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLPass", MG2S_ClassLib.Objets.StrCrypt("", B1CrystalBox_Tools.K), Nothing), B1CrystalBox_Tools.K, False),
+                                        LorriNo.SBOTools.Str2ServerType(IXVINOR_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "ServerType", "MSSQL", Nothing)),
+                                        IXVINOR_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLShared", False, Nothing),
+                                        IXVINOR_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLLogin", "sa", Nothing),
+                                        IXVINOR_ClassLib.Objets.StrDecrypt(IXVINOR_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLPass", IXVINOR_ClassLib.Objets.StrCrypt("", B1CrystalBox_Tools.K), Nothing), B1CrystalBox_Tools.K, False),
                                         ConnectOnlyServer)
             End If
         Catch ex As Exception
@@ -196,7 +195,7 @@ Partial Public Class B1CrystalBox_Tools
         Try
             Dim cnParams As ADODB.Connection
             cnParams = New ADODB.Connection
-            If ServerType <> MG2S_ClassLib.ADOTools.en_DataServerTypes.dst_HANADB Then
+            If ServerType <> IXVINOR_ClassLib.ADOTools.en_DataServerTypes.dst_HANADB Then
                 cnParams.Provider = "sqloledb"
                 cnParams.Properties("Data Source").Value = ServerName
                 If Not ConnectOnlyServer Then
@@ -204,14 +203,14 @@ Partial Public Class B1CrystalBox_Tools
                 End If
                 ' On SQL Server, integrated security follows the SQLShared setting read here. The
                 ' UseTrusted argument only reaches the HANA connection string.
-                If MG2S_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLShared", False, Nothing) Then
+                If IXVINOR_ClassLib.Objets.GlobalGetSetting(B1CrystalBox_Tools.AppName, "Planification", "SQLShared", False, Nothing) Then
                     cnParams.Properties("Integrated Security").Value = "SSPI"
                 Else
                     cnParams.Properties("User ID").Value = login
                     cnParams.Properties("Password").Value = Pass
                 End If
             Else
-                cnParams.ConnectionString = MG2S_ClassLib.ADOTools.GetConnectionStringFromParameters(ServerName, ServerType, login, Pass, UseTrusted, IIf(ConnectOnlyServer, Nothing, B1CrystalBox_Tools.DatabaseName))
+                cnParams.ConnectionString = IXVINOR_ClassLib.ADOTools.GetConnectionStringFromParameters(ServerName, ServerType, login, Pass, UseTrusted, IIf(ConnectOnlyServer, Nothing, B1CrystalBox_Tools.DatabaseName))
             End If
 
             cnParams.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -223,7 +222,7 @@ Partial Public Class B1CrystalBox_Tools
             ' On HANA the schema is selected after opening, so unquoted table names such as
             ' "ExternalEmails" resolve inside DatabaseName. On SQL Server, Initial Catalog does
             ' the same job.
-            If Not ConnectOnlyServer AndAlso ServerType = MG2S_ClassLib.ADOTools.en_DataServerTypes.dst_HANADB Then
+            If Not ConnectOnlyServer AndAlso ServerType = IXVINOR_ClassLib.ADOTools.en_DataServerTypes.dst_HANADB Then
                 cnParams.Execute("SET SCHEMA """ & B1CrystalBox_Tools.DatabaseName & """")
             End If
 
@@ -354,11 +353,11 @@ Partial Public Class B1CrystalBox_Tools
                     ' Every value, numbers included, is inserted between single quotes after
                     ' StrClean.
                     Case SAPbobsCOM.BoFieldTypes.db_Alpha, SAPbobsCOM.BoFieldTypes.db_Memo, SAPbobsCOM.BoFieldTypes.db_Date
-                        str = str.Replace("$[" + xfields.ToString + "]", "'" & MG2S_ClassLib.Objets.StrClean((pRS.Fields.Item(CInt(xfields)).Value).ToString, False) & "'")
-                        str = str.Replace("$[" + pRS.Fields.Item(CInt(xfields)).Name + "]", "'" & MG2S_ClassLib.Objets.StrClean((pRS.Fields.Item(CInt(xfields)).Value).ToString, False) & "'")
+                        str = str.Replace("$[" + xfields.ToString + "]", "'" & IXVINOR_ClassLib.Objets.StrClean((pRS.Fields.Item(CInt(xfields)).Value).ToString, False) & "'")
+                        str = str.Replace("$[" + pRS.Fields.Item(CInt(xfields)).Name + "]", "'" & IXVINOR_ClassLib.Objets.StrClean((pRS.Fields.Item(CInt(xfields)).Value).ToString, False) & "'")
                     Case SAPbobsCOM.BoFieldTypes.db_Numeric, SAPbobsCOM.BoFieldTypes.db_Float
-                        str = str.Replace("$[" + xfields.ToString + "]", "'" & MG2S_ClassLib.Objets.StrClean((pRS.Fields.Item(CInt(xfields)).Value).ToString, False) & "'")
-                        str = str.Replace("$[" + pRS.Fields.Item(CInt(xfields)).Name + "]", "'" & MG2S_ClassLib.Objets.StrClean((pRS.Fields.Item(CInt(xfields)).Value).ToString, False) & "'")
+                        str = str.Replace("$[" + xfields.ToString + "]", "'" & IXVINOR_ClassLib.Objets.StrClean((pRS.Fields.Item(CInt(xfields)).Value).ToString, False) & "'")
+                        str = str.Replace("$[" + pRS.Fields.Item(CInt(xfields)).Name + "]", "'" & IXVINOR_ClassLib.Objets.StrClean((pRS.Fields.Item(CInt(xfields)).Value).ToString, False) & "'")
                     Case Else
                         ' Any other field type stops the whole replacement with an exception.
                         Throw New Exception("Le type du champ " & xfields.ToString & " n'est pas reconnu (" & pRS.Fields.Item(CInt(xfields)).Type.ToString & ")")
@@ -377,8 +376,8 @@ Partial Public Class B1CrystalBox_Tools
                 Dim s() As String = Split(CStr(str2), SeparatorHTKeyParamsRPT)
                 ' Same key format as getStrViaParamsRPT, but the value is cleaned and quoted for
                 ' use in SQL.
-                str = str.Replace("$[" + s(0).ToString + "]", "'" & MG2S_ClassLib.Objets.StrClean(pHT.Item(str2).ToString, False) + "'")
-                str = str.Replace("$[" + s(1).ToString + "]", "'" & MG2S_ClassLib.Objets.StrClean(pHT.Item(str2).ToString, False) + "'")
+                str = str.Replace("$[" + s(0).ToString + "]", "'" & IXVINOR_ClassLib.Objets.StrClean(pHT.Item(str2).ToString, False) + "'")
+                str = str.Replace("$[" + s(1).ToString + "]", "'" & IXVINOR_ClassLib.Objets.StrClean(pHT.Item(str2).ToString, False) + "'")
             Next
             Return str
         Catch ex As Exception

@@ -9,6 +9,9 @@ Partial Public Class B1CrystalBox_Tools
     Public Enum enFormManager
         SAP
         Win
+        Sbo = SAP
+        Planif = Win
+        frmPlanif = Win
     End Enum
     ''' <summary>
     ''' First checks the connection to every company database in the general settings, then runs

@@ -560,7 +560,7 @@ Public Class clsExport
                     Dim cUseSSL As Boolean = GlobalGetSetting("B1-CrystalBox", "Params", "cUseSSL", False)
                     Dim cSMTPAuth As Boolean = GlobalGetSetting("B1-CrystalBox", "Params", "cSMTPAuth", False)
                     Dim tLoginSMTP As String = GlobalGetSetting("B1-CrystalBox", "Params", "tLoginSMTP", "")
-                    Dim tPasswordSMTP As String = StrDecrypt(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", ""), "<SMTP_PASSWORD_KEY>")
+                    Dim tPasswordSMTP As String = StrDecrypt(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", ""), B1CrystalBox_Tools.K)
                     If Me.ErrorsLoopMailAlert <> "" Then
                         '   Récupération du libellé de la tâche
                         Dim oMailTools As IXVINOR_Mail.MailTools

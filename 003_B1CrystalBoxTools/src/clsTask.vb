@@ -230,7 +230,7 @@ Public Class clsTask
                     Dim UseSSL As Boolean = GlobalGetSetting("B1-CrystalBox", "Params", "cUseSSL", False, Nothing)
                     Dim SMTPAuth As Boolean = GlobalGetSetting("B1-CrystalBox", "Params", "cSMTPAuth", False, Nothing)
                     Dim LoginSMTP As String = GlobalGetSetting("B1-CrystalBox", "Params", "tLoginSMTP", "", Nothing)
-                    Dim PasswordSMTP As String = StrDecrypt(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", "", Nothing), "YOUR_ENCRYPTION_KEY", False)
+                    Dim PasswordSMTP As String = StrDecrypt(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", "", Nothing), B1CrystalBox_Tools.K, False)
 
                     Dim oMailer As IXVINOR_Mail.MailTools
                     ' With no support address, only a warning is written to the event log and

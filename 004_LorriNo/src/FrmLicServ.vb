@@ -51,7 +51,7 @@ Public Class FrmLicServ
             ' Any text of at least 32 characters is accepted, longer included. Empty text has
             ' length 0 and is rejected here, before any network call.
             If strLicNumber.Length < 32 Then
-                Call SBOTools.SBOapp.MessageBox("Numéro de licence invalide", 1, "Ok", "", "")
+                MsgBox("Numéro de licence invalide", vbCritical)
                 Exit Sub
             End If
 

@@ -11,7 +11,12 @@ Partial Public Class LicenseLib
 
     Private Shared RSAPublicKey As String = "BgIAAACkAABSU0ExAAQAAAEAAQBxVjAqW9z4OWj49fc0kPDF7ovVWjE4GhldcLjZQlZyoOKey5rpZWeBn4Ybn5EiAiV7/JzOe6QFf5dbGV1+/PBR2pCd/oGa89JQviCPE0/4qo9j4qNSDjbkpoJ6DocwQTB84pXPK1BFR9RcxJyyUFCDwZAqe13LKxaq61614CqR1Q=="
 
-    Private Shared BaseURL As String = "http://licenses.vendor.example/"
+    ' Adresse du serveur de licences, que le paramètre LorriNo\LicenseLib\BaseURL peut remplacer (serveur de test)
+    Private Shared ReadOnly Property BaseURL As String
+        Get
+            Return GlobalGetSetting("LorriNo", "LicenseLib", "BaseURL", "http://licenses.vendor.example/")
+        End Get
+    End Property
     Private Const S As String = vbNewLine
     Private Const PosCompany As Integer = 0
     Private Const PosInstallNr As Integer = 1

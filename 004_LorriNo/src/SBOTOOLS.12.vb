@@ -108,12 +108,23 @@ Partial Public Class SBOTools
     End Using
   End Function
 
-  Private Shared Sub SBOapp_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
+  Private Shared Sub SBOapp_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean) Handles SBOapp.ItemEvent
     Try
-      ' Only the license form is handled. Errors are shown to the user and not passed back to the
-      ' caller.
+      ' The license form, the selection lists and the forms registered in UI.Forms are handled.
+      ' Errors are shown to the user and not passed back to the caller.
       If pVal.FormTypeEx = "IXVINOR_Licence" Then
         LicenseLib.FrmLicense_ItemEvent(FormUID, pVal, BubbleEvent)
+      End If
+      frmSelect.ItemEvents(FormUID, pVal, BubbleEvent)
+      If UI.Forms.htForms.ContainsKey(FormUID) Then
+        With DirectCast(UI.Forms.htForms(FormUID), clsSBOForms)
+          ' With the CFL auto-managed, a click on an item's picker is kept and passed to PickerEvent.
+          If .CFLAutoManaged AndAlso pVal.BeforeAction AndAlso pVal.EventType = SAPbouiCOM.BoEventTypes.et_PICKER_CLICKED Then
+            .PickerClicked = True : .PickerClicked_ItemUID = pVal.ItemUID : .PickerClicked_ColUID = pVal.ColUID : .PickerClicked_Row = pVal.Row
+            .PickerEvent(pVal.ItemUID, pVal.ColUID, pVal.Row)
+          End If
+          .ItemEvent(pVal, BubbleEvent)
+        End With
       End If
     Catch ex As Exception
       MsgBox(ex.Message & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "Exception SBOTOOLS")

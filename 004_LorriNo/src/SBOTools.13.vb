@@ -54,7 +54,7 @@ Partial Public Class SBOTools
         ''' <summary>
         ''' Only forms registered through Forms.Add receive data events; others are ignored.
         ''' </summary>
-        Private Shared Sub SBOapp_FormDataEvent(ByRef BusinessObjectInfo As SAPbouiCOM.BusinessObjectInfo, ByRef BubbleEvent As Boolean)
+        Private Shared Sub SBOapp_FormDataEvent(ByRef BusinessObjectInfo As SAPbouiCOM.BusinessObjectInfo, ByRef BubbleEvent As Boolean) Handles SBOApp.FormDataEvent
             Try
                 Dim sFormUID As String = BusinessObjectInfo.FormUID
                 Try
@@ -74,7 +74,7 @@ Partial Public Class SBOTools
         ''' <summary>
         ''' Menu events carry no form UID, so the active form is taken as the target.
         ''' </summary>
-        Private Shared Sub SBOApp_MenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef BubbleEvent As Boolean)
+        Private Shared Sub SBOApp_MenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef BubbleEvent As Boolean) Handles SBOApp.MenuEvent
             Try
 
                 Try
@@ -144,7 +144,7 @@ Partial Public Class SBOTools
         ''' <summary>
         ''' Like menus, right-clicks are routed to the active form.
         ''' </summary>
-        Private Shared Sub SBOApp_RightClickEvent(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean)
+        Private Shared Sub SBOApp_RightClickEvent(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean) Handles SBOApp.RightClickEvent
             Try
                 Dim sFormUID As String
                 'Récupération du FormUID

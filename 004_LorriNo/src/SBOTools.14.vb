@@ -53,7 +53,7 @@ Partial Public Class SBOTools
                         Else
                             ' Takes the first row in selection order, not the lowest index.
                             Dim iRow As Integer = pGrid.Rows.SelectedRows.Item(0, SAPbouiCOM.BoOrderType.ot_SelectionOrder)
-                            For i As Integer = iRow To pGrid.Rows.Count
+                            For i As Integer = iRow To pGrid.Rows.Count - 1
                                 If pGrid.Rows.IsLeaf(i) Then
                                     Exit For
                                 Else
@@ -66,7 +66,7 @@ Partial Public Class SBOTools
                             Return pGrid.CollapseLevel - RowNbC
                         End If
                     Else
-                        For i As Integer = pRow To pGrid.Rows.Count
+                        For i As Integer = pRow To pGrid.Rows.Count - 1
                             If pGrid.Rows.IsLeaf(i) Then
                                 Exit For
                             Else
@@ -364,7 +364,7 @@ Partial Public Class SBOTools
                 Dim oRS As SAPbobsCOM.Recordset
                 oRS = DirectCast(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
 
-                oRS.DoQuery("SELECT IntrnalKey FROM OUQR WHERE QName='" & IXVINOR_ClassLib.Objets.StrClean(QueryName) & "'")
+                oRS.DoQuery("SELECT ""IntrnalKey"" FROM ""OUQR"" WHERE ""QName""='" & IXVINOR_ClassLib.Objets.StrClean(QueryName) & "'")
 
                 ' Returns -1 when no saved query has this name.
                 If oRS.EoF Then
@@ -383,7 +383,7 @@ Partial Public Class SBOTools
                     If Form.StartsWith("@") Then
                         Dim ors2 As SAPbobsCOM.Recordset
                         ors2 = CType(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
-                        ors2.DoQuery("SELECT CAST(11000+TblNum AS VARCHAR(5)) AS FormID FROM OUTB WHERE TableName='" & IXVINOR_ClassLib.Objets.StrClean(Form.Substring(1)) & "'")
+                        ors2.DoQuery("SELECT CAST(11000+""TblNum"" AS VARCHAR(5)) AS ""FormID"" FROM ""OUTB"" WHERE ""TableName""='" & IXVINOR_ClassLib.Objets.StrClean(Form.Substring(1)) & "'")
                         If ors2.EoF Then
                             Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
                         End If
@@ -398,7 +398,7 @@ Partial Public Class SBOTools
                     ' oRS is reused here, so from this point its EoF shows whether this form, item
                     ' and column already carry a formatted search. The Add or Update choice
                     ' further down relies on no other query running on oRS in between.
-                    oRS.DoQuery("SELECT IndexID FROM CSHS WHERE FormID='" & IXVINOR_ClassLib.Objets.StrClean(Form) & "' AND ItemID='" & IXVINOR_ClassLib.Objets.StrClean(Item) & "' AND Colid='" & IXVINOR_ClassLib.Objets.StrClean(Col) & "'")
+                    oRS.DoQuery("SELECT ""IndexID"" FROM ""CSHS"" WHERE ""FormID""='" & IXVINOR_ClassLib.Objets.StrClean(Form) & "' AND ""ItemID""='" & IXVINOR_ClassLib.Objets.StrClean(Item) & "' AND ""ColID""='" & IXVINOR_ClassLib.Objets.StrClean(Col) & "'")
                     ' Loading the existing entry makes the later Update replace it, so one form,
                     ' item and column never get a second assignment.
                     If Not oRS.EoF Then oFS.GetByKey(oRS.Fields.Item("IndexID").Value)
@@ -440,7 +440,7 @@ Partial Public Class SBOTools
             Public Shared Function GetAssignedFormatedSearchName(ByVal Form As String, ByVal Item As String, Optional ByVal Col As String = "-1") As String
                 ' The LEFT JOIN yields a null name when the assignment points to a query that no
                 ' longer exists.
-                Return SBOTools.GetSelect("SELECT QName FROM CSHS LEFT JOIN OUQR ON OUQR.IntrnalKey=CSHS.QueryId WHERE FormID='" & IXVINOR_ClassLib.Objets.StrClean(Form) & "' AND ItemID='" & IXVINOR_ClassLib.Objets.StrClean(Item) & "' AND Colid='" & IXVINOR_ClassLib.Objets.StrClean(Col) & "'")
+                Return SBOTools.GetSelect("SELECT ""QName"" FROM ""CSHS"" LEFT JOIN ""OUQR"" ON ""OUQR"".""IntrnalKey""=""CSHS"".""QueryId"" WHERE ""FormID""='" & IXVINOR_ClassLib.Objets.StrClean(Form) & "' AND ""ItemID""='" & IXVINOR_ClassLib.Objets.StrClean(Item) & "' AND ""ColID""='" & IXVINOR_ClassLib.Objets.StrClean(Col) & "'")
             End Function
 
 

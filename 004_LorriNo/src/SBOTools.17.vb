@@ -103,12 +103,12 @@ Partial Public Class SBOTools
 
                 For Each oXmlNodeDIObject As XmlNode In oXmlDoc.SelectSingleNode("/Objects").ChildNodes
                     DIObjectName = oXmlNodeDIObject.Name
-                    DIObjectTableName = oXmlNodeDIObject.Attributes.Item("Table").Value 'Récupère le nom de la table correspondant à l'objet
+                    DIObjectTableName = oXmlNodeDIObject.Attributes("Table").Value 'Récupère le nom de la table correspondant à l'objet
                     If Not htDIObject_TableName.ContainsKey(DIObjectName) Then htDIObject_TableName.Add(DIObjectName, DIObjectTableName)
                     If Not htTableName_DIObject.ContainsKey(DIObjectTableName) Then htTableName_DIObject.Add(DIObjectTableName, DIObjectName)
                     'Recupération du fieldname de chaque Property de l'objet
                     For Each oXmlNodePropertyMapping As XmlNode In oXmlNodeDIObject.SelectNodes("Property")
-                        DIObjectPropertyName = oXmlNodePropertyMapping.Attributes.Item("Name").Value
+                        DIObjectPropertyName = oXmlNodePropertyMapping.Attributes("Name").Value
                         DIObjectPropertyAliasFieldname = oXmlNodePropertyMapping.SelectSingleNode("Alias").InnerText
                         If Not htDIObjectProperty_FieldName.ContainsKey(DIObjectName & "." & DIObjectPropertyName) Then htDIObjectProperty_FieldName.Add(DIObjectName & "." & DIObjectPropertyName, DIObjectPropertyAliasFieldname)
 
@@ -400,17 +400,17 @@ Partial Public Class SBOTools
 
                 SBOTools.SQLExec("DELETE FROM ""@OPT1_CTR_STATUS""")
                 SBOTools.SQLExec("Insert into ""@OPT1_CTR_STATUS"" (""Code"", ""Name"") values ('1','1')")
-                Dim monSQL As String = "Update ""@OPT1_CTR_STATUS"" set U_B1Version='" & SBOcomp.Version.ToString & "' "
+                Dim monSQL As String = "Update ""@OPT1_CTR_STATUS"" set ""U_B1Version""='" & SBOcomp.Version.ToString & "' "
                 For Each key As String In monDico.Keys
                     Select Case key
                         Case "D"
-                            monSQL &= ", U_DraftValue=" & monDico(key).ToString()
+                            monSQL &= ", ""U_DraftValue""=" & monDico(key).ToString()
                         Case "F"
-                            monSQL &= ", U_FrozenValue=" & monDico(key).ToString()
+                            monSQL &= ", ""U_FrozenValue""=" & monDico(key).ToString()
                         Case "A"
-                            monSQL &= ", U_ApprovedValue=" & monDico(key).ToString()
+                            monSQL &= ", ""U_ApprovedValue""=" & monDico(key).ToString()
                         Case "T"
-                            monSQL &= ", U_TerminatedValue=" & monDico(key).ToString()
+                            monSQL &= ", ""U_TerminatedValue""=" & monDico(key).ToString()
                     End Select
 
                 Next

@@ -46,7 +46,7 @@ Partial Public Class SBOTools
                     Else
                         ' Read the new key and its stored Status before the rollback. Once the
                         ' rollback runs, the contract row no longer exists in OCTR.
-                        Dim sRet = GetSelect("SELECT ""Status"" from OCTR where ""ContractId"" = " & CInt(SBOcomp.GetNewObjectKey()).ToString)
+                        Dim sRet = GetSelect("SELECT ""Status"" from OCTR where ""ContractID"" = " & CInt(SBOcomp.GetNewObjectKey()).ToString)
                         If SBOcomp.InTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
                         Return sRet
                     End If

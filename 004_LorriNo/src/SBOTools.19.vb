@@ -64,9 +64,9 @@ Partial Public Class SBOTools
                             IXVINOR_ClassLib.Objets.FileWrite(pFichierCopieScriptDestinationAutres, "--Catégorie : " & oRecordset.Fields.Item("CatName").Value.ToString & " / Requête : " & oRecordset.Fields.Item("QName").Value.ToString & vbCrLf & ReqSQLString2 & vbCrLf, True, False)
                         End If
 
-                        ' The replaced text is passed on together with its category and query
+                        ' The replaced text overwrites the query found under its category and
                         ' name.
-                        CheckFormatedSearch(oRecordset.Fields.Item("CatName").Value.ToString, oRecordset.Fields.Item("QName").Value.ToString, ReqSQLString2)
+                        CheckFormatedSearch(oRecordset.Fields.Item("CatName").Value.ToString, oRecordset.Fields.Item("QName").Value.ToString, ReqSQLString2, OverwriteQuery:=True)
 
 
                     End If

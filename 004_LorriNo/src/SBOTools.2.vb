@@ -125,7 +125,7 @@ Partial Public Class SBOTools
         If Not UDTExists("IXVINOR_SBOTLogP") Then
             UDTParamdt = CType(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables), SAPbobsCOM.UserTablesMD)
             UDTParamdt.TableName = "IXVINOR_SBOTLogP"
-            UDTParamdt.TableDescription = "Paramètres Logs IXVINOR_SBOTools"
+            UDTParamdt.TableDescription = "Param. Logs IXVINOR_SBOTools"
             UDTParamdt.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject
             RetCode = UDTParamdt.Add()
             System.Runtime.InteropServices.Marshal.ReleaseComObject(UDTParamdt)
@@ -484,7 +484,7 @@ Partial Public Class SBOTools
     Public Shared Sub StatusBarSetText(ByVal pMessage As String,
                    Optional ByVal Seconds As SAPbouiCOM.BoMessageTime = 20,
                    Optional ByVal Type As SAPbouiCOM.BoStatusBarMessageType = SAPbouiCOM.BoStatusBarMessageType.smt_Success)
-        If LogAutoType <> EnumLogType.DoNotLog Then
+        If LogAutoType <> EnumLogType.LogNone Then
             ' And binds tighter than OrElse. The parentheses group error with warning for
             ' LogWarningAndError only.
             If LogAutoType = EnumLogType.LogAll _

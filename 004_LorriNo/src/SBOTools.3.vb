@@ -157,15 +157,15 @@ Partial Public Class SBOTools
         ' under the same name it was saved with.
         Dim lPass As Object = Objets.MD5(lAppName & CStr("K¨."))
 
-        lrstTmp.DoQuery("Select * from ""@IXVINOR_SBOTALTCNXPRM"" where ""Code""='" & Objets.StrClean(pAppName) & "'")
+        lrstTmp.DoQuery("Select * from ""@IXVINOR_SBOTALTCNX"" where ""Code""='" & Objets.StrClean(lAppName) & "'")
         If lrstTmp.EoF Then
             Dim litAskSqlCon As New AskSqlCon
             litAskSqlCon.Text = "Connexion alternative pour " & pAppName
             litAskSqlCon.LabLog.Text = "Code utilisateur SAP"
             litAskSqlCon.LabPass.Text = "Mots de passe"
             If litAskSqlCon.ShowDialog() = DialogResult.OK Then
-                lrstTmp.DoQuery("DELETE FROM ""@IXVINOR_SBOTALTCNXPRM"" where ""Code""='" & Objets.StrClean(pAppName) & "'")
-                lrstTmp.DoQuery("INSERT INTO ""@IXVINOR_SBOTALTCNXPRM"" (""Code"", ""Name"", ""U_UserSAP"", ""U_PassSAP"") VALUES ('" & Objets.StrClean(lAppName) & "','" & Objets.StrClean(lAppName) & "','" & Objets.StrClean(litAskSqlCon.tSQLLogin.Text) & "','" & Objets.StrClean(Objets.StrCrypt(litAskSqlCon.tSqlPass.Text, lPass)) & "')")
+                lrstTmp.DoQuery("DELETE FROM ""@IXVINOR_SBOTALTCNX"" where ""Code""='" & Objets.StrClean(lAppName) & "'")
+                lrstTmp.DoQuery("INSERT INTO ""@IXVINOR_SBOTALTCNX"" (""Code"", ""Name"", ""U_UserSAP"", ""U_PassSAP"") VALUES ('" & Objets.StrClean(lAppName) & "','" & Objets.StrClean(lAppName) & "','" & Objets.StrClean(litAskSqlCon.tSQLLogin.Text) & "','" & Objets.StrClean(Objets.StrCrypt(litAskSqlCon.tSqlPass.Text, lPass)) & "')")
                 ' After saving the entered credentials, the method calls itself to connect with
                 ' them.
                 ConnectSboAlt(pAppName)
@@ -211,7 +211,7 @@ Partial Public Class SBOTools
 
                 ' A login that fails deletes the stored row and recurses, so the user is prompted
                 ' again until a login works or the prompt is cancelled.
-                lrstTmp.DoQuery("DELETE FROM ""@IXVINOR_SBOTALTCNXPRM"" where ""Code""='" & Objets.StrClean(pAppName) & "'")
+                lrstTmp.DoQuery("DELETE FROM ""@IXVINOR_SBOTALTCNX"" where ""Code""='" & Objets.StrClean(lAppName) & "'")
                 ConnectSboAlt(pAppName)
             End If
             Return

@@ -174,7 +174,7 @@ Partial Public Class SBOTools
         End If
 
         i = 0
-        Do While i < pTb.Fields.Count
+        Do While i < pTb.Fields.Count - 1 AndAlso Not ((pTb.Fields.Item(i).LinkedTable.ToUpper = NomTB Or NomTB = "") And pTb.Fields.Item(i).Name.ToUpper = NomChamp)
             If pTb.Fields.Item(i).LinkedTable.ToUpper = NomTB Then
                 MsgBox("Aya", MsgBoxStyle.OkOnly)
             End If

@@ -256,7 +256,7 @@ Partial Public Class SBOTools
                 oRs.DoQuery("Update ""CTR1"" set ""ManufSN""=null, ""InternalSN""=null, ""ItemCode""=Null,""ItemName""=null,""InsID""=null WHERE ""ContractID""=" + CInt(pContractID).ToString())
                 ' Keeps only rows with Line <= 1, already cleared above, so the contract retains a
                 ' single group line.
-                oRs.DoQuery("DELETE FROM ""CTR1"" WHERE ""ContractID""=" + CInt(pContractID).ToString() + " and Line>1")
+                oRs.DoQuery("DELETE FROM ""CTR1"" WHERE ""ContractID""=" + CInt(pContractID).ToString() + " and ""Line"">1")
                 SBOTools.AddLog("SBOTools:UnLinkServiceContract(" & pContractID.ToString & ") Ok", 5)
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(oServiceContract)

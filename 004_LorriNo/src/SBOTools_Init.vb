@@ -163,42 +163,42 @@ Partial Public Class SBOTools
             End If
         End If
 
-        ' Paramètres de connexion alternative
-        If Not UDTExists("IXVINOR_SBOTALTCNXPRM") Then
+        ' Paramètres de connexion alternative (nom d'au plus 19 caractères, limite des tables utilisateur)
+        If Not UDTExists("IXVINOR_SBOTALTCNX") Then
             Dim oUserTablesMD As SAPbobsCOM.UserTablesMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
-            oUserTablesMD.TableName = "IXVINOR_SBOTALTCNXPRM"
+            oUserTablesMD.TableName = "IXVINOR_SBOTALTCNX"
             oUserTablesMD.TableDescription = "Paramètres cnx. DI alt."
             oUserTablesMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject
 
-            If oUserTablesMD.Add <> 0 Then Throw (New System.Exception("Impossible de créer la table 'IXVINOR_SBOTALTCNXPRM' : " & SBOcomp.GetLastErrorDescription()))
+            If oUserTablesMD.Add <> 0 Then Throw (New System.Exception("Impossible de créer la table 'IXVINOR_SBOTALTCNX' : " & SBOcomp.GetLastErrorDescription()))
 
             pmodif = True
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTablesMD)
         End If
 
-        If Not UDFExists("IXVINOR_SBOTALTCNXPRM", "UserSAP") Then
+        If Not UDFExists("IXVINOR_SBOTALTCNX", "UserSAP") Then
             Dim oUserFieldMD As SAPbobsCOM.UserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
-            oUserFieldMD.TableName = "IXVINOR_SBOTALTCNXPRM"
+            oUserFieldMD.TableName = "IXVINOR_SBOTALTCNX"
             oUserFieldMD.Name = "UserSAP"
             oUserFieldMD.Description = "Code utilisateur"
             oUserFieldMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             oUserFieldMD.Size = 100
-            If oUserFieldMD.Add <> 0 Then Throw (New System.Exception("Impossible de créer le champ 'UserSAP' pour la table 'IXVINOR_SBOTALTCNXPRM' : " & SBOcomp.GetLastErrorDescription()))
+            If oUserFieldMD.Add <> 0 Then Throw (New System.Exception("Impossible de créer le champ 'UserSAP' pour la table 'IXVINOR_SBOTALTCNX' : " & SBOcomp.GetLastErrorDescription()))
 
             pmodif = True
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldMD)
         End If
 
-        If Not UDFExists("IXVINOR_SBOTALTCNXPRM", "PassSAP") Then
+        If Not UDFExists("IXVINOR_SBOTALTCNX", "PassSAP") Then
             Dim oUserFieldMD As SAPbobsCOM.UserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
 
-            oUserFieldMD.TableName = "IXVINOR_SBOTALTCNXPRM"
+            oUserFieldMD.TableName = "IXVINOR_SBOTALTCNX"
             oUserFieldMD.Name = "PassSAP"
             oUserFieldMD.Description = "Mots de passe"
             oUserFieldMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             oUserFieldMD.Size = 100
-            If oUserFieldMD.Add <> 0 Then Throw (New System.Exception("Impossible de créer le champ 'PassSAP' pour la table 'IXVINOR_SBOTALTCNXPRM' : " & SBOcomp.GetLastErrorDescription()))
+            If oUserFieldMD.Add <> 0 Then Throw (New System.Exception("Impossible de créer le champ 'PassSAP' pour la table 'IXVINOR_SBOTALTCNX' : " & SBOcomp.GetLastErrorDescription()))
 
             pmodif = True
 

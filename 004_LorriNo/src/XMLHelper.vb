@@ -116,7 +116,7 @@ Public Class XMLHelper
             Static rs As Recordset = Nothing
             ' Static locals in an instance method are kept per clsDocument instance. The bridge
             ' object is created on the first call.
-            Static SBOob As SBObob = SBOcomp.GetBusinessObject(BoObjectTypes.oBridge)
+            Static SBOob As SBObob = SBOcomp.GetBusinessObject(BoObjectTypes.BoBridge)
             Static htUFTypes As Hashtable = Nothing
 
             Dim newVal As String = pVal
@@ -849,7 +849,7 @@ Public Class XMLHelper
 
         Public Overridable Sub SetProp(ByVal pProperty As String, ByVal pVal As String, Optional ByVal pTranslateEnum As Boolean = True, Optional ByVal pReformatDate As Boolean = True)
             Static rs As Recordset = Nothing
-            Static SBOob As SBObob = SBOcomp.GetBusinessObject(BoObjectTypes.oBridge)
+            Static SBOob As SBObob = SBOcomp.GetBusinessObject(BoObjectTypes.BoBridge)
             Static htUFTypes As Hashtable = Nothing
             Dim NodeCurrent As Xml.XmlNode
             Dim newVal As String = pVal

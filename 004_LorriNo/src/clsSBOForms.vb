@@ -110,7 +110,7 @@ Public MustInherit Class clsSBOForms
 							' Next numeric code padded to eight digits, e.g. a highest code of 41
 							' gives "00000042"; every existing Code must convert to INT for the
 							' query to run.
-							tb.Code = Format(CInt(SBOTools.GetSelect("SELECT ISNULL(MAX(CAST(Code AS INT)),0)+1  FROM [@" & UserTable & "]")), "00000000")
+							tb.Code = Format(CInt(SBOTools.GetSelect("SELECT COALESCE(MAX(CAST(""Code"" AS INT)),0)+1  FROM ""@" & UserTable & """")), "00000000")
 							ds.Item("Code").ValueEx = tb.Code
 						Else
 							' Rolls back only a transaction opened by this call; the caller gets
@@ -126,14 +126,14 @@ Public MustInherit Class clsSBOForms
 			Else
 				' With another key field the record is found through its U_ field; with no match a
 				' new row gets the next numeric code, which is not written back to the form.
-				Dim tmpCode As String = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [U_" & KeyField & "]='" & StrClean(ds.Item(KeyField).ValueEx, False) & "'")
+				Dim tmpCode As String = SBOTools.GetSelect("SELECT ""Code"" FROM ""@" & UserTable & """ WHERE ""U_" & KeyField & """='" & StrClean(ds.Item(KeyField).ValueEx, False) & "'")
 				If tmpCode <> "" Then
 					pSave = tb.GetByKey(tmpCode)
 				Else
 					pSave = False
 				End If
 				If Not pSave Then
-					tmpCode = Format(CInt(SBOTools.GetSelect("SELECT ISNULL(MAX(CAST(Code AS INT)),0)+1  FROM [@" & UserTable & "]")), "00000000")
+					tmpCode = Format(CInt(SBOTools.GetSelect("SELECT COALESCE(MAX(CAST(""Code"" AS INT)),0)+1  FROM ""@" & UserTable & """")), "00000000")
 					tb.Code = tmpCode
 				End If
 			End If
@@ -206,7 +206,7 @@ Public MustInherit Class clsSBOForms
 			Dim pOK As Boolean = True
 			pCode = pKeyVal
 			If pCode = "" Then pCode = ds.Item(KeyField).ValueEx
-			If KeyField <> "Code" Then pCode = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [U_" & KeyField & "]='" & StrClean(pCode, False) & "'")
+			If KeyField <> "Code" Then pCode = SBOTools.GetSelect("SELECT ""Code"" FROM ""@" & UserTable & """ WHERE ""U_" & KeyField & """='" & StrClean(pCode, False) & "'")
 
 			If Not tb.GetByKey(pCode) Then
 				Throw New Exception("Impossible d'accéder à l'enregistrement " & pKeyVal & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
@@ -346,7 +346,7 @@ Public MustInherit Class clsSBOForms
 				pField = "U_" & KeyField
 			End If
 			' Blank or null keys are skipped.
-			Load(SBOTools.GetSelect("SELECT MIN([" & pField & "]) FROM [@" & UserTable & "] WHERE ISNULL([" & pField & "],'')<>''"))
+			Load(SBOTools.GetSelect("SELECT MIN(""" & pField & """) FROM ""@" & UserTable & """ WHERE COALESCE(""" & pField & """,'')<>''"))
 		End Sub
 		Public Sub MovePrevious()
 			Dim pField As String = KeyField
@@ -355,7 +355,7 @@ Public MustInherit Class clsSBOForms
 			End If
 			' Keys compare as strings, which is why generated codes are zero-padded: "00000009"
 			' sorts before "00000010", while "9" would sort after "10".
-			Dim pVal As String = SBOTools.GetSelect("SELECT MAX([" & pField & "]) FROM [@" & UserTable & "] WHERE [" & pField & "]<'" & StrClean(MyForm.SBOForm.DataSources.UserDataSources.Item(KeyField).ValueEx, False) & "'")
+			Dim pVal As String = SBOTools.GetSelect("SELECT MAX(""" & pField & """) FROM ""@" & UserTable & """ WHERE """ & pField & """<'" & StrClean(MyForm.SBOForm.DataSources.UserDataSources.Item(KeyField).ValueEx, False) & "'")
 			If pVal <> "" Then
 				Load(pVal)
 			Else
@@ -368,7 +368,7 @@ Public MustInherit Class clsSBOForms
 			If KeyField <> "Code" And KeyField <> "Name" Then
 				pField = "U_" & KeyField
 			End If
-			Dim pVal As String = SBOTools.GetSelect("SELECT MIN([" & pField & "]) FROM [@" & UserTable & "] WHERE [" & pField & "]>'" & StrClean(MyForm.SBOForm.DataSources.UserDataSources.Item(KeyField).ValueEx, False) & "'")
+			Dim pVal As String = SBOTools.GetSelect("SELECT MIN(""" & pField & """) FROM ""@" & UserTable & """ WHERE """ & pField & """>'" & StrClean(MyForm.SBOForm.DataSources.UserDataSources.Item(KeyField).ValueEx, False) & "'")
 			If pVal <> "" Then
 				Load(pVal)
 			Else
@@ -381,7 +381,7 @@ Public MustInherit Class clsSBOForms
 			If KeyField <> "Code" And KeyField <> "Name" Then
 				pField = "U_" & KeyField
 			End If
-			Load(SBOTools.GetSelect("SELECT MAX([" & pField & "]) FROM [@" & UserTable & "]"))
+			Load(SBOTools.GetSelect("SELECT MAX(""" & pField & """) FROM ""@" & UserTable & """"))
 		End Sub
 	End Class
 End Class

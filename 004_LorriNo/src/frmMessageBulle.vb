@@ -14,13 +14,9 @@ Public Class frmMessageBulle
     Private GoingUp As Boolean = False
 
     Sub SetOpacite(ByVal pVal As Integer)
-        Dim extStyle As Integer
-        extStyle = User32Wrappers.GetWindowLong(Me.Handle, User32Wrappers.GWL.ExStyle)
-        ' &H80000 is WS_EX_LAYERED, which SetLayeredWindowAttributes needs before the alpha
-        ' applies; &H20 is WS_EX_TRANSPARENT.
-        extStyle = extStyle Or &H80000 Or &H20
-        User32Wrappers.SetWindowLong(Me.Handle, User32Wrappers.GWL.ExStyle, extStyle)
-        User32Wrappers.SetLayeredWindowAttributes(Me.Handle, 0, pVal, User32Wrappers.LWA.Alpha)
+        ' pVal is an alpha out of 255. Form.Opacity makes the window layered with it, under
+        ' Windows as under Mono, which has no user32 layered-window calls.
+        Me.Opacity = pVal / 255
         iOpac = pVal
     End Sub
 
@@ -29,15 +25,15 @@ Public Class frmMessageBulle
     End Sub
 
     Public Sub frmMessageBulle_Load(sender As Object, e As EventArgs) Handles Me.Load
-        Dim rgn As Long
-
         ' Opacity, region and timer are set up once per showing; FormClosed resets the flag.
         If AlreadyLoaded = False Then
             Call SetOpacite(OpaciteNominale) ' transparence 
             Me.TopMost = True
-            rgn = GDI32Wrappers.CreateRoundRectRgn(0, 0, Me.Width, Me.Height, 25, 25)
-            User32Wrappers.SetWindowRgn(Me.Handle, rgn, True)
-            GDI32Wrappers.DeleteObject(rgn)
+            ' Rounded outline with 25 px corners, built as a path: Mono has no GDI regions.
+            Dim rgn As New Drawing2D.GraphicsPath
+            rgn.AddArc(0, 0, 25, 25, 180, 90) : rgn.AddArc(Me.Width - 25, 0, 25, 25, 270, 90)
+            rgn.AddArc(Me.Width - 25, Me.Height - 25, 25, 25, 0, 90) : rgn.AddArc(0, Me.Height - 25, 25, 25, 90, 90)
+            Me.Region = New Region(rgn)
             Timer1.Enabled = True
             AlreadyLoaded = True
         End If

@@ -8,6 +8,9 @@ Imports System.Net.Mail
 Public Class MailTools
 
     Public LastErrorString As String = ""
+    ''' <summary>Copie et copie cachée : adresses séparées par ";" ou ","</summary>
+    Public CC As String = ""
+    Public CCi As String = ""
 
     Private _From, _To, _Subject, _Body, _Server, _Login, _Password As String
     Private _BodyHTML, _UseSSL As Boolean
@@ -33,6 +36,12 @@ Public Class MailTools
             _Message.From = New MailAddress(_From)
             For Each sTo As String In _To.Split(New Char() {";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
                 _Message.To.Add(sTo.Trim)
+            Next
+            For Each sTo As String In CC.Split(New Char() {";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+                _Message.CC.Add(sTo.Trim)
+            Next
+            For Each sTo As String In CCi.Split(New Char() {";"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+                _Message.Bcc.Add(sTo.Trim)
             Next
             _Message.Subject = _Subject
             _Message.Body = _Body

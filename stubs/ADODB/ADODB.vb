@@ -143,22 +143,32 @@ Public Class Recordset
         End SyncLock
     End Sub
 
-    Private Sub Read(sql As String, cn As NpgsqlConnection)
-        Using cmd As New NpgsqlCommand(sql, cn), rd As NpgsqlDataReader = cmd.ExecuteReader()
-            If rd.FieldCount = 0 Then Return
-            For i As Integer = 0 To rd.FieldCount - 1
-                Names.Add(rd.GetName(i))
-            Next
-            While rd.Read()
-                Dim values(rd.FieldCount - 1) As Object
-                rd.GetValues(values)
-                ' ADO gives a TIME column as a Date on 30/12/1899.
-                For i As Integer = 0 To values.Length - 1
-                    If TypeOf values(i) Is TimeSpan Then values(i) = New DateTime(1899, 12, 30).Add(CType(values(i), TimeSpan))
+    Friend Sub Read(sql As String, cn As NpgsqlConnection, Optional values As List(Of Parameter) = Nothing)
+        Using cmd As New NpgsqlCommand(sql, cn)
+            If values IsNot Nothing Then
+                For Each p As Parameter In values
+                    cmd.Parameters.AddWithValue("p" & cmd.Parameters.Count, If(p.Value, DBNull.Value))
                 Next
-                Rows.Add(values)
-            End While
+            End If
+            Using rd As NpgsqlDataReader = cmd.ExecuteReader()
+                If rd.FieldCount > 0 Then ReadRows(rd)
+            End Using
         End Using
+    End Sub
+
+    Private Sub ReadRows(rd As NpgsqlDataReader)
+        For i As Integer = 0 To rd.FieldCount - 1
+            Names.Add(rd.GetName(i))
+        Next
+        While rd.Read()
+            Dim values(rd.FieldCount - 1) As Object
+            rd.GetValues(values)
+            ' ADO gives a TIME column as a Date on 30/12/1899.
+            For i As Integer = 0 To values.Length - 1
+                If TypeOf values(i) Is TimeSpan Then values(i) = New DateTime(1899, 12, 30).Add(CType(values(i), TimeSpan))
+            Next
+            Rows.Add(values)
+        End While
         _State = ObjectStateEnum.adStateOpen
     End Sub
 

@@ -20,6 +20,7 @@ Public Module HanaOnPostgres
         END $$",
         "CREATE OR REPLACE VIEW public.dummy AS SELECT 'X'::varchar(1) AS dummy",
         "CREATE OR REPLACE FUNCTION public.add_seconds(t timestamp, s numeric) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$ SELECT t + s * interval '1 second' $$",
+        "CREATE OR REPLACE FUNCTION public.add_days(t timestamp, d numeric) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$ SELECT t + d * interval '1 day' $$",
         "CREATE OR REPLACE FUNCTION public.hour(t time) RETURNS integer LANGUAGE sql IMMUTABLE AS $$ SELECT extract(hour FROM t)::integer $$",
         "CREATE OR REPLACE FUNCTION public.minute(t time) RETURNS integer LANGUAGE sql IMMUTABLE AS $$ SELECT extract(minute FROM t)::integer $$",
         "CREATE OR REPLACE VIEW sys.schemas AS SELECT nspname::varchar AS schema_name FROM pg_namespace
@@ -51,7 +52,18 @@ Public Module HanaOnPostgres
             WHERE p.prokind IN ('f', 'p') AND n.nspname NOT LIKE 'pg\_%' AND n.nspname <> 'information_schema'",
         "CREATE OR REPLACE VIEW public.tables AS SELECT * FROM sys.tables",
         "CREATE OR REPLACE VIEW public.table_columns AS SELECT * FROM sys.table_columns",
-        "CREATE OR REPLACE VIEW public.objects AS SELECT * FROM sys.objects"
+        "CREATE OR REPLACE VIEW public.objects AS SELECT * FROM sys.objects",
+        "CREATE SCHEMA IF NOT EXISTS ""SYS""",
+        "CREATE OR REPLACE VIEW ""SYS"".""OBJECTS"" AS SELECT schema_name AS ""SCHEMA_NAME"", object_name AS ""OBJECT_NAME"", object_type AS ""OBJECT_TYPE"" FROM sys.objects",
+        "CREATE OR REPLACE VIEW sys.views AS SELECT schemaname::varchar AS schema_name, viewname::varchar AS view_name, definition FROM pg_views",
+        "CREATE OR REPLACE VIEW sys.function_parameters AS SELECT p.specific_schema::varchar AS schema_name, r.routine_name::varchar AS function_name,
+            p.parameter_name::varchar AS parameter_name, p.parameter_mode::varchar AS parameter_type, p.ordinal_position::integer AS position
+            FROM information_schema.parameters p JOIN information_schema.routines r ON r.specific_schema = p.specific_schema AND r.specific_name = p.specific_name
+            WHERE r.routine_type = 'FUNCTION'",
+        "CREATE OR REPLACE VIEW sys.procedure_parameters AS SELECT p.specific_schema::varchar AS schema_name, r.routine_name::varchar AS procedure_name,
+            p.parameter_name::varchar AS parameter_name, p.parameter_mode::varchar AS parameter_type, p.ordinal_position::integer AS position
+            FROM information_schema.parameters p JOIN information_schema.routines r ON r.specific_schema = p.specific_schema AND r.specific_name = p.specific_name
+            WHERE r.routine_type = 'PROCEDURE'"
     }
 
     ' Hosts whose database already has the objects above, for this process.
@@ -90,15 +102,42 @@ Public Module HanaOnPostgres
     ''' <summary>
     ''' Rewrites the HANA statement forms the code sends that PostgreSQL does not accept:
     ''' SET SCHEMA, LOCK TABLE outside a transaction, ALTER TABLE t ADD (...) / DROP (...),
-    ''' CREATE COLUMN TABLE and NVARCHAR(n).
+    ''' CREATE COLUMN TABLE, NVARCHAR(n), SQLScript function and procedure bodies and unquoted
+    ''' qualifiers of quoted upper-case tables.
     ''' </summary>
     Public Function FixStatement(sql As String) As String
         Dim m As Match = Regex.Match(sql, "^\s*SET\s+SCHEMA\s+(.+?)\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         If m.Success Then Return "SET search_path TO " & m.Groups(1).Value & ", public"
+        ' SELECT TOP n ... (sent through the DI Recordset): PostgreSQL wants ... LIMIT n.
+        m = Regex.Match(sql, "^\s*SELECT\s+TOP\s+(\d+)\s+(.+?)\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        If m.Success Then sql = "SELECT " & m.Groups(2).Value & " LIMIT " & m.Groups(1).Value
         ' PostgreSQL takes LOCK TABLE only inside a transaction; under HANA's autocommit it is one.
         If Regex.IsMatch(sql, "^\s*LOCK\s+TABLE\b", RegexOptions.IgnoreCase) Then Return "DO $$BEGIN " & sql & "; END$$"
         sql = Regex.Replace(sql, "^(\s*ALTER\s+TABLE\s+(?:""[^""]*""|[^\s""(])+\s+)(ADD|DROP)\s*\((.*)\)\s*$", "$1$2 COLUMN $3",
                             RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        ' CREATE FUNCTION / PROCEDURE ... LANGUAGE SQLSCRIPT ... AS [declarations] BEGIN body END: PostgreSQL
+        ' takes the body between $$, as LANGUAGE sql when it only RETURNs a SELECT, otherwise as plpgsql
+        ' with the declarations (after AS, or DECLAREs leading the body) before BEGIN; :name (parameter
+        ' or variable) loses its colon; a procedure without parameters gets its ().
+        m = Regex.Match(sql, "^(\s*CREATE\s+(?:FUNCTION|PROCEDURE)\b.*?)\bLANGUAGE\s+SQLSCRIPT\b.*?\bAS\s+((?:[^;]*;\s*)*?)BEGIN\b(.*)\bEND\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        If m.Success Then
+            Dim head As String = Regex.Replace(m.Groups(1).Value, "^(\s*CREATE\s+PROCEDURE\s+(?:""[^""]+""|[\w.]+))\s*$", "$1() ", RegexOptions.IgnoreCase)
+            Dim body As String = Regex.Replace(m.Groups(3).Value, "('(?:[^']|'')*')|(?<![:\w]):(?=[A-Za-z_])", Function(x) If(x.Groups(1).Success, x.Value, ""))
+            Dim ret As Match = Regex.Match(body, "^\s*RETURN\s+(.*?);?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            Dim decl As Match = Regex.Match(body, "^(?:\s*DECLARE\s+([^;]*;))*", RegexOptions.IgnoreCase)
+            Dim decls As String = m.Groups(2).Value & String.Join(" ", decl.Groups(1).Captures.Cast(Of Capture).Select(Function(c) c.Value))
+            If ret.Success Then
+                sql = head & "LANGUAGE sql AS $$ " & ret.Groups(1).Value & " $$"
+            Else
+                sql = head & "LANGUAGE plpgsql AS $$ " & If(decls.Trim() <> "", "DECLARE " & decls, "") &
+                      " BEGIN " & body.Substring(decl.Length) & " END $$"
+            End If
+        End If
+        ' HANA reads an unquoted name in upper case, so an unquoted qualifier (OINS."insID") names the
+        ' upper-case table the statement quotes ("OINS"), which PostgreSQL would read in lower case.
+        For Each t As String In Regex.Matches(sql, """([A-Z][A-Z0-9_]*)""").Cast(Of Match).Select(Function(x) x.Groups(1).Value).Distinct().ToList()
+            sql = Regex.Replace(sql, "('(?:[^']|'')*')|(?<![\w""@#$.])" & t & "(?=\s*\.)", Function(x) If(x.Groups(1).Success, x.Value, """" & t & """"), RegexOptions.IgnoreCase)
+        Next
         ' String literals are matched first and kept as they are.
         Return Regex.Replace(sql, "('(?:[^']|'')*')|\bCREATE\s+COLUMN\s+TABLE\b|\bNVARCHAR\s*\(", AddressOf FixWord, RegexOptions.IgnoreCase)
     End Function

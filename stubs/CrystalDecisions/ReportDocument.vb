@@ -297,6 +297,10 @@ Namespace CrystalReports.Engine
                     ReportExport.WriteHtml(fileName, Sections(), formatType = ExportFormatType.HTML40)
                 Case ExportFormatType.Excel
                     ReportExport.WriteExcel(fileName, Sections())
+                Case ExportFormatType.ExcelWorkbook
+                    ReportExport.WriteWorkbook(fileName, Sections())
+                Case ExportFormatType.CharacterSeparatedValues
+                    ReportExport.WriteCsv(fileName, Sections())
             End Select
         End Sub
 

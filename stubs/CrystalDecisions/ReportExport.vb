@@ -121,6 +121,49 @@ Namespace CrystalReports.Engine
             End Using
         End Sub
 
+        ''' <summary>CSV (";" separated): the rows of the main part, under their column names</summary>
+        Sub WriteCsv(fileName As String, sections As List(Of Section))
+            Dim csv As New StringBuilder
+            Dim quote = Function(v As Object) """" & ReportDocument.Show(v).Replace("""", """""") & """"
+            csv.AppendLine(String.Join(";", sections(0).Data.Columns.Cast(Of DataColumn).Select(Function(c) quote(c.ColumnName))))
+            For Each row As DataRow In sections(0).Data.Rows
+                csv.AppendLine(String.Join(";", row.ItemArray.Select(quote)))
+            Next
+            File.WriteAllText(fileName, csv.ToString(), New UTF8Encoding(True))
+        End Sub
+
+        ''' <summary>Excel workbook (.xlsx): one sheet, the same rows as WriteExcel, as inline strings</summary>
+        Sub WriteWorkbook(fileName As String, sections As List(Of Section))
+            Dim rows As New List(Of IEnumerable(Of Object))
+            For Each s As Section In sections
+                rows.Add({s.Title})
+                rows.AddRange(s.Params)
+                If s.Data.Columns.Count = 0 Then Continue For
+                rows.Add(s.Data.Columns.Cast(Of DataColumn).Select(Function(c) CObj(c.ColumnName)))
+                rows.AddRange(s.Data.Rows.Cast(Of DataRow).Select(Function(r) CType(r.ItemArray, IEnumerable(Of Object))))
+            Next
+            Dim sheet As New StringBuilder("<worksheet xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main""><sheetData>")
+            For Each r As IEnumerable(Of Object) In rows
+                sheet.Append("<row>" & String.Concat(r.Select(Function(v) "<c t=""inlineStr""><is><t>" & WebUtility.HtmlEncode(ReportDocument.Show(v)) & "</t></is></c>")) & "</row>")
+            Next
+            sheet.Append("</sheetData></worksheet>")
+            Const rel As String = "http://schemas.openxmlformats.org/officeDocument/2006/relationships"
+            Dim parts As New Dictionary(Of String, String) From {
+                {"[Content_Types].xml", "<Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/xl/workbook.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.sheet.main+xml""/><Override PartName=""/xl/worksheets/sheet1.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.worksheet+xml""/></Types>"},
+                {"_rels/.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""" & rel & "/officeDocument"" Target=""xl/workbook.xml""/></Relationships>"},
+                {"xl/workbook.xml", "<workbook xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"" xmlns:r=""" & rel & """><sheets><sheet name=""Report"" sheetId=""1"" r:id=""rId1""/></sheets></workbook>"},
+                {"xl/_rels/workbook.xml.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""" & rel & "/worksheet"" Target=""worksheets/sheet1.xml""/></Relationships>"},
+                {"xl/worksheets/sheet1.xml", sheet.ToString()}}
+            If File.Exists(fileName) Then File.Delete(fileName)
+            Using zip As Compression.ZipArchive = Compression.ZipFile.Open(fileName, Compression.ZipArchiveMode.Create)
+                For Each part As KeyValuePair(Of String, String) In parts
+                    Using w As New StreamWriter(zip.CreateEntry(part.Key).Open(), New UTF8Encoding(False))
+                        w.Write(part.Value)
+                    End Using
+                Next
+            End Using
+        End Sub
+
     End Module
 
 End Namespace

@@ -9,6 +9,8 @@ Namespace [Shared]
         PortableDocFormat = 5
         HTML32 = 6
         HTML40 = 7
+        CharacterSeparatedValues = 10
+        ExcelWorkbook = 15
     End Enum
 
     Public Enum ParameterValueKind

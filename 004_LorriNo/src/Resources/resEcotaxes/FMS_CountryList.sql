@@ -1,0 +1,1 @@
+SELECT "Code", "Name" FROM "OCRY" ORDER BY "Name"

@@ -1,0 +1,1 @@
+SELECT COALESCE(MAX(e."ExpnsCode"), 0) FROM "OPT1_Ecotaxe_fnGetExpnsCode"($[$38.1.0], @[FretNum], $[@[Table12].CountryS], $[@[Table12].CountryB], $[@[Table].ObjType]) e WHERE COALESCE($[@[Table].U_OPT1_EcoExclu], 'N') <> 'Y'

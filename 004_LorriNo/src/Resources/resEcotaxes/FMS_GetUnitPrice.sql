@@ -1,0 +1,1 @@
+SELECT COALESCE(MAX(p."UnitPrice"), 0) * $[$38.11.NUMBER] * $[$38.213.NUMBER] FROM "OPT1_Ecotaxe_fnGetUnitPrice"($[$38.1.0], @[FretNum], $[$10.0.DATE], $[@[Table12].CountryS], $[@[Table12].CountryB], $[@[Table].ObjType]) p WHERE COALESCE($[@[Table].U_OPT1_EcoExclu], 'N') <> 'Y'

@@ -1,0 +1,1 @@
+SELECT COALESCE(MAX(c."ECVatGroup"), '') FROM "OCRD" c WHERE c."CardCode" = $[@[Table].CardCode]

@@ -1,0 +1,1 @@
+SELECT "ExpnsCode", "ExpnsName" FROM "OEXD" ORDER BY "ExpnsName"
