@@ -54,13 +54,13 @@ Public Class frmMenuPrincipal
                 sSQL += """UseSSL"" = " & IIf(ParamsSMTP.Mail_UseSSL, "1", "0") & ", "
                 sSQL += """Auth"" = " & IIf(ParamsSMTP.Mail_AuthSMTP, "1", "0") & ", "
                 sSQL += """Login"" = '" & StrClean(ParamsSMTP.Mail_LoginSMTP) & "', "
-                sSQL += """Password"" = '" & StrClean(StrCrypt(ParamsSMTP.Mail_PasswordSMTP())) & "', "
+                sSQL += """Password"" = '" & StrClean(StrCrypt(ParamsSMTP.Mail_PasswordSMTP(), B1CrystalBox_Tools.K)) & "', "
                 sSQL += """Sender"" = '" & StrClean(ParamsSMTP.Mail_Expediteur) & "'"
                 sSQL += " WHERE ""Code"" = 1"
 
             Else
                 sSQL = "INSERT INTO ""ParamsSMTP""(""Server"", ""UseSSL"", ""Auth"", ""Login"", ""Password"", ""Sender"") " + _
-                       "VALUES('" & StrClean(ParamsSMTP.Mail_ServeurSMTP) & "', " & IIf(ParamsSMTP.Mail_UseSSL, "1", "0") & ", " & IIf(ParamsSMTP.Mail_AuthSMTP, "1", "0") & ", '" & StrClean(ParamsSMTP.Mail_LoginSMTP) & "', '" & StrClean(StrCrypt(ParamsSMTP.Mail_PasswordSMTP())) & "', '" & StrClean(ParamsSMTP.Mail_Expediteur) & "')"
+                       "VALUES('" & StrClean(ParamsSMTP.Mail_ServeurSMTP) & "', " & IIf(ParamsSMTP.Mail_UseSSL, "1", "0") & ", " & IIf(ParamsSMTP.Mail_AuthSMTP, "1", "0") & ", '" & StrClean(ParamsSMTP.Mail_LoginSMTP) & "', '" & StrClean(StrCrypt(ParamsSMTP.Mail_PasswordSMTP(), B1CrystalBox_Tools.K)) & "', '" & StrClean(ParamsSMTP.Mail_Expediteur) & "')"
             End If
             ' The count recordset is closed so the same object can run the write statement.
             oRS.Close()

@@ -139,11 +139,11 @@ Partial Public Class frmPlanif
                 Req += """UseSSL"" = " + IIf(GlobalGetSetting("B1-CrystalBox", "Params", "cUseSSL", False), "1", "0") + ", "
                 Req += """Auth"" = " + IIf(GlobalGetSetting("B1-CrystalBox", "Params", "cSMTPAuth", False), "1", "0") + ", "
                 Req += """Login"" = '" & StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tLoginSMTP", ""), False) & "', "
-                Req += """Password"" = '" & StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", StrCrypt("", "<CRYPT_KEY>")), False) & "', "
+                Req += """Password"" = '" & StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", StrCrypt("", B1CrystalBox_Tools.K)), False) & "', "
                 Req += """Sender"" = '" & StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tExpediteur", "CrystalBox@mailhost.example"), False) & "'"
                 Req += " WHERE ""Code"" = 1"
             Else
-                Req = "INSERT INTO ""ParamsSMTP""(""Server"", ""UseSSL"", ""Auth"", ""Login"", ""Password"", ""Sender"") VALUES('" + Replace(CStr(GlobalGetSetting("B1-CrystalBox", "Params", "tServeurSMTP", "smtp.mailhost.example")), "'", "''") + "', " + IIf(GlobalGetSetting("B1-CrystalBox", "Params", "cUseSSL", False), "1", "0") + ", " + IIf(GlobalGetSetting("B1-CrystalBox", "Params", "cSMTPAuth", False), "1", "0") + ", '" + StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tLoginSMTP", ""), False) + "', '" + StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", StrCrypt("", "<CRYPT_KEY>")), False) + "', '" + StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tExpediteur", "CrystalBox@mailhost.example"), False) + "')"
+                Req = "INSERT INTO ""ParamsSMTP""(""Server"", ""UseSSL"", ""Auth"", ""Login"", ""Password"", ""Sender"") VALUES('" + Replace(CStr(GlobalGetSetting("B1-CrystalBox", "Params", "tServeurSMTP", "smtp.mailhost.example")), "'", "''") + "', " + IIf(GlobalGetSetting("B1-CrystalBox", "Params", "cUseSSL", False), "1", "0") + ", " + IIf(GlobalGetSetting("B1-CrystalBox", "Params", "cSMTPAuth", False), "1", "0") + ", '" + StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tLoginSMTP", ""), False) + "', '" + StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tPasswordSMTP", StrCrypt("", B1CrystalBox_Tools.K)), False) + "', '" + StrClean(GlobalGetSetting("B1-CrystalBox", "Params", "tExpediteur", "CrystalBox@mailhost.example"), False) + "')"
             End If
             ' A Recordset must be closed before it can be opened again, here for the write
             ' statement.

@@ -434,9 +434,9 @@ Partial Class frmPlanif
         Me.dgvSeq.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.dgvSeq.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
         Me.dgvSeq.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.dgvSeq.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.Fichier, Me.Export, Me.Delais})
+        Me.dgvSeq.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
         Me.dgvSeq.Location = New System.Drawing.Point(20, 297)
         Me.dgvSeq.Name = "dgvSeq"
         Me.dgvSeq.Size = New System.Drawing.Size(744, 331)

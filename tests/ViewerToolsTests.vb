@@ -64,13 +64,14 @@ Public Class ViewerToolsTests
                 Threading.Thread.Sleep(1500)
 
                 Dim statut = CrystalBox_Viewer.DoExport(MakeReport() & " /ifrow" & Logon & " /setparm:Client=""Dupont"" /setparm:Montant=""125"" /exportto:" & sPdf &
-                    " /mailto:a@x.fr /mailto:b@x.fr  /subject:Relevé /body:{{Bonjour}} /mailfrom:envoi@x.fr /attachment:{{" & sAttachment & "}}", False, Nothing, Nothing)
+                    " /mailto:a@x.fr /mailto:b@x.fr  /mailcc:c@x.fr  /subject:Relevé /body:{{Bonjour}} /mailfrom:envoi@x.fr /attachment:{{" & sAttachment & "}}", False, Nothing, Nothing)
 
                 Assert.True(statut = CrystalBox_Viewer.enExportStatut.FnctOK, CrystalBox_Viewer.LastErrorString)
                 Assert.Contains("Dupont", IO.File.ReadAllText(sPdf))
                 Dim sMail As String = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(sMailDir, "new")).Single)
                 Assert.Contains("a@x.fr", sMail)
                 Assert.Contains("b@x.fr", sMail)
+                Assert.Contains("Cc: c@x.fr", sMail)
                 Assert.Contains("Releve.pdf", sMail)
                 Assert.Contains("conditions.txt", sMail)
             Finally
