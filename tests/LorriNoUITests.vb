@@ -239,7 +239,7 @@ Public Class LorriNoUITests
         Dim oGrid As Grid = Grille(oForm)
         oGrid.DataTable.ExecuteQuery("SELECT ""Code"", ""Name"" FROM ""@LUI_CLI""")
         oGrid.Columns.Item("Code").Visible = False
-        frmSearch.NewSearch(oForm.FormUID, "grid", frmSearch.en_TypeGrid.Grid)
+        LorriNo.frmSearch.NewSearch(oForm.FormUID, "grid", LorriNo.frmSearch.en_TypeGrid.Grid)
         Dim oSearch As Form = App.Forms.ActiveForm
         Assert.Equal({"Name"}, CType(oSearch.Items.Item("cColUid").Specific, ComboBox).ValidValues.Cast(Of ValidValue).Select(Function(v) v.Value))
         oSearch.Close()

@@ -131,10 +131,12 @@ Public Class ViewerToolsTests
 
             Assert.Equal(1L, exec("SELECT COUNT(*) FROM information_schema.columns WHERE table_schema = 'IXVINOR_CrystalParams' AND table_name = 'Config' AND column_name = 'ExeInThread'"))
             exec("SET search_path TO ""IXVINOR_CrystalParams"", public")
-            exec("INSERT INTO ""Tasks""(""Code"", ""Name"") VALUES(1, 'T'); INSERT INTO ""CRFiles""(""Code"", ""Name"", ""TaskCode"") VALUES(1, 'f.rpt', 1);" &
-                 "INSERT INTO ""CRExports""(""Code"", ""Name"", ""CRFileCode"", ""DB"", ""CnxType"", ""IfRow"") VALUES(1, 'E', 1, 'SBO', 1, 0);" &
-                 "INSERT INTO ""Logs""(""CRExportCode"", ""Commande"", ""Details"") VALUES(1, 'cmd', 'Export effectué')")
-            Assert.Equal("Export effectué", exec("SELECT ""Details"" FROM ""SYMETIX_B1CB_fnGetHistory""(1)"))
+            Dim iTask = exec("INSERT INTO ""Tasks""(""Name"") VALUES('T') RETURNING ""Code""")
+            Dim iFile = exec("INSERT INTO ""CRFiles""(""Name"", ""TaskCode"") VALUES('f.rpt', " & iTask & ") RETURNING ""Code""")
+            Dim iExport = exec("INSERT INTO ""CRExports""(""Name"", ""CRFileCode"", ""DB"", ""CnxType"", ""IfRow"") VALUES('E', " & iFile & ", 'SBO', 1, 0) RETURNING ""Code""")
+            exec("INSERT INTO ""Logs""(""CRExportCode"", ""Commande"", ""Details"") VALUES(" & iExport & ", 'cmd', 'Export effectué')")
+            Assert.Equal("Export effectué", exec("SELECT ""Details"" FROM ""SYMETIX_B1CB_fnGetHistory""(" & iExport & ")"))
+            exec("DELETE FROM ""Logs""; DELETE FROM ""CRExports""; DELETE FROM ""CRFiles""; DELETE FROM ""Tasks""")
         End Using
     End Sub
 

@@ -16,6 +16,8 @@ Public Class frmMenuPrincipal
 
     ''Déclations
     Dim WithEvents modmasterForEvent As New B1CrystalBox_Viewer.CrystalBox_Viewer
+    ' Mono raises Load again each time ShowIcon / ShowInTaskbar recreate the window during Load.
+    Dim bLoaded As Boolean = False
 
 
     Private Sub bPlanifier_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPlanifier.Click
@@ -112,6 +114,8 @@ Public Class frmMenuPrincipal
 
 
     Private Sub frmMenuPrincipal_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If bLoaded Then Exit Sub
+        bLoaded = True
         LicenseLib.AppName = "B1-CrystalBox"
         ' The menu starts hidden. ShowInTaskbar stays False unless main returns OK, and the
         ' preview-ended handler reads it to tell whether the menu was ever shown.

@@ -130,7 +130,7 @@ Partial Public Class frmPlanif
             rs.Open("SELECT COUNT(""Code"") AS Code FROM ""ParamsSMTP""", B1CrystalBox_Tools.AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
             Req = ""
-            If rs.Fields("Code").Value > 1 Then 'UPDATE
+            If rs.Fields("Code").Value >= 1 Then 'UPDATE
                 Req = "UPDATE ""ParamsSMTP"" SET "
                 ' Single quotes in the server name are doubled for the SQL literal, so mail'host
                 ' becomes 'mail''host'.

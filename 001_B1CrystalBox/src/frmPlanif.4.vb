@@ -34,7 +34,12 @@ Partial Public Class frmPlanif
         ' the UI thread.
         Application.DoEvents()
 
+        ' Mono selects another node each time the selected one is removed, raising BeforeSelect and
+        ' AfterSelect; .NET raises neither while the nodes are cleared.
+        Dim bIsAfter As Boolean = isAfter
+        isAfter = True
         tvTache.Nodes.Clear()
+        isAfter = bIsAfter
 
         rs.Open("SELECT 'T' AS ""Type"" , ""Code"" AS ""CodeTache"" , ""Name"" AS ""Tache"" , " & _
                              "NULL AS ""Planif"" , NULL AS ""CRFileCode"" , NULL AS ""CRFile"" , NULL AS ""CRExportCode"" , NULL AS ""CRExport"" " & _
@@ -88,7 +93,7 @@ Partial Public Class frmPlanif
                                         ' Hour and minute are padded to two digits, e.g. 9:05
                                         ' becomes "09h05". EachMode 0 is a one-off date, 1 daily,
                                         ' 2 weekly and 3 monthly on day Value2.
-                                        sCaption = sCaption + "Le " & CDate(rs2.Fields("Value2").Value).ToShortDateString() & " à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
+                                        sCaption = sCaption + "Le " & Date.ParseExact(rs2.Fields("Value2").Value, "dd/MM/yyyy", Nothing).ToShortDateString() & " à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
                                     Case "1"
                                         sCaption = sCaption + "Tous les jours à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
                                     Case "2"

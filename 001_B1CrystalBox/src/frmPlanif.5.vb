@@ -175,7 +175,7 @@ Partial Public Class frmPlanif
                         Select Case Rs.Fields("EachMode").Value
                             Case "0"
                                 'Une fois
-                                dtpOneShot.Value = Rs.Fields("Value2").Value
+                                dtpOneShot.Value = Date.ParseExact(Rs.Fields("Value2").Value, "dd/MM/yyyy", Nothing)
                             Case "1"
                                 'chaque jour
                             Case "2"
@@ -478,7 +478,7 @@ Partial Public Class frmPlanif
                     End If
                 Next
 
-                Dim rq As String = "SELECT t.""Name"" + ' -> ' + f.Name + ' -> ' + e.Name AS 'Export utilisé', l.ExportDateTime, l.Commande, l.Logs FROM [IXVINOR_CrystalParams].dbo.Logs l INNER JOIN [IXVINOR_CrystalParams].dbo.CRExports e ON e.Code = l.CRExportCode AND e.DB IN ("
+                Dim rq As String = "SELECT t.""Name"" + ' -> ' + f.Name + ' -> ' + e.Name AS 'Export utilisé', l.ExportDateTime, l.Commande, l.Details FROM [IXVINOR_CrystalParams].dbo.Logs l INNER JOIN [IXVINOR_CrystalParams].dbo.CRExports e ON e.Code = l.CRExportCode AND e.DB IN ("
                 For j As Integer = 0 To tabDB.Count - 1
                     If j <> 0 Then
                         rq = rq & ", "

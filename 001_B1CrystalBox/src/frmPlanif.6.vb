@@ -453,10 +453,10 @@ Partial Public Class frmPlanif
                         For Each row As DataGridViewRow In dgvUsersSAP.Rows
                             If row.Cells(0).Value = rowSource("UserSAP").ToString() Then
 
-                                row.Cells(2).Value = rowSource("NotifSAP")
-                                row.Cells(3).Value = rowSource("NotifE_Mail")
-                                row.Cells(4).Value = rowSource("NotifE_MailCC")
-                                row.Cells(5).Value = rowSource("NotifE_MailCCi")
+                                row.Cells(2).Value = CBool(rowSource("NotifSAP"))
+                                row.Cells(3).Value = CBool(rowSource("NotifE_Mail"))
+                                row.Cells(4).Value = CBool(rowSource("NotifE_MailCC"))
+                                row.Cells(5).Value = CBool(rowSource("NotifE_MailCCi"))
 
                                 Exit For
 

@@ -120,7 +120,7 @@ Public Class clsPlanif
                 oRecordSet.Close()
 
                 'Séquences
-                If Not Seq Is Nothing AndAlso Seq.Rows.Count > 0 And Seq.Columns.Count > 2 Then
+                If Not Seq Is Nothing AndAlso Seq.Rows.Count > 0 AndAlso Seq.Columns.Count > 2 Then
                     ' Each row needs numeric "Export" and "Delais" values. Text that is not a
                     ' number, or DBNull, makes SqlNumber throw after the header row is already
                     ' written.
@@ -342,9 +342,9 @@ Public Class clsPlanif
                         Case enPlanifEachMode.OneShot
                             EP.ExecPlanifType = ExecutionProperties.Planif_Type.OneShot
 
-                            ' Value2 must be a date string readable in the current culture, or
-                            ' CDate throws.
-                            EP.ExecPlanifDay = CDate(Value2)
+                            ' Value2 is the date as the scheduler writes it, e.g. "05/03/2025" for
+                            ' 5 March.
+                            EP.ExecPlanifDay = Date.ParseExact(Value2, "dd/MM/yyyy", Nothing)
                         Case enPlanifEachMode.Day
                             EP.ExecPlanifType = ExecutionProperties.Planif_Type.Day
                         Case enPlanifEachMode.Week

@@ -61,10 +61,11 @@ Namespace CrystalReports.Engine
             File.WriteAllText(fileName, rtf.ToString(), Encoding.ASCII)
         End Sub
 
-        ''' <summary>HTML 4.01 or 3.2: title, parameters and one table per report part</summary>
+        ''' <summary>HTML 4.01 or 3.2: title, parameters and one table per report part; the page's HTML, HEAD and
+        ''' BODY tags in capitals, the form its callers look for (clsExport puts its refresh tag before "</HEAD>")</summary>
         Sub WriteHtml(fileName As String, sections As List(Of Section), html40 As Boolean)
             Dim html As New StringBuilder(If(html40, "<!DOCTYPE HTML PUBLIC ""-//W3C//DTD HTML 4.01//EN"">", "<!DOCTYPE HTML PUBLIC ""-//W3C//DTD HTML 3.2 Final//EN"">") & vbCrLf)
-            html.AppendLine("<html><head><meta http-equiv=""Content-Type"" content=""text/html; charset=utf-8""><title>" & WebUtility.HtmlEncode(sections(0).Title) & "</title></head><body>")
+            html.AppendLine("<HTML>" & vbCrLf & "<HEAD><META HTTP-EQUIV=""Content-Type"" CONTENT=""text/html; charset=utf-8""><TITLE>" & WebUtility.HtmlEncode(sections(0).Title) & "</TITLE></HEAD>" & vbCrLf & "<BODY>")
             For Each s As Section In sections
                 html.AppendLine("<h2>" & WebUtility.HtmlEncode(s.Title) & "</h2>")
                 For Each p As String() In s.Params
@@ -78,7 +79,7 @@ Namespace CrystalReports.Engine
                 Next
                 html.AppendLine("</table>")
             Next
-            html.AppendLine("</body></html>")
+            html.AppendLine("</BODY>" & vbCrLf & "</HTML>")
             File.WriteAllText(fileName, html.ToString(), New UTF8Encoding(False))
         End Sub
 
