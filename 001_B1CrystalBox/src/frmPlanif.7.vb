@@ -76,7 +76,8 @@ Partial Public Class frmPlanif
 
 
     Private Sub initExternalEmails()
-
+        ' A new export starts from the global addresses, all unticked.
+        LoadExternalEmail(-1, dgvemail, AdocnParams, enFormManager.[frmplanif])
     End Sub
 
 

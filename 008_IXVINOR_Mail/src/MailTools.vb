@@ -69,7 +69,8 @@ Public Class MailTools
 
     ''' <summary>Libère le message (et les fichiers joints qu'il tient ouverts) et la connexion SMTP</summary>
     Public Sub Release()
-        If _Message IsNot Nothing Then _Message.Dispose() : _Message = Nothing
+        ' Mono's MailMessage.Dispose leaves the attached files open: they are closed first.
+        If _Message IsNot Nothing Then _Message.Attachments.Dispose() : _Message.Dispose() : _Message = Nothing
         If _Client IsNot Nothing Then _Client.Dispose() : _Client = Nothing
     End Sub
 
