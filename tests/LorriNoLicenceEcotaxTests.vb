@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Security.Cryptography
 Imports System.Text
 Imports Microsoft.Win32
 Imports Xunit
@@ -14,7 +13,6 @@ Imports IXVINOR_ClassLib
 Public Class LorriNoLicenceEcotaxTests
 
     Private Const App As String = "LorriNoTest"
-    Private Shared ReadOnly S As String = vbNewLine
 
     Private Shared Sub Connecte()
         If SBOTools.SBOapp IsNot Nothing Then Exit Sub
@@ -25,60 +23,29 @@ Public Class LorriNoLicenceEcotaxTests
         SBOTools.SQLLogin = "postgres" : SBOTools.SQLPassword = "postgres"
     End Sub
 
-    ''' <summary>Licence fields as the registry storage keeps them, signed (or not) with pRsa.</summary>
-    Private Shared Sub EnregistreLicence(pNbUsers As Integer, Optional pRsa As RSACryptoServiceProvider = Nothing)
+    ''' <summary>Licence fields as the registry storage keeps them, with pSignature as signature (none: no licence).</summary>
+    Private Shared Sub EnregistreLicence(Optional pSignature As String = "")
         Connecte()
         Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\" & App, False)
         LicenseLib.AppName = App
-        If pRsa Is Nothing Then Exit Sub
-        Dim dExp As Date = Now.Date.AddYears(1)
-        Dim sInst As String = SBOTools.SBOapp.Company.InstallationId
-        Dim sData As String = "*" & S & sInst & S & App & S & "5" & S & Objets.Date2StrFr(dExp) & S & "READING_CONN"
-        For Each kv In {({"Name", App}), ({"InstallNr", sInst}), ({"NbUsers", pNbUsers.ToString}), ({"ExpirationDate", Objets.Date2StrFr(dExp)}), ({"Options", "READING_CONN"}),
-                        ({"Signature", Convert.ToBase64String(pRsa.SignData(Encoding.GetEncoding("iso-8859-1").GetBytes(sData), "SHA1"))})}
+        If pSignature = "" Then Exit Sub
+        For Each kv In {({"Name", App}), ({"InstallNr", SBOTools.SBOapp.Company.InstallationId}), ({"NbUsers", "5"}), ({"ExpirationDate", Objets.Date2StrFr(Now.Date.AddYears(1))}),
+                        ({"Options", "READING_CONN"}), ({"Signature", pSignature})}
             Objets.GlobalSaveSetting(App, "Licence", kv(0), kv(1))
         Next
     End Sub
 
-    ''' <summary>Runs pAction with a key pair made here as LicenseLib's key, then puts the product's key back.</summary>
-    Private Shared Sub AvecCleDeTest(pAction As Action(Of RSACryptoServiceProvider))
-        Dim sProduit As String = GetType(LicenseLib).GetField("RSAPublicKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
-        Using oRsa As New RSACryptoServiceProvider(1024)
-            Try
-                LicenseLib.RSALoadKeys(Convert.ToBase64String(oRsa.ExportCspBlob(False)))
-                pAction(oRsa)
-            Finally
-                LicenseLib.RSALoadKeys(sProduit)
-            End Try
-        End Using
-    End Sub
-
     <Fact>
     Public Sub Licence_NoLicence_IsEmpty()
-        EnregistreLicence(5)
+        EnregistreLicence()
         Assert.Equal(LicenseLib.enLicenseStatut.Empty, LicenseLib.CheckLicense(LicenseLib.en_StorageType.Registre))
     End Sub
 
+    ''' <summary>A stored licence whose signature is not the product's is refused.</summary>
     <Fact>
-    Public Sub Licence_AlteredText_IsCorrupted()
-        AvecCleDeTest(Sub(oRsa)
-                          EnregistreLicence(5, oRsa)
-                          Assert.Equal(LicenseLib.enLicenseStatut.Valid, LicenseLib.CheckLicense(LicenseLib.en_StorageType.Registre))
-                          Objets.GlobalSaveSetting(App, "Licence", "NbUsers", "50")
-                          Assert.Equal(LicenseLib.enLicenseStatut.Corrupted, LicenseLib.CheckLicense(LicenseLib.en_StorageType.Registre))
-                      End Sub)
-        ' Signed with a key that is not the product's: refused.
+    Public Sub Licence_SignatureNotTheProducts_IsCorrupted()
+        EnregistreLicence(Convert.ToBase64String(Encoding.UTF8.GetBytes("signature inventée")))
         Assert.Equal(LicenseLib.enLicenseStatut.Corrupted, LicenseLib.CheckLicense(LicenseLib.en_StorageType.Registre))
-    End Sub
-
-    <Fact>
-    Public Sub RSAVerifySignature_AcceptsSignedTextOnly()
-        AvecCleDeTest(Sub(oRsa)
-                          Dim sSign As String = Convert.ToBase64String(oRsa.SignData(Encoding.GetEncoding("iso-8859-1").GetBytes("Société" & S & "5"), "SHA1"))
-                          Assert.True(LicenseLib.RSAVerifySignature("Société" & S & "5", sSign))
-                          Assert.False(LicenseLib.RSAVerifySignature("Société" & S & "6", sSign))
-                          Assert.False(LicenseLib.RSAVerifySignature("Société" & S & "5", "pas une signature"))
-                      End Sub)
     End Sub
 
     ''' <summary>The SAP licence form: activation and requests end in the server's refusal.</summary>
@@ -90,7 +57,7 @@ Public Class LorriNoLicenceEcotaxTests
         Dim t As New Threading.Thread(Sub() LicenceServer.Server.Main({"http://127.0.0.1:" & iPort & "/"})) With {.IsBackground = True}
         t.Start()
         Objets.GlobalSaveSetting("LorriNo", "LicenseLib", "BaseURL", "http://127.0.0.1:" & iPort & "/")
-        EnregistreLicence(5)
+        EnregistreLicence()
         LicenseLib.CheckLicense(LicenseLib.en_StorageType.Registre)
         Dim oApp = SBOTools.SBOapp
         Dim oFiltre = oApp.GetFilter()

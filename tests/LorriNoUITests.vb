@@ -24,7 +24,7 @@ Public Class LorriNoUITests
             Champ("@LUI_CLI", "Ville", "P", "Paris", "L", "Lyon")
         End If
         If Not SBOTools.UDFExists("QUT1", "IXVINOR_BDT_TYPE") Then Champ("QUT1", "IXVINOR_BDT_TYPE")
-        If SBOTools.GetSelect("SELECT COUNT(*) FROM ""OADM""") = "0" Then SBOTools.SQLExec("INSERT INTO ""OADM"" (""CompnyName"") VALUES ('Test')")
+        If SBOTools.GetSelect("SELECT COUNT(*) FROM ""OADM""") = "0" Then SBOTools.SQLExec("INSERT INTO ""OADM"" (""CompnyName"") VALUES ('Société Démo')")
         SBOTools.SQLExec("DELETE FROM ""OCRD"" WHERE ""CardCode"" LIKE 'LUI%'")
         SBOTools.SQLExec("INSERT INTO ""OCRD"" (""CardCode"", ""CardName"") VALUES ('LUI1', 'Un'), ('LUI2', 'Deux')")
         SBOTools.SQLExec("DELETE FROM ""@LUI_CLI""")

@@ -1,9 +1,6 @@
 Imports System.Security.Cryptography
 Imports System.Text
 
-' Les tests vérifient signatures et licences avec une paire de clés qu'ils fabriquent eux-mêmes.
-<Assembly: Runtime.CompilerServices.InternalsVisibleTo("B1CrystalBox.Tests")>
-
 Partial Public Class LicenseLib
 
     ' Clé publique chargée par RSALoadKeys, seule à vérifier les signatures de licence.
@@ -12,7 +9,7 @@ Partial Public Class LicenseLib
     ''' <summary>
     ''' Charge la clé publique de vérification : un blob de clé publique CryptoAPI en base64.
     ''' </summary>
-    Friend Shared Sub RSALoadKeys(ByVal pPublicKeyBlob As String)
+    Private Shared Sub RSALoadKeys(ByVal pPublicKeyBlob As String)
         Dim oRSA As New RSACryptoServiceProvider
         oRSA.ImportCspBlob(Convert.FromBase64String(pPublicKeyBlob))
         RSAProvider = oRSA
@@ -22,7 +19,7 @@ Partial Public Class LicenseLib
     ''' Vrai si pSignature (base64) est la signature RSA / SHA1 de pData, pris en ISO-8859-1 comme la
     ''' licence reçue du serveur. Une signature illisible n'est pas valide.
     ''' </summary>
-    Friend Shared Function RSAVerifySignature(ByVal pData As String, ByVal pSignature As String) As Boolean
+    Private Shared Function RSAVerifySignature(ByVal pData As String, ByVal pSignature As String) As Boolean
         Try
             Return RSAProvider.VerifyData(Encoding.GetEncoding("iso-8859-1").GetBytes(pData), "SHA1", Convert.FromBase64String(pSignature))
         Catch ex As Exception

@@ -2,7 +2,9 @@
 ' The stand-in client starts with the Modules menu (43520), where add-ons hang their menus, and the
 ' Data menu (1280) with the record commands forms use (find, add, browse, refresh), and the user
 ' queries menu (53248): one pop-up per query category of the company, one entry per saved query,
-' read from the company (OQCN / OUQR) each time the menu is asked for.
+' read from the company (OQCN / OUQR) each time the menu is asked for. The client's freight
+' definition menu (1560) raises its menu event like any SAP menu; the client's own freight window
+' belongs to the host and is not rebuilt: the stand-in opens none.
 
 Public Class Menus
     Inherits UiObject
@@ -27,6 +29,7 @@ Public Class Menus
         oData.Append("1288", "Enregistrement suivant", BoMenuType.mt_STRING)
         oData.Append("1291", "Dernier enregistrement", BoMenuType.mt_STRING)
         oData.Append("1304", "Actualiser", BoMenuType.mt_STRING)
+        oMenus.Append("1560", "Frais additionnels - Définition", BoMenuType.mt_STRING)
         Return oMenus
     End Function
 
