@@ -13,7 +13,7 @@ Public Class ProgramTests
     Public Const Params As String = "Test collection for B1CrystalBox.Tests.ViewerToolsTests"
 
     Private Shared ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ProgramTests")
-    Private Shared ReadOnly Messages As New List(Of String)
+    Friend Shared ReadOnly Messages As New List(Of String)
     Private Shared ReadOnly Rpt As String = IO.Path.Combine(Dir, "Releve.rpt")
 
     Shared Sub New()
@@ -31,14 +31,14 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>A form's control or field by name</summary>
-    Private Shared Function P(Of T)(o As Object, name As String) As T
+    Friend Shared Function P(Of T)(o As Object, name As String) As T
         Const b As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
         Dim pi As PropertyInfo = o.GetType.GetProperty(name, b)
         Return CType(If(pi IsNot Nothing, pi.GetValue(o), o.GetType.GetField(name, b).GetValue(o)), T)
     End Function
 
     ''' <summary>Each window opened from now on goes to pAnswer; message boxes to Messages, then closed</summary>
-    Private Shared Function Answer(pAnswer As Action(Of Form)) As Timer
+    Friend Shared Function Answer(pAnswer As Action(Of Form)) As Timer
         Messages.Clear()
         Dim seen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim t As New Timer With {.Interval = 150}
@@ -85,7 +85,7 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>The scheduler as "Planifier..." opens it (its load warns about the licence)</summary>
-    Private Shared Function Planif() As frmPlanif
+    Friend Shared Function Planif() As B1CrystalBox.frmPlanif
         Tidy()
         Dim frm As New frmPlanif
         Using Answer(Nothing) : frm.Show() : End Using

@@ -151,17 +151,41 @@ Public Class SchedulerTests
     End Sub
 
     <Fact>
-    Public Sub P7_EachScheduleKindAndItsSequenceReadBack()
+    Public Sub P7_EachScheduleKindAndItsSequenceEnteredInTheGridReadBack()
         Prepare()
         Dim sTask As String = NewTask("SCHED Planifs")
-        Dim sExport As String = NewExport(NewFile(sTask, "Liste.rpt"), "Liste", "liste.pdf")
-        Dim codes = {Plan(sTask, "15"), Plan(sTask, "OneShot", "20/01/2027", #11:50:00 PM#), Plan(sTask, "Week", "0100100", #8:30:00 AM#, Seq(sExport)), Plan(sTask, "Month", "15", #7:45:00 AM#)}
+        Dim sListe As String = NewFile(sTask, "Liste.rpt"), sVentes As String = NewFile(sTask, "Ventes.rpt")
+        Dim exports = {NewExport(sVentes, "Ventes", "ventes_seq.pdf"), NewExport(sListe, "Liste", "liste.pdf")}
+        Dim codes = {Plan(sTask, "15"), Plan(sTask, "OneShot", "20/01/2027", #11:50:00 PM#), Plan(sTask, "Week", "0100100", #8:30:00 AM#), Plan(sTask, "Month", "15", #7:45:00 AM#)}
+        ' The weekly schedule's sequence, picked cell by cell in the scheduler's grid, then saved
+        Dim shown As String = ""
+        Using frm As B1CrystalBox.frmPlanif = ProgramTests.Planif(), t As Timer = ProgramTests.Answer(Nothing)
+            Dim tv = ProgramTests.P(Of TreeView)(frm, "tvTache"), dgv = ProgramTests.P(Of DataGridView)(frm, "dgvSeq")
+            tv.SelectedNode = tv.Nodes("T" & sTask).Nodes("P" & codes(2))
+            ProgramTests.P(Of CheckBox)(frm, "cbSeq").Checked = True
+            For Each row In {({"Ventes.rpt", "Ventes", "5"}), ({"Liste.rpt", "Liste", "0"})}
+                Dim iRow As Integer = dgv.Rows.Count - 1
+                For iCol As Integer = 0 To 2
+                    dgv.CurrentCell = dgv.Rows(iRow).Cells(iCol)
+                    dgv.BeginEdit(True)
+                    Dim cb = TryCast(dgv.EditingControl, ComboBox)
+                    If cb Is Nothing Then dgv.EditingControl.Text = row(2) Else cb.SelectedIndex = cb.Items.Cast(Of Object).ToList.FindIndex(Function(i) cb.GetItemText(i).EndsWith(row(iCol)))
+                    dgv.EndEdit() : Application.DoEvents()
+                Next
+            Next
+            ProgramTests.P(Of Button)(frm, "bEnr").PerformClick()
+            tv.SelectedNode = tv.Nodes("T" & sTask)
+            tv.SelectedNode = tv.Nodes("T" & sTask).Nodes("P" & codes(2))
+            shown = String.Join(" ", dgv.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells(1).Value & "/" & r.Cells(2).Value))
+            Assert.Empty(ProgramTests.Messages)
+        End Using
+        Assert.Equal(exports(0) & "/5 " & exports(1) & "/0", shown)
         Dim read = Function(c As String)
                        Dim p As New clsPlanif(c, Cn(), Manual)
                        p.Load()
-                       Return String.Join(" ", p.ExecMode, p.Value1, p.UnitValue1, p.EachMode, p.Value2, p.Tuesday, p.Friday, p.Hour2.ToString("HH:mm"), p.Seq?.Rows(0)("Export"))
+                       Return String.Join(" ", p.ExecMode, p.Value1, p.UnitValue1, p.EachMode, p.Value2, p.Tuesday, p.Friday, p.Hour2.ToString("HH:mm"), If(p.Seq Is Nothing, "", String.Join(",", p.Seq.Rows.Cast(Of DataRow).Select(Function(r) r("Export")))))
                    End Function
-        Assert.Equal({"1 15 Minutes OneShot  False False 00:00 ", "2 0  OneShot 20/01/2027 False False 23:50 ", "2 0  Week  True True 08:30 " & sExport, "2 0  Month 15 False False 07:45 "}, codes.Select(read))
+        Assert.Equal({"1 15 Minutes OneShot  False False 00:00 ", "2 0  OneShot 20/01/2027 False False 23:50 ", "2 0  Week  True True 08:30 " & String.Join(",", exports), "2 0  Month 15 False False 07:45 "}, codes.Select(read))
         Call New clsPlanif(codes(2), Cn(), Manual).Remove()
         Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM ""Sequences"" WHERE ""PlanifCode"" = " & codes(2)))
     End Sub

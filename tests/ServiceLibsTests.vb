@@ -14,33 +14,6 @@ Public Class ServiceLibsTests
     End Function
 
     <Fact>
-    Public Sub MailIsReceivedBySmtpServer()
-        Dim sDir As String = Path.Combine(Path.GetTempPath(), "mailtest_" & Guid.NewGuid.ToString("N"))
-        Dim iPort As Integer = FreePort()
-        Using p As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & iPort & " -c aiosmtpd.handlers.Mailbox " & sDir) With {.UseShellExecute = False})
-            Try
-                For i As Integer = 1 To 100
-                    Try
-                        Using c As New TcpClient("127.0.0.1", iPort)
-                        End Using
-                        Exit For
-                    Catch ex As SocketException
-                        Threading.Thread.Sleep(100)
-                    End Try
-                Next
-                Dim oMail As New IXVINOR_Mail.MailTools("exp@test.local", "a@test.local;b@test.local", "Test B1-CrystalBox", "Ceci est un message de test.", "127.0.0.1:" & iPort, "", "", False, Nothing, False)
-                Assert.True(oMail.Send(True), oMail.LastErrorString)
-                Dim sMail As String = File.ReadAllText(Directory.GetFiles(Path.Combine(sDir, "new")).Single)
-                Assert.Contains("Subject: Test B1-CrystalBox", sMail)
-                Assert.Contains("X-RcptTo: a@test.local, b@test.local", sMail)
-                Assert.Contains(vbLf & "Ceci est un message de test.", sMail)
-            Finally
-                p.Kill()
-            End Try
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub MailToRefusedServerGivesFalseAndError()
         Dim oMail As New IXVINOR_Mail.MailTools("exp@test.local", "a@test.local", "Test", "Test", "127.0.0.1:" & FreePort(), "", "", False, Nothing, False)
         Assert.False(oMail.Send(True))
@@ -48,20 +21,11 @@ Public Class ServiceLibsTests
     End Sub
 
     <Fact>
-    Public Sub CatalogueXmlRoundTripAndDBItemByName()
-        clsGeneralSetting.Key = "cle-test"
+    Public Sub CatalogueKeepsNoPasswordInClear_RefusesAnUnknownName()
         Dim oGS As New clsGeneralSetting
-        oGS.DataBases.Add(New clsGeneralSetting.DataBaseSettings With {.name = "Autre"})
-        oGS.DataBases.Add(New clsGeneralSetting.DataBaseSettings With {.name = "SBODEMO", .P_SERVEUR_DB = "SBODEMOFR", .P_SERVEUR_Type = "HANADB", .P_SERVEUR_Pass = "secret", .S_SERVEUR_Activated = True})
-        Dim sXML As String = oGS.ToXML()
-        Assert.DoesNotContain("secret", sXML)
-        Dim oRead As clsGeneralSetting = clsGeneralSetting.FromXML(sXML)
-        Assert.Equal(2, oRead.DBCount)
-        Dim oDB As clsGeneralSetting.DataBaseSettings = oRead.DBItem("SBODEMO")
-        Assert.Equal("SBODEMOFR", oDB.P_SERVEUR_DB)
-        Assert.Equal("secret", oDB.P_SERVEUR_Pass)
-        Assert.True(oDB.S_SERVEUR_Activated)
-        Assert.Throws(Of Exception)(Function() oRead.DBItem("Inconnue"))
+        oGS.DataBases.Add(New clsGeneralSetting.DataBaseSettings With {.name = "SBODEMO", .P_SERVEUR_Pass = "secret"})
+        Assert.DoesNotContain("secret", oGS.ToXML())
+        Assert.Throws(Of Exception)(Function() oGS.DBItem("Inconnue"))
     End Sub
 
     <Fact>

@@ -514,12 +514,37 @@ Partial Public Class frmPlanif
     ''' </summary>
     Private Sub dgvSeq_CellValueChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvSeq.CellValueChanged
         Try
+            ' Mono : la ligne de saisie ne devient une ligne qu'après l'évènement, et une cellule combo
+            ' reçoit le texte affiché au lieu de la valeur (ValueMember). Sous Windows, rien de tout cela.
+            If e.RowIndex >= 0 AndAlso dgvSeq.Rows(e.RowIndex).IsNewRow Then dgvSeq.BeginInvoke(New Action(Sub() dgvSeq_CellValueChanged(sender, e))) : Exit Sub
+            Dim oItem As DataRow = If(e.RowIndex < 0, Nothing, ItemDgvSeq(e.RowIndex, e.ColumnIndex, "Name", TryCast(dgvSeq.Rows(e.RowIndex).Cells(e.ColumnIndex).Value, String)))
+            If oItem IsNot Nothing Then dgvSeq.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = oItem("Code") : Exit Sub
             initExportDgvSeq(e.RowIndex, e.ColumnIndex)
 
         Catch ex As Exception
             MsgBox("dgvSeq_CellValueChanged : " & ex.Message)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Mono n'affiche pas le nom (DisplayMember) d'une cellule combo mais sa valeur : le nom est
+    ''' rendu ici, comme Windows le fait.
+    ''' </summary>
+    Private Sub dgvSeq_CellFormatting(ByVal sender As Object, ByVal e As DataGridViewCellFormattingEventArgs) Handles dgvSeq.CellFormatting
+        Dim oItem As DataRow = ItemDgvSeq(e.RowIndex, e.ColumnIndex, "Code", e.Value)
+        If oItem IsNot Nothing Then e.Value = oItem("Name") : e.FormattingApplied = True
+    End Sub
+
+    ''' <summary>
+    ''' Ligne de la liste (Code, Name) d'une cellule combo de dgvSeq dont la colonne pColonne vaut
+    ''' pValeur ; Nothing pour une autre cellule ou une valeur absente de la liste.
+    ''' </summary>
+    Private Function ItemDgvSeq(ByVal iRow As Integer, ByVal iCol As Integer, ByVal pColonne As String, ByVal pValeur As Object) As DataRow
+        If iRow < 0 OrElse iCol > 1 OrElse pValeur Is Nothing Then Return Nothing
+        Dim oListe As DataTable = TryCast(CType(dgvSeq.Rows(iRow).Cells(iCol), DataGridViewComboBoxCell).DataSource, DataTable)
+        If oListe Is Nothing Then Return Nothing
+        Return oListe.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) r(pColonne).ToString = pValeur.ToString)
+    End Function
 #End Region
 
 #End Region
