@@ -90,6 +90,21 @@ Public Class ViewerToolsTests
     End Sub
 
     <Fact>
+    Public Sub DoExport_WorkbookOfReportWithSubreport_TakesTheCommandLogonForBoth()
+        ' saved connection: another base and a user without password, for the report and its subreport
+        Dim sRpt As String = IO.Path.Combine(Dir, "Sous-etat.rpt")
+        IO.File.WriteAllLines(sRpt, {"Title=Principal", "Connection=127.0.0.1|pg_catalog|nobody", "Query=SELECT current_schema() AS ""Base""",
+                                     "[Subreport Lignes]", "Connection=127.0.0.1|pg_catalog|nobody", "Query=SELECT current_schema() AS ""Base"""})
+        Dim sFile As String = IO.Path.Combine(Dir, "out", "Sous-etat.xls2")
+        Dim statut = CrystalBox_Viewer.DoExport(sRpt & Logon & " /exportto:" & sFile, False, Nothing, Nothing)
+        Assert.True(statut = CrystalBox_Viewer.enExportStatut.FnctOK, CrystalBox_Viewer.LastErrorString)
+        Using zip As New IO.Compression.ZipArchive(IO.File.OpenRead(IO.Path.ChangeExtension(sFile, ".xlsx"))),
+              sheet As New IO.StreamReader(zip.GetEntry("xl/worksheets/sheet1.xml").Open())
+            Assert.Equal(2, Text.RegularExpressions.Regex.Matches(sheet.ReadToEnd(), "<t>public</t>").Count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FrmParams_SavesWhatClsParamsLoads()
         Using frm As New frmParams
             frm.Show()

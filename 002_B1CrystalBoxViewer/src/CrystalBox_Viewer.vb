@@ -227,7 +227,7 @@ Public Class CrystalBox_Viewer
                 If sFile = "" AndAlso bMail Then
                     sFile = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetFileNameWithoutExtension(cmd.ReportFile) & params.Mail_FormatExtension)
                 End If
-                If sFile <> "" Then sFile = ExportReport(report, cmd, sFile)
+                If sFile <> "" Then sFile = ExportReport(report, sFile)
                 If bMail Then SendMail(cmd, params, sFile)
             Finally
                 If report IsNot pReport OrElse pCloseReport Then report.Dispose()
@@ -324,35 +324,27 @@ Public Class CrystalBox_Viewer
     ''' (".xls2") est écrit en ".xlsx" ; lui et le CSV sont produits directement par le moteur
     ''' Crystal, la librairie ne sachant écrire que pdf, doc, xls, rtf, html et htm.
     ''' </summary>
-    Private Shared Function ExportReport(ByVal pReport As ICrystalDefinition.ICrystalReport, ByVal pCmd As clsCommand, ByVal pFile As String) As String
+    Private Shared Function ExportReport(ByVal pReport As ICrystalDefinition.ICrystalReport, ByVal pFile As String) As String
         Select Case IO.Path.GetExtension(pFile).ToLower
             Case ".xls2"
                 pFile = pFile.Substring(0, pFile.Length - 5) & ".xlsx"
-                ExportWithEngine(pReport, pCmd, pFile, CrystalDecisions.Shared.ExportFormatType.ExcelWorkbook)
+                ExportWithEngine(pReport, pFile, CrystalDecisions.Shared.ExportFormatType.ExcelWorkbook)
             Case ".csv"
-                ExportWithEngine(pReport, pCmd, pFile, CrystalDecisions.Shared.ExportFormatType.CharacterSeparatedValues)
+                ExportWithEngine(pReport, pFile, CrystalDecisions.Shared.ExportFormatType.CharacterSeparatedValues)
             Case Else
                 pReport.ExportToFile(pFile)
         End Select
         Return pFile
     End Function
 
-    Private Shared Sub ExportWithEngine(ByVal pReport As ICrystalDefinition.ICrystalReport, ByVal pCmd As clsCommand, ByVal pFile As String, ByVal pFormat As CrystalDecisions.Shared.ExportFormatType)
-        Dim doc As New CrystalDecisions.CrystalReports.Engine.ReportDocument
-        doc.Load(pCmd.ReportFile, CrystalDecisions.Shared.OpenReportMethod.OpenReportByTempCopy)
-        Try
-            If pCmd.Login <> "" Then doc.SetDatabaseLogon(pCmd.Login, pCmd.Password, pCmd.Server, pCmd.DB)
-            For Each param As KeyValuePair(Of String, String) In pCmd.Params
-                Dim oValue As Object = TypedValue(pReport, param.Key, param.Value)
-                If oValue IsNot Nothing Then doc.SetParameterValue(param.Key, oValue)
-            Next
-            Dim sDir As String = IO.Path.GetDirectoryName(pFile)
-            If sDir <> "" AndAlso Not IO.Directory.Exists(sDir) Then IO.Directory.CreateDirectory(sDir)
-            doc.ExportToDisk(pFormat, pFile)
-        Finally
-            doc.Close()
-            doc.Dispose()
-        End Try
+    ''' <summary>
+    ''' Le moteur exporte le document du rapport IxriNor, qui porte déjà la connexion de la commande
+    ''' (rapport et sous-rapports, /authwin, mode B1H) et ses paramètres.
+    ''' </summary>
+    Private Shared Sub ExportWithEngine(ByVal pReport As ICrystalDefinition.ICrystalReport, ByVal pFile As String, ByVal pFormat As CrystalDecisions.Shared.ExportFormatType)
+        Dim sDir As String = IO.Path.GetDirectoryName(pFile)
+        If sDir <> "" AndAlso Not IO.Directory.Exists(sDir) Then IO.Directory.CreateDirectory(sDir)
+        DirectCast(pReport, IxriNor.CrystalLibTools.Report).Document.ExportToDisk(pFormat, pFile)
     End Sub
 
     ''' <summary>

@@ -90,6 +90,13 @@ Public Class CrystalLibTools
         Private ReportParams As New Dictionary(Of String, ParameterField)
         Private _replaceConType As ICrystalDefinition.ICrystalReport.en_ReplaceConType = ICrystalDefinition.ICrystalReport.en_ReplaceConType.sld1
 
+        ''' <summary>Document Crystal du rapport, avec sa connexion et ses paramètres (export par le moteur)</summary>
+        Public ReadOnly Property Document As ReportDocument
+            Get
+                Return report
+            End Get
+        End Property
+
         Public Sub load(pfileName As String)
             ' The report is opened through a temporary copy of the file rather than from the
             ' file itself.
