@@ -232,18 +232,43 @@ Public Class LorriNoUITests
         End Try
     End Sub
 
-    ' S21: the grid search window offers the visible columns of the grid.
+    ' S21: the grid search window: a value found twice, "Contient", a combo column, a value absent.
     <Fact>
-    Public Sub SearchWindowOpensOnGrid()
+    Public Sub SearchWindowFindsGridRows()
         Dim oForm As FormTest = Ouvre()
         Dim oGrid As Grid = Grille(oForm)
-        oGrid.DataTable.ExecuteQuery("SELECT ""Code"", ""Name"" FROM ""@LUI_CLI""")
-        oGrid.Columns.Item("Code").Visible = False
-        LorriNo.frmSearch.NewSearch(oForm.FormUID, "grid", LorriNo.frmSearch.en_TypeGrid.Grid)
-        Dim oSearch As Form = App.Forms.ActiveForm
-        Assert.Equal({"Name"}, CType(oSearch.Items.Item("cColUid").Specific, ComboBox).ValidValues.Cast(Of ValidValue).Select(Function(v) v.Value))
-        oSearch.Close()
-        oForm.Close()
+        SBOTools.SQLExec("INSERT INTO ""@LUI_CLI"" VALUES ('00000008', 'Beta', 'P'), ('00000009', 'Epsilon', 'L')")
+        Try
+            oGrid.DataTable.ExecuteQuery("SELECT ""Code"", ""Name"", ""U_Ville"" FROM ""@LUI_CLI"" ORDER BY ""Code""")
+            oGrid.Columns.Item("Code").Visible = False
+            oGrid.Columns.Item("U_Ville").Type = BoGridColumnType.gct_ComboBox
+            SBOTools.UI.Grid.LoadUDFValidValuesByInLine(oGrid.Columns.Item("U_Ville"), "@LUI_CLI", "Ville")
+            LorriNo.frmSearch.NewSearch(oForm.FormUID, "grid", LorriNo.frmSearch.en_TypeGrid.Grid)
+            Dim oSearch As Form = App.Forms.ActiveForm
+            Dim Saisit = Function(pItem As String, pVal As String) As Integer
+                             If pItem = "tVal" Then CType(oSearch.Items.Item(pItem).Specific, EditText).Value = pVal Else CType(oSearch.Items.Item(pItem).Specific, ComboBox).Select(pVal)
+                             App.SendItemEvent(oSearch.UniqueID, pItem, If(pItem = "tVal", BoEventTypes.et_VALIDATE, BoEventTypes.et_COMBO_SELECT))
+                             Return If(oGrid.Rows.SelectedRows.Count = 0, -1, oGrid.Rows.SelectedRows.Item(0))
+                         End Function
+            Assert.Equal({"Name", "U_Ville"}, CType(oSearch.Items.Item("cColUid").Specific, ComboBox).ValidValues.Cast(Of ValidValue).Select(Function(v) v.Value))
+            Saisit("cColUid", "Name") : Saisit("cMethode", "Egale")
+            Assert.Equal({1, 3}, {Saisit("tVal", "Beta"), Saisit("tVal", "Beta")})
+            Saisit("cMethode", "Like")
+            Assert.Equal(4, Saisit("tVal", "silo"))
+            Saisit("cColUid", "U_Ville")
+            Assert.Equal({False, True}, {oSearch.Items.Item("tVal").Visible, oSearch.Items.Item("cVal").Visible})
+            Assert.Equal(1, Saisit("cVal", "L"))
+            Saisit("cColUid", "Name")
+            Assert.Equal(1, Saisit("tVal", "Omega"))
+            Assert.EndsWith("Aucun enregistrement trouvé.", App.StatusBar.LastText)
+            oSearch.Close()
+            LorriNo.frmSearch.NewSearch(oForm.FormUID, "grid", LorriNo.frmSearch.en_TypeGrid.Grid)
+            Assert.Equal({"Like", "Name"}, {"cMethode", "cColUid"}.Select(Function(i) CType(App.Forms.ActiveForm.Items.Item(i).Specific, ComboBox).Value))
+            App.Forms.ActiveForm.Close()
+        Finally
+            oForm.Close()
+            SBOTools.SQLExec("DELETE FROM ""@LUI_CLI"" WHERE ""Code"" > '00000007'")
+        End Try
     End Sub
 
     Private Shared Function Devis(ParamArray pLignes() As String) As B1.Documents

@@ -110,12 +110,13 @@ Partial Public Class SBOTools
 
   Private Shared Sub SBOapp_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean) Handles SBOapp.ItemEvent
     Try
-      ' The license form, the selection lists and the forms registered in UI.Forms are handled.
+      ' The license form, the selection lists, the grid searches and the forms registered in UI.Forms are handled.
       ' Errors are shown to the user and not passed back to the caller.
       If pVal.FormTypeEx = "IXVINOR_Licence" Then
         LicenseLib.FrmLicense_ItemEvent(FormUID, pVal, BubbleEvent)
       End If
       frmSelect.ItemEvents(FormUID, pVal, BubbleEvent)
+      frmSearch.ItemEvents(FormUID, pVal, BubbleEvent)
       If UI.Forms.htForms.ContainsKey(FormUID) Then
         With DirectCast(UI.Forms.htForms(FormUID), clsSBOForms)
           ' With the CFL auto-managed, a click on an item's picker is kept and passed to PickerEvent.

@@ -7,6 +7,7 @@ Public Enum BoEventTypes
     et_COMBO_SELECT = 5
     et_CLICK = 6
     et_DOUBLE_CLICK = 7
+    et_VALIDATE = 10
     et_FORM_CLOSE = 20
     et_FORM_DATA_LOAD = 36
     et_PICKER_CLICKED = 37
