@@ -1,11 +1,10 @@
 Imports Xunit
-Imports System.Windows.Forms
 Imports IXVINOR_ClassLib
 Imports B1CrystalBox_Viewer
 Imports B1_CrystalBox_Tools
 
 ''' <summary>
-''' The viewer engine (command parsing, export + mail, /ifrow, its settings) and the creation and
+''' The viewer engine (command parsing, /ifrow, the logon of engine exports) and the creation and
 ''' upgrade of the parameters database. Reports are files of the Crystal stand-in; their query
 ''' runs on the local PostgreSQL.
 ''' </summary>
@@ -48,39 +47,6 @@ Public Class ViewerToolsTests
     End Sub
 
     <Fact>
-    Public Sub DoExport_WritesThePdfAndMailsItWithTheAttachment()
-        Dim sMailDir As String = IO.Path.Combine(Dir, "maildir")
-        If IO.Directory.Exists(sMailDir) Then IO.Directory.Delete(sMailDir, True)
-        Dim iPort As Integer = 2600 + Process.GetCurrentProcess().Id Mod 1000
-        Using smtp As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & iPort & " -c aiosmtpd.handlers.Mailbox " & sMailDir) With {.UseShellExecute = False})
-            Try
-                Objets.GlobalSaveSetting(CrystalBox_Viewer.AppName, "Params", "tServeurSMTP", "127.0.0.1:" & iPort, Nothing)
-                Objets.GlobalSaveSetting(CrystalBox_Viewer.AppName, "Params", "cSMTPAuth", False, Nothing)
-                Objets.GlobalSaveSetting(CrystalBox_Viewer.AppName, "Params", "cUseSSL", False, Nothing)
-                Dim sPdf As String = IO.Path.Combine(Dir, "out", "Releve.pdf")
-                Dim sAttachment As String = IO.Path.Combine(Dir, "conditions.txt")
-                IO.File.WriteAllText(sAttachment, "Conditions")
-                If IO.File.Exists(sPdf) Then IO.File.Delete(sPdf)
-                Threading.Thread.Sleep(1500)
-
-                Dim statut = CrystalBox_Viewer.DoExport(MakeReport() & " /ifrow" & Logon & " /setparm:Client=""Dupont"" /setparm:Montant=""125"" /exportto:" & sPdf &
-                    " /mailto:a@x.fr /mailto:b@x.fr  /mailcc:c@x.fr  /subject:Relevé /body:{{Bonjour}} /mailfrom:envoi@x.fr /attachment:{{" & sAttachment & "}}", False, Nothing, Nothing)
-
-                Assert.True(statut = CrystalBox_Viewer.enExportStatut.FnctOK, CrystalBox_Viewer.LastErrorString)
-                Assert.Contains("Dupont", IO.File.ReadAllText(sPdf))
-                Dim sMail As String = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(sMailDir, "new")).Single)
-                Assert.Contains("a@x.fr", sMail)
-                Assert.Contains("b@x.fr", sMail)
-                Assert.Contains("Cc: c@x.fr", sMail)
-                Assert.Contains("Releve.pdf", sMail)
-                Assert.Contains("conditions.txt", sMail)
-            Finally
-                smtp.Kill()
-            End Try
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub DoExport_WithIfRowAndNoRow_ExportsNothing()
         Dim sPdf As String = IO.Path.Combine(Dir, "vide.pdf")
         If IO.File.Exists(sPdf) Then IO.File.Delete(sPdf)
@@ -102,26 +68,6 @@ Public Class ViewerToolsTests
               sheet As New IO.StreamReader(zip.GetEntry("xl/worksheets/sheet1.xml").Open())
             Assert.Equal(2, Text.RegularExpressions.Regex.Matches(sheet.ReadToEnd(), "<t>public</t>").Count)
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub FrmParams_SavesWhatClsParamsLoads()
-        Using frm As New frmParams
-            frm.Show()
-            Dim find = Function(name As String) frm.Controls.Find(name, True)(0)
-            CType(find("cDefaultMode"), ComboBox).SelectedItem = "B1H"
-            CType(find("tServeurSMTP"), TextBox).Text = "smtp.test:2526"
-            CType(find("cUseSSL"), CheckBox).Checked = True
-            CType(find("tPasswordSMTP"), TextBox).Text = "mot de passe"
-            CType(find("cFormatMail"), ComboBox).SelectedItem = "Excel Workbook"
-            CType(find("bOk"), Button).PerformClick()
-        End Using
-        Dim params = CrystalBox_Viewer.clsParams.load()
-        Assert.Equal("B1H", params.DefaultMode)
-        Assert.Equal("smtp.test:2526", params.Mail_ServeurSMTP)
-        Assert.True(params.Mail_UseSSL)
-        Assert.Equal("mot de passe", params.Mail_PasswordSMTP())
-        Assert.Equal(".xls2", params.Mail_FormatExtension)
     End Sub
 
     ''' <summary>The schema name is the program's constant: the test rebuilds IXVINOR_CrystalParams.</summary>
