@@ -28,7 +28,6 @@ Public Interface IBusinessPartners
     Function GetByKey(ByVal CardCode As String) As Boolean
     Function Add() As Integer
     Function Update() As Integer
-    Function Remove() As Integer
     Function GetAsXML() As String
 End Interface
 
@@ -48,8 +47,6 @@ Public Interface IBPAddresses
     Property County As String
     Property State As String
     Property Country As String
-    <Column("Address2")> Property AddressName2 As String
-    <Column("Address3")> Property AddressName3 As String
     ReadOnly Property Count As Integer
     Sub SetCurrentLine(ByVal LineNum As Integer)
     Sub Add()
@@ -62,10 +59,6 @@ End Interface
 
 Public Interface IContactEmployees
     Property Name As String
-    Property FirstName As String
-    Property LastName As String
-    <Column("Tel1")> Property Phone1 As String
-    <Column("E_MailL")> Property E_Mail As String
     ReadOnly Property Count As Integer
     Sub SetCurrentLine(ByVal LineNum As Integer)
     Sub Add()
@@ -79,7 +72,6 @@ End Interface
 Public Interface IDiscountGroups
     <Column("ObjType")> Property BaseObjectType As DiscountGroupBaseObjectEnum
     <Column("ObjKey")> Property ObjectEntry As String
-    Property Discount As Double
     ReadOnly Property Count As Integer
     Sub SetCurrentLine(ByVal LineNum As Integer)
     Sub Add()
@@ -99,7 +91,6 @@ Public Interface IBPBankAccounts
     ReadOnly Property Count As Integer
     Sub SetCurrentLine(ByVal LineNum As Integer)
     Sub Add()
-    Sub Delete()
 End Interface
 
 Public Interface BPBankAccounts
@@ -165,10 +156,6 @@ Public Class BusinessPartnersClass
         Return UpdateObject()
     End Function
 
-    Public Function Remove() As Integer Implements IBusinessPartners.Remove
-        Return RemoveObject()
-    End Function
-
     Public Function GetAsXML() As String Implements IBusinessPartners.GetAsXML
         Return GetXml()
     End Function
@@ -194,8 +181,6 @@ Public Class BPAddressesClass
     Public Property County As String Implements IBPAddresses.County
     Public Property State As String Implements IBPAddresses.State
     Public Property Country As String Implements IBPAddresses.Country
-    Public Property AddressName2 As String Implements IBPAddresses.AddressName2
-    Public Property AddressName3 As String Implements IBPAddresses.AddressName3
 
     Public ReadOnly Property Count As Integer Implements IBPAddresses.Count
         Get
@@ -226,10 +211,6 @@ Public Class ContactEmployeesClass
     End Sub
 
     Public Property Name As String Implements IContactEmployees.Name
-    Public Property FirstName As String Implements IContactEmployees.FirstName
-    Public Property LastName As String Implements IContactEmployees.LastName
-    Public Property Phone1 As String Implements IContactEmployees.Phone1
-    Public Property E_Mail As String Implements IContactEmployees.E_Mail
 
     Public ReadOnly Property Count As Integer Implements IContactEmployees.Count
         Get
@@ -261,7 +242,6 @@ Public Class DiscountGroupsClass
 
     Public Property BaseObjectType As DiscountGroupBaseObjectEnum = DiscountGroupBaseObjectEnum.dgboItemGroups Implements IDiscountGroups.BaseObjectType
     Public Property ObjectEntry As String Implements IDiscountGroups.ObjectEntry
-    Public Property Discount As Double Implements IDiscountGroups.Discount
 
     ''' <summary>
     ''' A partner without discount groups has none: its blank line is not counted (callers read the
@@ -319,10 +299,6 @@ Public Class BPBankAccountsClass
     Public Sub Add() Implements IBPBankAccounts.Add
         AddLine()
     End Sub
-
-    Public Sub Delete() Implements IBPBankAccounts.Delete
-        DeleteLine()
-    End Sub
 End Class
 #End Region
 
@@ -375,7 +351,6 @@ Public Interface IServiceContracts
     Function GetByKey(ByVal ContractID As Integer) As Boolean
     Function Add() As Integer
     Function Update() As Integer
-    Function Remove() As Integer
     Function GetAsXML() As String
 End Interface
 
@@ -385,7 +360,6 @@ End Interface
 
 Public Interface IServiceContract_Lines
     Property ItemCode As String
-    Property ItemName As String
     <Column("ItmsGrpCod")> Property ItemGroup As Integer
     <Column("InternalSN")> Property InternalSerialNum As String
     <Column("ManufSN")> Property ManufacturerSerialNum As String
@@ -396,7 +370,6 @@ Public Interface IServiceContract_Lines
     ReadOnly Property Count As Integer
     Sub SetCurrentLine(ByVal LineNum As Integer)
     Sub Add()
-    Sub Delete()
 End Interface
 
 Public Interface ServiceContract_Lines
@@ -490,10 +463,6 @@ Public Class ServiceContractsClass
         Return UpdateObject()
     End Function
 
-    Public Function Remove() As Integer Implements IServiceContracts.Remove
-        Return RemoveObject()
-    End Function
-
     Public Function GetAsXML() As String Implements IServiceContracts.GetAsXML
         Return GetXml()
     End Function
@@ -510,7 +479,6 @@ Public Class ServiceContract_LinesClass
     End Sub
 
     Public Property ItemCode As String Implements IServiceContract_Lines.ItemCode
-    Public Property ItemName As String Implements IServiceContract_Lines.ItemName
     Public Property ItemGroup As Integer Implements IServiceContract_Lines.ItemGroup
     Public Property InternalSerialNum As String Implements IServiceContract_Lines.InternalSerialNum
     Public Property ManufacturerSerialNum As String Implements IServiceContract_Lines.ManufacturerSerialNum
@@ -537,10 +505,6 @@ Public Class ServiceContract_LinesClass
     Public Sub Add() Implements IServiceContract_Lines.Add
         AddLine()
     End Sub
-
-    Public Sub Delete() Implements IServiceContract_Lines.Delete
-        DeleteLine()
-    End Sub
 End Class
 #End Region
 
@@ -548,18 +512,13 @@ End Class
 Public Interface ICustomerEquipmentCards
     <Column("insID")> ReadOnly Property EquipmentCardNum As Integer
     <Column("customer")> Property CustomerCode As String
-    <Column("custmrName")> Property CustomerName As String
     <Column("itemCode")> Property ItemCode As String
-    <Column("itemName")> Property ItemDescription As String
-    <Column("manufSN")> Property ManufacturerSerialNum As String
     <Column("internalSN")> Property InternalSerialNum As String
     <Column("instLction")> Property InstallLocation As String
     ReadOnly Property UserFields As UserFields
     ReadOnly Property Browser As DataBrowser
     Function GetByKey(ByVal EquipmentCardNum As Integer) As Boolean
     Function Add() As Integer
-    Function Update() As Integer
-    Function Remove() As Integer
     Function GetAsXML() As String
 End Interface
 
@@ -578,10 +537,7 @@ Public Class CustomerEquipmentCardsClass
 
     Public ReadOnly Property EquipmentCardNum As Integer Implements ICustomerEquipmentCards.EquipmentCardNum
     Public Property CustomerCode As String Implements ICustomerEquipmentCards.CustomerCode
-    Public Property CustomerName As String Implements ICustomerEquipmentCards.CustomerName
     Public Property ItemCode As String Implements ICustomerEquipmentCards.ItemCode
-    Public Property ItemDescription As String Implements ICustomerEquipmentCards.ItemDescription
-    Public Property ManufacturerSerialNum As String Implements ICustomerEquipmentCards.ManufacturerSerialNum
     Public Property InternalSerialNum As String Implements ICustomerEquipmentCards.InternalSerialNum
     Public Property InstallLocation As String Implements ICustomerEquipmentCards.InstallLocation
 
@@ -605,14 +561,6 @@ Public Class CustomerEquipmentCardsClass
         Return AddObject()
     End Function
 
-    Public Function Update() As Integer Implements ICustomerEquipmentCards.Update
-        Return UpdateObject()
-    End Function
-
-    Public Function Remove() As Integer Implements ICustomerEquipmentCards.Remove
-        Return RemoveObject()
-    End Function
-
     Public Function GetAsXML() As String Implements ICustomerEquipmentCards.GetAsXML
         Return GetXml()
     End Function
@@ -628,7 +576,6 @@ Public Interface IUserQueries
     Function GetByKey(ByVal InternalKey As Integer, ByVal QueryCategory As Integer) As Boolean
     Function Add() As Integer
     Function Update() As Integer
-    Function Remove() As Integer
 End Interface
 
 Public Interface UserQueries
@@ -666,19 +613,12 @@ Public Class UserQueriesClass
     Public Function Update() As Integer Implements IUserQueries.Update
         Return UpdateObject()
     End Function
-
-    Public Function Remove() As Integer Implements IUserQueries.Remove
-        Return RemoveObject()
-    End Function
 End Class
 
 Public Interface IQueryCategories
     <Column("CategoryId")> ReadOnly Property Code As Integer
     <Column("CatName")> Property Name As String
-    Function GetByKey(ByVal Code As Integer) As Boolean
     Function Add() As Integer
-    Function Update() As Integer
-    Function Remove() As Integer
 End Interface
 
 Public Interface QueryCategories
@@ -702,20 +642,8 @@ Public Class QueryCategoriesClass
         Return Nothing
     End Function
 
-    Public Function GetByKey(ByVal Code As Integer) As Boolean Implements IQueryCategories.GetByKey
-        Return LoadByKey(Code)
-    End Function
-
     Public Function Add() As Integer Implements IQueryCategories.Add
         Return AddObject()
-    End Function
-
-    Public Function Update() As Integer Implements IQueryCategories.Update
-        Return UpdateObject()
-    End Function
-
-    Public Function Remove() As Integer Implements IQueryCategories.Remove
-        Return RemoveObject()
     End Function
 End Class
 
@@ -728,12 +656,10 @@ Public Interface IFormattedSearches
     <Column("QueryId")> Property QueryID As Integer
     Property Refresh As BoYesNoEnum
     Property FieldID As String
-    <Column("FrceRfrsh")> Property ForceRefresh As BoYesNoEnum
     Property ByField As BoYesNoEnum
     Function GetByKey(ByVal Index As Integer) As Boolean
     Function Add() As Integer
     Function Update() As Integer
-    Function Remove() As Integer
 End Interface
 
 Public Interface FormattedSearches
@@ -757,7 +683,6 @@ Public Class FormattedSearchesClass
     Public Property QueryID As Integer Implements IFormattedSearches.QueryID
     Public Property Refresh As BoYesNoEnum = BoYesNoEnum.tNO Implements IFormattedSearches.Refresh
     Public Property FieldID As String Implements IFormattedSearches.FieldID
-    Public Property ForceRefresh As BoYesNoEnum = BoYesNoEnum.tNO Implements IFormattedSearches.ForceRefresh
     Public Property ByField As BoYesNoEnum = BoYesNoEnum.tNO Implements IFormattedSearches.ByField
 
     ''' <summary>
@@ -779,10 +704,6 @@ Public Class FormattedSearchesClass
 
     Public Function Update() As Integer Implements IFormattedSearches.Update
         Return UpdateObject()
-    End Function
-
-    Public Function Remove() As Integer Implements IFormattedSearches.Remove
-        Return RemoveObject()
     End Function
 End Class
 #End Region
@@ -806,9 +727,6 @@ End Interface
 
 Public Interface IUserPermissionForms
     Property FormType As String
-    ReadOnly Property Count As Integer
-    Sub SetCurrentLine(ByVal LineNum As Integer)
-    Sub Add()
 End Interface
 
 Public Interface UserPermissionForms
@@ -872,19 +790,5 @@ Public Class UserPermissionFormsClass
     End Sub
 
     Public Property FormType As String Implements IUserPermissionForms.FormType
-
-    Public ReadOnly Property Count As Integer Implements IUserPermissionForms.Count
-        Get
-            Return LineCount
-        End Get
-    End Property
-
-    Public Sub SetCurrentLine(ByVal LineNum As Integer) Implements IUserPermissionForms.SetCurrentLine
-        GoToLine(LineNum)
-    End Sub
-
-    Public Sub Add() Implements IUserPermissionForms.Add
-        AddLine()
-    End Sub
 End Class
 #End Region

@@ -85,7 +85,7 @@ Public Class CompanyClass
     Public Property UseTrusted As Boolean Implements ICompany.UseTrusted
     Public Property LicenseServer As String = "" Implements ICompany.LicenseServer
     Public Property language As BoSuppLangs = BoSuppLangs.ln_French Implements ICompany.language
-    Public Property XmlExportType As BoXmlExportTypes = BoXmlExportTypes.xet_AllNodes Implements ICompany.XmlExportType
+    Public Property XmlExportType As BoXmlExportTypes Implements ICompany.XmlExportType
     Public Property XMLAsString As Boolean Implements ICompany.XMLAsString
 
     Public ReadOnly Property Connected As Boolean Implements ICompany.Connected
@@ -365,7 +365,7 @@ Public Class CompanyClass
     Public Function GetBusinessObject(ByVal [Object] As BoObjectTypes) As Object Implements ICompany.GetBusinessObject
         Select Case [Object]
             Case BoObjectTypes.BoRecordset : Return New RecordsetClass(Me)
-            Case BoObjectTypes.BoBridge, BoObjectTypes.oBridge : Return New SBObobClass(Me)
+            Case BoObjectTypes.BoBridge : Return New SBObobClass(Me)
             Case BoObjectTypes.oUserTables : Return New UserTablesMDClass(Me)
             Case BoObjectTypes.oUserFields : Return New UserFieldsMDClass(Me)
             Case BoObjectTypes.oUserKeys : Return New UserKeysMDClass(Me)

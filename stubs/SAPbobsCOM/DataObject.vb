@@ -383,12 +383,6 @@ Public MustInherit Class DataLines
         End Get
     End Property
 
-    Friend ReadOnly Property CurrentLine As Integer
-        Get
-            Return Current
-        End Get
-    End Property
-
     Friend Sub GoToLine(index As Integer)
         Saved()
         If index < 0 OrElse index >= Lines.Count Then Throw New COMException("Index de ligne hors limites : " & index.ToString, CompanyClass.ErrGeneral)
@@ -476,17 +470,6 @@ Public MustInherit Class DataLines
         Next
         If rows.Count > 0 Then GoToLine(0)
     End Sub
-
-    ''' <summary>
-    ''' The lines as rows of the lines table, lines left blank excepted.
-    ''' </summary>
-    Friend Function LineRows() As List(Of Dictionary(Of String, Object))
-        Dim rows As New List(Of Dictionary(Of String, Object))
-        For Each i As Integer In EachLine()
-            If Not IsBlank(Snapshot()) Then rows.Add(RowValues())
-        Next
-        Return rows
-    End Function
 
     Friend Sub WriteXml(x As Xml.XmlWriter)
         x.WriteStartElement(XmlName)

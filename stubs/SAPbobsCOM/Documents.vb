@@ -25,12 +25,8 @@ Public Interface IDocuments
     <Column("CntctCode")> Property ContactPersonCode As Integer
     <Column("SlpCode")> Property SalesPersonCode As Integer
     <Column("PeyMethod")> Property PaymentMethod As String
-    Property NumAtCard As String
-    Property Comments As String
     <Column("DiscPrcnt")> Property DiscountPercent As Double
-    ReadOnly Property DocTotal As Double
     <Column("AtcEntry")> Property AttachmentEntry As Integer
-    <Column("DocStatus")> ReadOnly Property DocumentStatus As BoStatus
     <Column("CANCELED")> ReadOnly Property Cancelled As BoYesNoEnum
     ReadOnly Property Lines As Document_Lines
     ReadOnly Property Expenses As DocumentsAdditionalExpenses
@@ -42,7 +38,6 @@ Public Interface IDocuments
     Function GetByKey(ByVal DocEntry As Integer) As Boolean
     Function Add() As Integer
     Function Update() As Integer
-    Function Remove() As Integer
     Function Cancel() As Integer
     Function GetAsXML() As String
     Sub SaveXML(ByRef FileName As String)
@@ -64,13 +59,9 @@ Public Interface IDocument_Lines
     <Column("DiscPrcnt")> Property DiscountPercent As Double
     Property LineTotal As Double
     Property Weight1 As Double
-    <Column("WhsCode")> Property WarehouseCode As String
     Property ShipToCode As String
     Property TreeType As BoItemTreeTypes
     ReadOnly Property LineStatus As BoStatus
-    Property BaseType As Integer
-    Property BaseEntry As Integer
-    Property BaseLine As Integer
     ReadOnly Property Expenses As Document_LinesAdditionalExpenses
     ReadOnly Property BatchNumbers As BatchNumbers
     ReadOnly Property UserFields As UserFields
@@ -87,10 +78,6 @@ End Interface
 Public Interface IDocumentsAdditionalExpenses
     <Column("ExpnsCode")> Property ExpenseCode As Integer
     Property LineTotal As Double
-    ReadOnly Property Count As Integer
-    Sub SetCurrentLine(ByVal LineNum As Integer)
-    Sub Add()
-    Sub Delete()
 End Interface
 
 Public Interface DocumentsAdditionalExpenses
@@ -101,10 +88,6 @@ Public Interface IDocument_LinesAdditionalExpenses
     <Column("ExpnsCode")> Property ExpenseCode As Integer
     Property LineTotal As Double
     <Column("LineNum")> ReadOnly Property LineNumber As Integer
-    ReadOnly Property Count As Integer
-    Sub SetCurrentLine(ByVal LineNum As Integer)
-    Sub Add()
-    Sub Delete()
 End Interface
 
 Public Interface Document_LinesAdditionalExpenses
@@ -115,9 +98,6 @@ Public Interface IBatchNumbers
     <Column("BatchNum")> Property BatchNumber As String
     Property Quantity As Double
     <Column("BaseLinNum")> Property BaseLineNumber As Integer
-    ReadOnly Property Count As Integer
-    Sub SetCurrentLine(ByVal LineNum As Integer)
-    Sub Add()
 End Interface
 
 Public Interface BatchNumbers
@@ -236,12 +216,8 @@ Public Class DocumentsClass
     Public Property ContactPersonCode As Integer Implements IDocuments.ContactPersonCode
     Public Property SalesPersonCode As Integer = -1 Implements IDocuments.SalesPersonCode
     Public Property PaymentMethod As String Implements IDocuments.PaymentMethod
-    Public Property NumAtCard As String Implements IDocuments.NumAtCard
-    Public Property Comments As String Implements IDocuments.Comments
     Public Property DiscountPercent As Double Implements IDocuments.DiscountPercent
-    Public ReadOnly Property DocTotal As Double Implements IDocuments.DocTotal
     Public Property AttachmentEntry As Integer Implements IDocuments.AttachmentEntry
-    Public ReadOnly Property DocumentStatus As BoStatus Implements IDocuments.DocumentStatus
     Public ReadOnly Property Cancelled As BoYesNoEnum Implements IDocuments.Cancelled
     Public ReadOnly Property Lines As Document_Lines Implements IDocuments.Lines
     Public ReadOnly Property Expenses As DocumentsAdditionalExpenses Implements IDocuments.Expenses
@@ -282,11 +258,10 @@ Public Class DocumentsClass
     End Function
 
     ''' <summary>
-    ''' A new document is open and takes the next DocEntry and DocNum, and its card name.
+    ''' A new document takes the next DocEntry and DocNum, and its card name.
     ''' </summary>
     Friend Overrides Sub BeforeAdd()
         MyBase.BeforeAdd()
-        _DocumentStatus = BoStatus.bost_Open
         _Cancelled = BoYesNoEnum.tNO
         ' A manual number (HandWritten) is kept; otherwise the document takes the next one.
         If HandWritten <> BoYesNoEnum.tYES OrElse DocNum = 0 Then DocNum = CInt(Comp.Scalar("SELECT COALESCE(MAX(""DocNum""), 0) + 1 FROM " & CompanyClass.Q(Table)))
@@ -321,23 +296,16 @@ Public Class DocumentsClass
         Return UpdateObject()
     End Function
 
-    Public Function Remove() As Integer Implements IDocuments.Remove
-        Dim result As Integer = RemoveObject()
-        If result = 0 Then Comp.Run("DELETE FROM " & CompanyClass.Q(Prefix & "12") & " WHERE ""DocEntry"" = @p0", DocEntry)
-        Return result
-    End Function
-
     ''' <summary>
-    ''' Cancels the document read: it is closed and marked cancelled.
+    ''' Cancels the document read: it is marked cancelled and its lines closed.
     ''' </summary>
     Public Function Cancel() As Integer Implements IDocuments.Cancel
         Try
             If LoadedKey Is Nothing Then Return Comp.SetError(CompanyClass.ErrNotFound, "Aucun enregistrement correspondant trouvé (ODBC -2028)")
             If Cancelled = BoYesNoEnum.tYES Then Return Comp.SetError(CompanyClass.ErrGeneral, "Document déjà annulé")
-            Comp.Run("UPDATE " & CompanyClass.Q(Table) & " SET ""CANCELED"" = 'Y', ""DocStatus"" = 'C' WHERE ""DocEntry"" = @p0", LoadedKey(0))
+            Comp.Run("UPDATE " & CompanyClass.Q(Table) & " SET ""CANCELED"" = 'Y' WHERE ""DocEntry"" = @p0", LoadedKey(0))
             Comp.Run("UPDATE " & CompanyClass.Q(Prefix & "1") & " SET ""LineStatus"" = 'C' WHERE ""DocEntry"" = @p0", LoadedKey(0))
             _Cancelled = BoYesNoEnum.tYES
-            _DocumentStatus = BoStatus.bost_Close
             Return Comp.SetError(0, "")
         Catch ex As Exception
             Return Comp.SetError(CompanyClass.ErrStatement, ex.Message)
@@ -378,13 +346,9 @@ Public Class Document_LinesClass
     Public Property DiscountPercent As Double Implements IDocument_Lines.DiscountPercent
     Public Property LineTotal As Double Implements IDocument_Lines.LineTotal
     Public Property Weight1 As Double Implements IDocument_Lines.Weight1
-    Public Property WarehouseCode As String Implements IDocument_Lines.WarehouseCode
     Public Property ShipToCode As String Implements IDocument_Lines.ShipToCode
     Public Property TreeType As BoItemTreeTypes = BoItemTreeTypes.iNotATree Implements IDocument_Lines.TreeType
     Public ReadOnly Property LineStatus As BoStatus = BoStatus.bost_Open Implements IDocument_Lines.LineStatus
-    Public Property BaseType As Integer = -1 Implements IDocument_Lines.BaseType
-    Public Property BaseEntry As Integer Implements IDocument_Lines.BaseEntry
-    Public Property BaseLine As Integer Implements IDocument_Lines.BaseLine
     Public ReadOnly Property Expenses As Document_LinesAdditionalExpenses Implements IDocument_Lines.Expenses
     Public ReadOnly Property BatchNumbers As BatchNumbers Implements IDocument_Lines.BatchNumbers
 
@@ -425,24 +389,6 @@ Public Class DocumentsAdditionalExpensesClass
 
     Public Property ExpenseCode As Integer Implements IDocumentsAdditionalExpenses.ExpenseCode
     Public Property LineTotal As Double Implements IDocumentsAdditionalExpenses.LineTotal
-
-    Public ReadOnly Property Count As Integer Implements IDocumentsAdditionalExpenses.Count
-        Get
-            Return LineCount
-        End Get
-    End Property
-
-    Public Sub SetCurrentLine(ByVal LineNum As Integer) Implements IDocumentsAdditionalExpenses.SetCurrentLine
-        GoToLine(LineNum)
-    End Sub
-
-    Public Sub Add() Implements IDocumentsAdditionalExpenses.Add
-        AddLine()
-    End Sub
-
-    Public Sub Delete() Implements IDocumentsAdditionalExpenses.Delete
-        DeleteLine()
-    End Sub
 End Class
 
 Public Class Document_LinesAdditionalExpensesClass
@@ -457,24 +403,6 @@ Public Class Document_LinesAdditionalExpensesClass
     Public Property ExpenseCode As Integer Implements IDocument_LinesAdditionalExpenses.ExpenseCode
     Public Property LineTotal As Double Implements IDocument_LinesAdditionalExpenses.LineTotal
     Public ReadOnly Property LineNumber As Integer Implements IDocument_LinesAdditionalExpenses.LineNumber
-
-    Public ReadOnly Property Count As Integer Implements IDocument_LinesAdditionalExpenses.Count
-        Get
-            Return LineCount
-        End Get
-    End Property
-
-    Public Sub SetCurrentLine(ByVal LineNum As Integer) Implements IDocument_LinesAdditionalExpenses.SetCurrentLine
-        GoToLine(LineNum)
-    End Sub
-
-    Public Sub Add() Implements IDocument_LinesAdditionalExpenses.Add
-        AddLine()
-    End Sub
-
-    Public Sub Delete() Implements IDocument_LinesAdditionalExpenses.Delete
-        DeleteLine()
-    End Sub
 End Class
 
 Public Class BatchNumbersClass
@@ -489,20 +417,6 @@ Public Class BatchNumbersClass
     Public Property BatchNumber As String Implements IBatchNumbers.BatchNumber
     Public Property Quantity As Double Implements IBatchNumbers.Quantity
     Public Property BaseLineNumber As Integer Implements IBatchNumbers.BaseLineNumber
-
-    Public ReadOnly Property Count As Integer Implements IBatchNumbers.Count
-        Get
-            Return LineCount
-        End Get
-    End Property
-
-    Public Sub SetCurrentLine(ByVal LineNum As Integer) Implements IBatchNumbers.SetCurrentLine
-        GoToLine(LineNum)
-    End Sub
-
-    Public Sub Add() Implements IBatchNumbers.Add
-        AddLine()
-    End Sub
 End Class
 
 ''' <summary>

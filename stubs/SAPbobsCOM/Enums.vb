@@ -40,8 +40,6 @@ Public Enum BoObjectTypes
     oUserPermissionTree = 214
     BoRecordset = 300
     BoBridge = 305
-    ' Another name the code uses for the bridge; kept apart from 305 so that the values stay unique.
-    oBridge = 306
 End Enum
 
 Public Enum BoDataServerTypes
@@ -57,7 +55,6 @@ Public Enum BoDataServerTypes
 End Enum
 
 Public Enum BoSuppLangs
-    ln_English = 3
     ln_French = 22
 End Enum
 
@@ -101,7 +98,6 @@ Public Enum BoUTBTableType
     bott_MasterDataLines = 2
     bott_Document = 3
     bott_DocumentLines = 4
-    bott_NoObjectAutoIncrement = 5
 End Enum
 
 Public Enum BoUDOObjType
@@ -110,15 +106,12 @@ Public Enum BoUDOObjType
 End Enum
 
 Public Enum BoXmlExportTypes
-    xet_AllNodes = 0
     xet_ExportImportMode = 3
 End Enum
 
 Public Enum BoItemTreeTypes
     <DbCode("N")> iNotATree = 0
-    <DbCode("A")> iAssemblyTree = 1
     <DbCode("S")> iSalesTree = 2
-    <DbCode("P")> iProductionTree = 3
     <DbCode("T")> iTemplateTree = 4
     <DbCode("I")> iIngredient = 5
 End Enum
@@ -129,7 +122,6 @@ End Enum
 
 Public Enum BoDocWhsUpdateTypes
     dwh_No = 0
-    dwh_Yes = 1
 End Enum
 
 Public Enum BoCardTypes
@@ -158,23 +150,18 @@ End Enum
 
 Public Enum BoServiceTypes
     <DbCode("R")> st_Regular = 0
-    <DbCode("W")> st_Warranty = 1
 End Enum
 
 Public Enum BoRemindUnits
     <DbCode("D")> reu_Days = 0
-    <DbCode("W")> reu_Weeks = 1
-    <DbCode("M")> reu_Month = 2
 End Enum
 
 Public Enum BoSvcEpxTimeUnits
     <DbCode("H")> stu_Hours = 0
-    <DbCode("D")> stu_Days = 1
 End Enum
 
 Public Enum BoFormattedSearchActionEnum
     <DbCode("N")> bofsaNone = 0
-    <DbCode("V")> bofsaValidValues = 1
     <DbCode("Q")> bofsaQuery = 2
 End Enum
 
@@ -205,5 +192,4 @@ End Enum
 
 Public Enum GeneralServiceDataInterfaces
     gsGeneralData = 0
-    gsGeneralDataParams = 1
 End Enum

@@ -12,12 +12,10 @@ Public Interface IUserTablesMD
     <Column("Descr")> Property TableDescription As String
     <Column("ObjectType")> Property TableType As BoUTBTableType
     Property Archivable As BoYesNoEnum
-    ReadOnly Property Browser As DataBrowser
     Function GetByKey(ByVal TableName As String) As Boolean
     Function Add() As Integer
     Function Update() As Integer
     Function Remove() As Integer
-    Function GetAsXML() As String
 End Interface
 
 Public Interface UserTablesMD
@@ -36,12 +34,6 @@ Public Class UserTablesMDClass
     Public Property TableDescription As String Implements IUserTablesMD.TableDescription
     Public Property TableType As BoUTBTableType = BoUTBTableType.bott_NoObject Implements IUserTablesMD.TableType
     Public Property Archivable As BoYesNoEnum = BoYesNoEnum.tNO Implements IUserTablesMD.Archivable
-
-    Public ReadOnly Property Browser As DataBrowser Implements IUserTablesMD.Browser
-        Get
-            Return New DataBrowserClass(Me)
-        End Get
-    End Property
 
     Public Function GetByKey(ByVal TableName As String) As Boolean Implements IUserTablesMD.GetByKey
         Return LoadByKey(TableName.TrimStart("@"c).ToUpperInvariant())
@@ -133,10 +125,6 @@ Public Class UserTablesMDClass
             Return Comp.SetError(CompanyClass.ErrStatement, ex.Message)
         End Try
     End Function
-
-    Public Function GetAsXML() As String Implements IUserTablesMD.GetAsXML
-        Return GetXml()
-    End Function
 End Class
 #End Region
 
@@ -155,12 +143,10 @@ Public Interface IUserFieldsMD
     <Column("RelUDO")> Property LinkedUDO As String
     ReadOnly Property FieldID As Integer
     ReadOnly Property ValidValues As ValidValuesMD
-    ReadOnly Property Browser As DataBrowser
     Function GetByKey(ByVal TableName As String, ByVal FieldID As Integer) As Boolean
     Function Add() As Integer
     Function Update() As Integer
     Function Remove() As Integer
-    Function GetAsXML() As String
 End Interface
 
 Public Interface UserFieldsMD
@@ -173,7 +159,6 @@ Public Interface IValidValuesMD
     ReadOnly Property Count As Integer
     Sub SetCurrentLine(ByVal LineNum As Integer)
     Sub Add()
-    Sub Delete()
 End Interface
 
 Public Interface ValidValuesMD
@@ -205,10 +190,6 @@ Public Class ValidValuesMDClass
     Public Sub Add() Implements IValidValuesMD.Add
         AddLine()
     End Sub
-
-    Public Sub Delete() Implements IValidValuesMD.Delete
-        DeleteLine()
-    End Sub
 End Class
 
 Public Class UserFieldsMDClass
@@ -232,12 +213,6 @@ Public Class UserFieldsMDClass
     Public Property LinkedUDO As String Implements IUserFieldsMD.LinkedUDO
     Public ReadOnly Property FieldID As Integer = -1 Implements IUserFieldsMD.FieldID
     Public ReadOnly Property ValidValues As ValidValuesMD = New ValidValuesMDClass(Comp) Implements IUserFieldsMD.ValidValues
-
-    Public ReadOnly Property Browser As DataBrowser Implements IUserFieldsMD.Browser
-        Get
-            Return New DataBrowserClass(Me)
-        End Get
-    End Property
 
     ''' <summary>
     ''' The table a field is added to as CUFD names it: a user table with its "@" (it may be named
@@ -391,10 +366,6 @@ Public Class UserFieldsMDClass
             Return Comp.SetError(CompanyClass.ErrStatement, ex.Message)
         End Try
     End Function
-
-    Public Function GetAsXML() As String Implements IUserFieldsMD.GetAsXML
-        Return GetXml()
-    End Function
 End Class
 #End Region
 
@@ -405,10 +376,7 @@ Public Interface IUserKeysMD
     <Column("UniqueKey")> Property Unique As BoYesNoEnum
     <Column("KeyId")> ReadOnly Property KeyIndex As Integer
     ReadOnly Property Elements As UserKeysMD_Elements
-    Function GetByKey(ByVal TableName As String, ByVal KeyIndex As Integer) As Boolean
     Function Add() As Integer
-    Function Remove() As Integer
-    Function GetAsXML() As String
 End Interface
 
 Public Interface UserKeysMD
@@ -466,15 +434,6 @@ Public Class UserKeysMDClass
     Public ReadOnly Property KeyIndex As Integer = -1 Implements IUserKeysMD.KeyIndex
     Public ReadOnly Property Elements As UserKeysMD_Elements = New UserKeysMD_ElementsClass(Comp) Implements IUserKeysMD.Elements
 
-    Public Function GetByKey(ByVal TableName As String, ByVal KeyIndex As Integer) As Boolean Implements IUserKeysMD.GetByKey
-        Return LoadByKey(TableName.ToUpperInvariant(), KeyIndex)
-    End Function
-
-    Friend Overrides Sub AfterLoad()
-        Dim r As QueryResult = Comp.Run("SELECT * FROM ""UKD1"" WHERE ""TableName"" = @p0 AND ""KeyId"" = @p1 ORDER BY ""SubKeyId""", LoadedKey)
-        CType(Elements, UserKeysMD_ElementsClass).LoadRows(Enumerable.Range(0, r.Rows.Count).Select(Function(i) RowOf(r, i)).ToList())
-    End Sub
-
     ''' <summary>
     ''' The index's name in the database: table and key name.
     ''' </summary>
@@ -521,26 +480,6 @@ Public Class UserKeysMDClass
             Return Comp.SetError(CompanyClass.ErrStatement, ex.Message)
         End Try
     End Function
-
-    Public Function Remove() As Integer Implements IUserKeysMD.Remove
-        Try
-            If LoadedKey Is Nothing Then Return Comp.SetError(CompanyClass.ErrNotFound, "Aucun enregistrement correspondant trouvé (ODBC -2028)")
-            Comp.Locked(Function()
-                            Comp.Run("DROP INDEX IF EXISTS " & CompanyClass.Q(IndexName(LoadedKey)))
-                            Comp.Run("DELETE FROM ""UKD1"" WHERE ""TableName"" = @p0 AND ""KeyId"" = @p1", LoadedKey)
-                            Comp.Run("DELETE FROM ""OUKD"" WHERE ""TableName"" = @p0 AND ""KeyId"" = @p1", LoadedKey)
-                            Return True
-                        End Function)
-            LoadedKey = Nothing
-            Return Comp.SetError(0, "")
-        Catch ex As Exception
-            Return Comp.SetError(CompanyClass.ErrStatement, ex.Message)
-        End Try
-    End Function
-
-    Public Function GetAsXML() As String Implements IUserKeysMD.GetAsXML
-        Return GetXml()
-    End Function
 End Class
 #End Region
 
@@ -560,8 +499,6 @@ Public Interface IUserObjectsMD
     ReadOnly Property ChildTables As UserObjectMD_ChildTables
     Function GetByKey(ByVal Code As String) As Boolean
     Function Add() As Integer
-    Function Remove() As Integer
-    Function GetAsXML() As String
 End Interface
 
 Public Interface UserObjectsMD
@@ -571,9 +508,6 @@ End Interface
 Public Interface IUserObjectMD_ChildTables
     Property TableName As String
     <Column("SonName")> Property ObjectName As String
-    ReadOnly Property Count As Integer
-    Sub SetCurrentLine(ByVal LineNum As Integer)
-    Sub Add()
 End Interface
 
 Public Interface UserObjectMD_ChildTables
@@ -591,20 +525,6 @@ Public Class UserObjectMD_ChildTablesClass
 
     Public Property TableName As String Implements IUserObjectMD_ChildTables.TableName
     Public Property ObjectName As String Implements IUserObjectMD_ChildTables.ObjectName
-
-    Public ReadOnly Property Count As Integer Implements IUserObjectMD_ChildTables.Count
-        Get
-            Return LineCount
-        End Get
-    End Property
-
-    Public Sub SetCurrentLine(ByVal LineNum As Integer) Implements IUserObjectMD_ChildTables.SetCurrentLine
-        GoToLine(LineNum)
-    End Sub
-
-    Public Sub Add() Implements IUserObjectMD_ChildTables.Add
-        AddLine()
-    End Sub
 End Class
 
 ''' <summary>
@@ -656,14 +576,6 @@ Public Class UserObjectsMDClass
     Public Function Add() As Integer Implements IUserObjectsMD.Add
         If TableName IsNot Nothing Then TableName = TableName.TrimStart("@"c).ToUpperInvariant()
         Return AddObject()
-    End Function
-
-    Public Function Remove() As Integer Implements IUserObjectsMD.Remove
-        Return RemoveObject()
-    End Function
-
-    Public Function GetAsXML() As String Implements IUserObjectsMD.GetAsXML
-        Return GetXml()
     End Function
 End Class
 #End Region

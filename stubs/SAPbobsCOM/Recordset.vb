@@ -7,7 +7,6 @@ Imports System.Runtime.InteropServices
 Public Interface IRecordset
     ReadOnly Property Fields As Fields
     ReadOnly Property EoF As Boolean
-    ReadOnly Property BoF As Boolean
     ReadOnly Property RecordCount As Integer
     Sub DoQuery(ByVal QueryStr As String)
     Sub MoveFirst()
@@ -136,12 +135,6 @@ Public Class RecordsetClass
     Public ReadOnly Property EoF As Boolean Implements IRecordset.EoF
         Get
             Return Position >= Result.Rows.Count
-        End Get
-    End Property
-
-    Public ReadOnly Property BoF As Boolean Implements IRecordset.BoF
-        Get
-            Return Result.Rows.Count = 0 OrElse Position < 0
         End Get
     End Property
 

@@ -5,12 +5,7 @@ Imports System.Globalization
 Imports System.Runtime.InteropServices
 
 Public Enum BoMoneyPrecisionTypes
-    mpt_Sum = 0
     mpt_Price = 1
-    mpt_Rate = 2
-    mpt_Quantity = 3
-    mpt_Percent = 4
-    mpt_Measure = 5
 End Enum
 
 #Region "SBObob"
@@ -207,7 +202,6 @@ End Class
 
 Public Interface IGeneralData
     Sub SetProperty(ByVal Name As String, ByVal Value As Object)
-    Function GetProperty(ByVal Name As String) As Object
     Function Child(ByVal Name As String) As GeneralDataCollection
 End Interface
 
@@ -237,12 +231,6 @@ Public Class GeneralDataClass
         Values(Name) = Value
     End Sub
 
-    Public Function GetProperty(ByVal Name As String) As Object Implements IGeneralData.GetProperty
-        If Not Comp.TableColumns(Table).Contains(Name, StringComparer.OrdinalIgnoreCase) Then Throw New COMException("Propriété inconnue : " & Name, CompanyClass.ErrGeneral)
-        Dim v As Object = Nothing
-        Return If(Values.TryGetValue(Name, v), v, "")
-    End Function
-
     Public Function Child(ByVal Name As String) As GeneralDataCollection Implements IGeneralData.Child
         Dim c As GeneralDataCollectionClass = Nothing
         If Not Children.TryGetValue(Name.TrimStart("@"c), c) Then Throw New COMException("Table enfant inconnue : " & Name, CompanyClass.ErrGeneral)
@@ -251,9 +239,7 @@ Public Class GeneralDataClass
 End Class
 
 Public Interface IGeneralDataCollection
-    ReadOnly Property Count As Integer
     Function Add() As GeneralData
-    Function Item(ByVal Index As Object) As GeneralData
 End Interface
 
 Public Interface GeneralDataCollection
@@ -273,20 +259,10 @@ Public Class GeneralDataCollectionClass
         Me.Table = table
     End Sub
 
-    Public ReadOnly Property Count As Integer Implements IGeneralDataCollection.Count
-        Get
-            Return Items.Count
-        End Get
-    End Property
-
     Public Function Add() As GeneralData Implements IGeneralDataCollection.Add
         Dim line As New GeneralDataClass(Comp, Table)
         Items.Add(line)
         Return line
-    End Function
-
-    Public Function Item(ByVal Index As Object) As GeneralData Implements IGeneralDataCollection.Item
-        Return Items(CInt(Index))
     End Function
 End Class
 #End Region
@@ -307,7 +283,6 @@ End Interface
 Public Interface IRecipients
     Property UserCode As String
     Property SendInternal As BoYesNoEnum
-    ReadOnly Property Count As Integer
     Sub SetCurrentLine(ByVal LineNum As Integer)
     Sub Add()
 End Interface
@@ -317,7 +292,6 @@ Public Interface Recipients
 End Interface
 
 Public Interface IAttachments
-    ReadOnly Property Count As Integer
     Function Add() As Attachment
     Function Item(ByVal Index As Object) As Attachment
 End Interface
@@ -425,12 +399,6 @@ Public Class RecipientsClass
     Public Property UserCode As String Implements IRecipients.UserCode
     Public Property SendInternal As BoYesNoEnum = BoYesNoEnum.tNO Implements IRecipients.SendInternal
 
-    Public ReadOnly Property Count As Integer Implements IRecipients.Count
-        Get
-            Return LineCount
-        End Get
-    End Property
-
     Public Sub SetCurrentLine(ByVal LineNum As Integer) Implements IRecipients.SetCurrentLine
         GoToLine(LineNum)
     End Sub
@@ -445,12 +413,6 @@ Public Class AttachmentsClass
     Implements Attachments
 
     Friend ReadOnly Items As New List(Of AttachmentClass)
-
-    Public ReadOnly Property Count As Integer Implements IAttachments.Count
-        Get
-            Return Items.Count
-        End Get
-    End Property
 
     Public Function Add() As Attachment Implements IAttachments.Add
         Dim a As New AttachmentClass

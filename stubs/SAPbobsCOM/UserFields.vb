@@ -121,8 +121,6 @@ Public Interface IUserTable
     Function GetByKey(ByVal Code As String) As Boolean
     Function Add() As Integer
     Function Update() As Integer
-    Function Remove() As Integer
-    Function GetAsXML() As String
 End Interface
 
 Public Interface UserTable
@@ -164,13 +162,5 @@ Public Class UserTableClass
 
     Public Function Update() As Integer Implements IUserTable.Update
         Return UpdateObject()
-    End Function
-
-    Public Function Remove() As Integer Implements IUserTable.Remove
-        Return RemoveObject()
-    End Function
-
-    Public Function GetAsXML() As String Implements IUserTable.GetAsXML
-        Return GetXml()
     End Function
 End Class
