@@ -6,8 +6,8 @@
 ' et_FORM_CLOSE; ActivateMenuItem raises MenuEvent. A test or a run gets the one Application with
 ' New SboGuiApi (Connect, GetApplication) and may also raise any item event with SendItemEvent,
 ' and a form data event with SendFormDataEvent.
-' MessageBox keeps its last text in LastMessageBoxText and answers its default button, or
-' MessageBoxAnswer when a test sets it; the status bar keeps its last text (StatusBar.LastText).
+' MessageBox keeps its last text in LastMessageBoxText and answers its default button; the status
+' bar keeps its last text (StatusBar.LastText).
 
 Public Class Application
     Inherits UiObject
@@ -30,7 +30,6 @@ Public Class Application
     Public ReadOnly Property Desktop As New Desktop
 
     Public LastMessageBoxText As String = ""
-    Public MessageBoxAnswer As Integer = 0
 
     Private _Filters As EventFilters = Nothing
     Private _LastBatchResults As String = ""
@@ -44,7 +43,6 @@ Public Class Application
 
     Public Function MessageBox(ByVal Text As String, Optional ByVal DefaultBtn As Integer = 1, Optional ByVal Btn1Caption As String = "Ok", Optional ByVal Btn2Caption As String = "", Optional ByVal Btn3Caption As String = "") As Integer
         LastMessageBoxText = Text
-        If MessageBoxAnswer > 0 Then Return MessageBoxAnswer
         Return DefaultBtn
     End Function
 
@@ -181,7 +179,7 @@ Public Class Application
 
     Friend Function RaiseRightClickEvent(ByVal pForm As Form, ByVal pItemUID As String, ByVal pBeforeAction As Boolean) As Boolean
         Dim bBubble As Boolean = True
-        Dim oEvent As New ContextMenuInfo(pForm.UniqueID, pItemUID, pBeforeAction)
+        Dim oEvent As New ContextMenuInfo(pItemUID, pBeforeAction)
         RaiseEvent RightClickEvent(oEvent, bBubble)
         Return bBubble OrElse Not pBeforeAction
     End Function
@@ -205,11 +203,9 @@ Public Class StatusBar
     Inherits UiObject
 
     Public LastText As String = ""
-    Public LastType As BoStatusBarMessageType = BoStatusBarMessageType.smt_None
 
     Public Sub SetText(ByVal Text As String, Optional ByVal Seconds As BoMessageTime = BoMessageTime.bmt_Medium, Optional ByVal Type As BoStatusBarMessageType = BoStatusBarMessageType.smt_Error)
         LastText = Text
-        LastType = Type
     End Sub
 
     Public Function CreateProgressBar(ByVal Text As String, ByVal Maximum As Integer, ByVal Stoppable As Boolean) As ProgressBar

@@ -9,7 +9,6 @@ Imports System.Xml
 
 Public Class UserDataSources
     Inherits UiObject
-    Implements IEnumerable
 
     Private ReadOnly _List As New List(Of UserDataSource)
 
@@ -32,17 +31,13 @@ Public Class UserDataSources
         Return _List(CInt(Index))
     End Function
 
-    Public Function Add(ByVal UID As String, ByVal DataType As BoDataType, Optional ByVal Length As Integer = 0) As UserDataSource
+    Public Function Add(ByVal UID As String, ByVal DataType As BoDataType) As UserDataSource
         For Each oSource As UserDataSource In _List
             If oSource.UID = UID Then Throw New Exception("Source de données utilisateur déjà présente [" & UID & "]")
         Next
-        Dim oNew As New UserDataSource(UID, DataType, Length)
+        Dim oNew As New UserDataSource(UID, DataType)
         _List.Add(oNew)
         Return oNew
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return _List.GetEnumerator()
     End Function
 End Class
 
@@ -51,13 +46,11 @@ Public Class UserDataSource
 
     Public ReadOnly Property UID As String
     Public ReadOnly Property DataType As BoDataType
-    Public ReadOnly Property Length As Integer
     Public Property ValueEx As String = ""
 
-    Friend Sub New(pUID As String, pDataType As BoDataType, pLength As Integer)
+    Friend Sub New(pUID As String, pDataType As BoDataType)
         UID = pUID
         DataType = pDataType
-        Length = pLength
     End Sub
 
     Public Property Value As String
@@ -72,7 +65,6 @@ End Class
 
 Public Class DBDataSources
     Inherits UiObject
-    Implements IEnumerable
 
     Private ReadOnly _List As New List(Of DBDataSource)
 
@@ -97,10 +89,6 @@ Public Class DBDataSources
         _List.Add(oNew)
         Return oNew
     End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return _List.GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>
@@ -117,11 +105,6 @@ Public Class DBDataSource
         TableName = pTableName
     End Sub
 
-    Public ReadOnly Property Size As Integer
-        Get
-            Return _Records.Count
-        End Get
-    End Property
 
     Public Function GetValue(ByVal Index As Object, ByVal RecordNumber As Integer) As String
         Dim sValue As String = Nothing
@@ -142,7 +125,6 @@ End Class
 
 Public Class DataTables
     Inherits UiObject
-    Implements IEnumerable
 
     Private ReadOnly _Form As Form
     Private ReadOnly _List As New List(Of DataTable)
@@ -150,12 +132,6 @@ Public Class DataTables
     Friend Sub New(pForm As Form)
         _Form = pForm
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return _List.Count
-        End Get
-    End Property
 
     Public Function Item(ByVal Index As Object) As DataTable
         If TypeOf Index Is String Then
@@ -174,10 +150,6 @@ Public Class DataTables
         Dim oNew As New DataTable(_Form, UID)
         _List.Add(oNew)
         Return oNew
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return _List.GetEnumerator()
     End Function
 End Class
 
@@ -434,10 +406,6 @@ Public Class DataRows
         _Table.Version += 1
     End Sub
 
-    Public Sub Remove(ByVal rowIndex As Integer)
-        _Table.Cells.RemoveAt(rowIndex)
-        _Table.Version += 1
-    End Sub
 
     Public Sub Clear()
         _Table.Cells.Clear()

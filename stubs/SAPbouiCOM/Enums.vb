@@ -4,7 +4,6 @@
 Public Enum BoEventTypes
     et_ALL_EVENTS = 0
     et_ITEM_PRESSED = 1
-    et_COMBO_SELECT = 5
     et_CLICK = 6
     et_DOUBLE_CLICK = 7
     et_FORM_CLOSE = 20
@@ -16,12 +15,7 @@ Public Enum BoFormItemTypes
     it_BUTTON = 4
     it_STATIC = 8
     it_EDIT = 16
-    it_FOLDER = 99
-    it_RECTANGLE = 100
-    it_ACTIVE_X = 102
-    it_PANE_COMBO_BOX = 104
     it_COMBO_BOX = 113
-    it_LINKED_BUTTON = 116
     it_PICTURE = 117
     it_EXTEDIT = 118
     it_CHECK_BOX = 121
@@ -68,7 +62,6 @@ Public Enum BoMessageTime
 End Enum
 
 Public Enum BoStatusBarMessageType
-    smt_None = -1
     smt_Warning = 1
     smt_Error = 2
     smt_Success = 3
@@ -80,7 +73,6 @@ Public Enum BoFormMode
     fm_UPDATE_MODE = 2
     fm_ADD_MODE = 3
     fm_VIEW_MODE = 4
-    fm_PRINT_MODE = 5
 End Enum
 
 Public Enum BoFormStateEnum
@@ -91,16 +83,11 @@ End Enum
 
 Public Enum BoFormBorderStyle
     fbs_Sizable = 0
-    fbs_FixedNoTitle = 3
-    fbs_Fixed = 4
-    fbs_Floating = 6
 End Enum
 
 Public Enum BoFormTypes
     ft_Sizable = 0
-    ft_FixedNoTitle = 3
     ft_Fixed = 4
-    ft_Floating = 6
 End Enum
 
 Public Enum BoMatrixSelect
@@ -122,30 +109,23 @@ End Enum
 
 Public Enum BoModifiersEnum
     mt_None = 0
-    mt_SHIFT = 512
-    mt_ALT = 2048
     mt_CTRL = 4096
 End Enum
 
 ' Older name of the modifier keys; same values as BoModifiersEnum.
 Public Enum BoModifiersType
     mt_None = 0
-    mt_SHIFT = 512
-    mt_ALT = 2048
     mt_CTRL = 4096
 End Enum
 
 Public Enum BoGridColumnType
     gct_EditText = 16
     gct_ComboBox = 113
-    gct_Picture = 117
     gct_CheckBox = 121
 End Enum
 
 Public Enum BoExpandType
     et_ValueDescription = 0
-    et_ValueOnly = 1
-    et_DescriptionOnly = 2
 End Enum
 
 Public Enum BoSearchKey
@@ -167,11 +147,9 @@ End Enum
 Public Enum BoMenuType
     mt_STRING = 1
     mt_POPUP = 2
-    mt_SEPERATOR = 3
 End Enum
 
 Public Enum BoComboDisplayType
     cdt_Value = 0
     cdt_Description = 1
-    cdt_both = 2
 End Enum

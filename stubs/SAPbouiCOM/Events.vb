@@ -3,7 +3,6 @@
 
 Public Class EventFilters
     Inherits UiObject
-    Implements IEnumerable
 
     Private ReadOnly _Filters As New List(Of EventFilter)
 
@@ -38,10 +37,6 @@ Public Class EventFilters
             Next
         Next
         Return oCopy
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return _Filters.GetEnumerator()
     End Function
 End Class
 
@@ -93,25 +88,19 @@ End Class
 Public Class ItemEvent
     Inherits UiObject
 
-    Public ReadOnly Property FormUID As String
     Public ReadOnly Property FormTypeEx As String
-    Public ReadOnly Property FormMode As Integer
     Public ReadOnly Property ItemUID As String
     Public ReadOnly Property ColUID As String
     Public ReadOnly Property Row As Integer
     Public ReadOnly Property EventType As BoEventTypes
     Public ReadOnly Property BeforeAction As Boolean
-    Public ReadOnly Property ActionSuccess As Boolean
     Public ReadOnly Property Modifiers As BoModifiersEnum
 
     Friend Sub New(pForm As Form, pItemUID As String, pEventType As BoEventTypes, pBeforeAction As Boolean, pRow As Integer, pColUID As String, pModifiers As BoModifiersEnum)
-        FormUID = pForm.UniqueID
         FormTypeEx = pForm.TypeEx
-        FormMode = pForm.Mode
         ItemUID = pItemUID
         EventType = pEventType
         BeforeAction = pBeforeAction
-        ActionSuccess = Not pBeforeAction
         Row = pRow
         ColUID = pColUID
         Modifiers = pModifiers
@@ -149,12 +138,10 @@ End Class
 Public Class ContextMenuInfo
     Inherits UiObject
 
-    Public ReadOnly Property FormUID As String
     Public ReadOnly Property ItemUID As String
     Public ReadOnly Property BeforeAction As Boolean
 
-    Friend Sub New(pFormUID As String, pItemUID As String, pBeforeAction As Boolean)
-        FormUID = pFormUID
+    Friend Sub New(pItemUID As String, pBeforeAction As Boolean)
         ItemUID = pItemUID
         BeforeAction = pBeforeAction
     End Sub

@@ -7,7 +7,6 @@ Imports System.Xml
 
 Public Class Forms
     Inherits UiObject
-    Implements IEnumerable
 
     Private ReadOnly _App As Application
     Private ReadOnly _List As New List(Of Form)
@@ -124,12 +123,6 @@ Public Class Forms
             If oForm.TypeEx <> "169" Then oForm.Close()
         Next
     End Sub
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        SyncLock _List
-            Return New List(Of Form)(_List).GetEnumerator()
-        End SyncLock
-    End Function
 End Class
 
 Public Class Form
@@ -366,7 +359,7 @@ Friend Module FormXml
             pForm.DataSources.DBDataSources.Add(oSource.GetAttribute("tablename"))
         Next
         For Each oSource As XmlElement In pNode.SelectNodes("datasources/userdatasources/action[@type='add']/datasource")
-            pForm.DataSources.UserDataSources.Add(oSource.GetAttribute("uid"), CType(Int(oSource, "type", BoDataType.dt_SHORT_TEXT), BoDataType), Int(oSource, "size", 0))
+            pForm.DataSources.UserDataSources.Add(oSource.GetAttribute("uid"), CType(Int(oSource, "type", BoDataType.dt_SHORT_TEXT), BoDataType))
         Next
         For Each oTable As XmlElement In pNode.SelectNodes("datasources/DataTables/DataTable")
             Dim oDataTable As DataTable = pForm.DataSources.DataTables.Add(oTable.GetAttribute("Uid"))
@@ -409,8 +402,6 @@ Friend Module FormXml
         pItem.Visible = Bool(pNode, "visible", pItem.Visible)
         pItem.Enabled = Bool(pNode, "enabled", pItem.Enabled)
         pItem.DisplayDesc = Bool(pNode, "disp_desc", pItem.DisplayDesc)
-        If pNode.HasAttribute("description") Then pItem.Description = pNode.GetAttribute("description")
-        If pNode.HasAttribute("linkto") Then pItem.LinkTo = pNode.GetAttribute("linkto")
 
         Dim oSpecific As XmlElement = pNode.SelectSingleNode("specific")
         If oSpecific Is Nothing Then Exit Sub

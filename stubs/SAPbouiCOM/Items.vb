@@ -65,8 +65,6 @@ Public Class Item
     Public Property Visible As Boolean = True
     Public Property Enabled As Boolean = True
     Public Property DisplayDesc As Boolean
-    Public Property Description As String = ""
-    Public Property LinkTo As String = ""
 
     Friend Sub New(pForm As Form, pUID As String, pType As BoFormItemTypes)
         _Form = pForm
@@ -288,20 +286,8 @@ End Class
 Public Class ButtonCombo
     Inherits UiObject
 
-    Private _Value As String = ""
-
     Public Property Caption As String = ""
     Public ReadOnly Property ValidValues As New ValidValues
-
-    Public ReadOnly Property Selected As ValidValue
-        Get
-            Return ValidValues.Find(_Value, BoSearchKey.psk_ByValue)
-        End Get
-    End Property
-
-    Public Sub [Select](ByVal Index As Object, Optional ByVal SearchKey As BoSearchKey = BoSearchKey.psk_ByValue)
-        _Value = ValidValues.Locate(Index, SearchKey).Value
-    End Sub
 End Class
 
 ''' <summary>

@@ -6,7 +6,6 @@
 
 Public Class Menus
     Inherits UiObject
-    Implements IEnumerable
 
     Private ReadOnly _App As Application
     Private ReadOnly _Items As New List(Of MenuItem)
@@ -94,9 +93,6 @@ Public Class Menus
     Public Function AddEx(ByVal CreationPackage As MenuCreationParams) As MenuItem
         If _App.Menus.Exists(CreationPackage.UniqueID) Then Throw New Exception("Menu - Existe déjà [" & CreationPackage.UniqueID & "]")
         Dim oItem As New MenuItem(_App, CreationPackage.UniqueID, CreationPackage.String, CreationPackage.Type)
-        oItem.Enabled = CreationPackage.Enabled
-        oItem.Checked = CreationPackage.Checked
-        oItem.Image = CreationPackage.Image
         If CreationPackage.Position >= 1 AndAlso CreationPackage.Position <= _Items.Count Then
             _Items.Insert(CreationPackage.Position - 1, oItem)
         Else
@@ -119,10 +115,6 @@ Public Class Menus
         Next
         Return False
     End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return _Items.GetEnumerator()
-    End Function
 End Class
 
 Public Class MenuItem
@@ -132,20 +124,16 @@ Public Class MenuItem
 
     Public ReadOnly Property UID As String
     Public Property [String] As String
-    Public ReadOnly Property Type As BoMenuType
     ''' <summary>
     ''' Only pop-up menus have sub-menus.
     ''' </summary>
     Public ReadOnly Property SubMenus As Menus
     Public Property Enabled As Boolean = True
-    Public Property Checked As Boolean
-    Public Property Image As String = ""
 
     Friend Sub New(pApp As Application, pUID As String, pString As String, pType As BoMenuType)
         _App = pApp
         UID = pUID
         [String] = pString
-        Type = pType
         If pType = BoMenuType.mt_POPUP Then SubMenus = New Menus(pApp)
     End Sub
 
@@ -162,6 +150,4 @@ Public Class MenuCreationParams
     Public Property Type As BoMenuType = BoMenuType.mt_STRING
     Public Property Position As Integer = -1
     Public Property Image As String = ""
-    Public Property Enabled As Boolean = True
-    Public Property Checked As Boolean = False
 End Class
