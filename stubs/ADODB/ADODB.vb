@@ -18,10 +18,6 @@ Public Enum CursorLocationEnum
     adUseClient = 3
 End Enum
 
-Public Enum ObjectStateEnum
-    adStateClosed = 0
-    adStateOpen = 1
-End Enum
 
 Public Class [Property]
     Public Property Value As Object
@@ -49,11 +45,6 @@ Public Class Connection
         End Get
     End Property
 
-    Public ReadOnly Property State As ObjectStateEnum
-        Get
-            Return If(Cn IsNot Nothing AndAlso Cn.State = ConnectionState.Open, ObjectStateEnum.adStateOpen, ObjectStateEnum.adStateClosed)
-        End Get
-    End Property
 
     ''' <summary>
     ''' Opens with the keys of ConnectionString (key=value;...) and of Properties: SERVERNODE, Server
@@ -121,7 +112,6 @@ Public Class Recordset
     Public Property CursorLocation As CursorLocationEnum
     Public ReadOnly Property Fields As Fields
     Public ReadOnly Property Source As String
-    Public ReadOnly Property State As ObjectStateEnum
 
     ''' <summary>
     ''' Runs Source on the connection. A statement that returns rows leaves the recordset open on
@@ -169,7 +159,6 @@ Public Class Recordset
             Next
             Rows.Add(values)
         End While
-        _State = ObjectStateEnum.adStateOpen
     End Sub
 
     Public ReadOnly Property EOF As Boolean
@@ -178,12 +167,6 @@ Public Class Recordset
         End Get
     End Property
 
-    ' Moves only go forward or back to the first row, so BOF is only true on an empty recordset.
-    Public ReadOnly Property BOF As Boolean
-        Get
-            Return Rows.Count = 0
-        End Get
-    End Property
 
     Public ReadOnly Property RecordCount As Integer
         Get
@@ -195,15 +178,11 @@ Public Class Recordset
         Position += 1
     End Sub
 
-    Public Sub MoveFirst()
-        Position = 0
-    End Sub
 
     Public Sub Close()
         Names.Clear()
         Rows.Clear()
         Position = 0
-        _State = ObjectStateEnum.adStateClosed
     End Sub
 
     Friend Function Value(index As Integer) As Object

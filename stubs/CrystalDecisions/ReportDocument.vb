@@ -90,7 +90,7 @@ Namespace CrystalReports.Engine
         Public ReadOnly Property Database As Database
             Get
                 Dim db As New Database
-                If _query <> "" Then db.Tables.Add(New Table With {.Name = "Command", .LogOnInfo = New TableLogOnInfo With {.ConnectionInfo = _connection}})
+                If _query <> "" Then db.Tables.Add(New Table With {.LogOnInfo = New TableLogOnInfo With {.ConnectionInfo = _connection}})
                 Return db
             End Get
         End Property
@@ -375,7 +375,6 @@ Namespace CrystalReports.Engine
     End Class
 
     Public Class Table
-        Public Property Name As String
         Public Property LogOnInfo As TableLogOnInfo
     End Class
 
