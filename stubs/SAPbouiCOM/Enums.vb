@@ -4,6 +4,7 @@
 Public Enum BoEventTypes
     et_ALL_EVENTS = 0
     et_ITEM_PRESSED = 1
+    et_COMBO_SELECT = 5
     et_CLICK = 6
     et_DOUBLE_CLICK = 7
     et_VALIDATE = 10
