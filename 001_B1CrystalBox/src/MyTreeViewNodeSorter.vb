@@ -13,8 +13,8 @@ Public Class MyTreeViewNodeSorter
 
         Dim tx As TreeNode = CType(x, TreeNode)
         Dim ty As TreeNode = CType(y, TreeNode)
-        ' Only the first character counts. An empty Name or any other letter falls to Case Else
-        ' and compares by Text.
+        ' Only the first character counts. An empty Name or any other letter falls to Case Else,
+        ' sorts after P and before E, F and T, and compares by Text with its own kind.
         Select Case Microsoft.VisualBasic.Left(tx.Name, 1)
             Case "T"
                 If Microsoft.VisualBasic.Left(ty.Name, 1) = "T" Then
@@ -31,17 +31,28 @@ Public Class MyTreeViewNodeSorter
             Case "F"
                 If Microsoft.VisualBasic.Left(ty.Name, 1) = "F" Then
                     Compare = String.Compare(tx.Text, ty.Text)
+                ElseIf Microsoft.VisualBasic.Left(ty.Name, 1) = "T" Then
+                    Compare = -1
                 Else
                     Compare = 1
                 End If
             Case "E"
                 If Microsoft.VisualBasic.Left(ty.Name, 1) = "E" Then
                     Compare = String.Compare(tx.Text, ty.Text)
+                ElseIf Microsoft.VisualBasic.Left(ty.Name, 1) = "T" OrElse Microsoft.VisualBasic.Left(ty.Name, 1) = "F" Then
+                    Compare = -1
                 Else
                     Compare = 1
                 End If
             Case Else
-                Compare = String.Compare(tx.Text, ty.Text)
+                Select Case Microsoft.VisualBasic.Left(ty.Name, 1)
+                    Case "P"
+                        Compare = 1
+                    Case "T", "F", "E"
+                        Compare = -1
+                    Case Else
+                        Compare = String.Compare(tx.Text, ty.Text)
+                End Select
         End Select
 
     End Function 'Compare
