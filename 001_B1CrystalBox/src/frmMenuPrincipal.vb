@@ -84,7 +84,7 @@ Public Class frmMenuPrincipal
         retour = OpenFileDialog1.ShowDialog()
         If retour = Windows.Forms.DialogResult.OK Then
             If OpenFileDialog1.FileName <> "" Then
-                GlobalSaveSetting("B1-CrystalBox", "Last", "InitialDirectory", OpenFileDialog1.InitialDirectory, Nothing)
+                GlobalSaveSetting("B1-CrystalBox", "Last", "InitialDirectory", System.IO.Path.GetDirectoryName(OpenFileDialog1.FileName), Nothing)
                 GlobalSaveSetting("B1-CrystalBox", "Last", "FileName", OpenFileDialog1.FileName, Nothing)
                 ' Affichage du rapport
                 CrystalBox_Viewer.Init(CrystalBox_Viewer.enRunMode.modePreview, False)
@@ -127,6 +127,7 @@ Public Class frmMenuPrincipal
         ' attempted.
         If B1CrystalBox_Tools.ConnectDBParams() Is Nothing Then
             Me.Close()
+            Exit Sub
         End If
         If modMaster.Initialized = False Then
             ' CriticalError ends the process at once. Any other result except OK leaves the form
