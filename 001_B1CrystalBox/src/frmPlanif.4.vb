@@ -41,6 +41,7 @@ Partial Public Class frmPlanif
         tvTache.Nodes.Clear()
         isAfter = bIsAfter
 
+        Try
         rs.Open("SELECT 'T' AS ""Type"" , ""Code"" AS ""CodeTache"" , ""Name"" AS ""Tache"" , " & _
                              "NULL AS ""Planif"" , NULL AS ""CRFileCode"" , NULL AS ""CRFile"" , NULL AS ""CRExportCode"" , NULL AS ""CRExport"" " & _
                              "FROM ""Tasks"" t " & _
@@ -129,14 +130,17 @@ Partial Public Class frmPlanif
         ' The rebuilt tree always starts fully collapsed.
         tvTache.CollapseAll()
 
+        Finally
         tvTache.Visible = True
         tvTache.Dock = DockStyle.Fill
 
         tvTacheWait.Visible = False
         tvTacheWait.Dock = DockStyle.None
 
-        rs.Close()
+        If rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
+        If rs2.State = ObjectStateEnum.adStateOpen Then rs2.Close()
         rs = Nothing
+        End Try
 
     End Sub
 
@@ -286,6 +290,7 @@ Partial Public Class frmPlanif
             End If
 
         Catch ex As Exception
+            isAfter = False
             MsgBox("tvTache_AfterSelect : " & ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly)
         End Try
     End Sub

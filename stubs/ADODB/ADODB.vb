@@ -18,6 +18,11 @@ Public Enum CursorLocationEnum
     adUseClient = 3
 End Enum
 
+Public Enum ObjectStateEnum
+    adStateClosed = 0
+    adStateOpen = 1
+End Enum
+
 
 Public Class [Property]
     Public Property Value As Object
@@ -42,6 +47,12 @@ Public Class Connection
         Get
             If Not PropertyList.ContainsKey(Name) Then PropertyList.Add(Name, New [Property])
             Return PropertyList(Name)
+        End Get
+    End Property
+
+    Public ReadOnly Property State As ObjectStateEnum
+        Get
+            Return If(Cn IsNot Nothing AndAlso Cn.State = ConnectionState.Open, ObjectStateEnum.adStateOpen, ObjectStateEnum.adStateClosed)
         End Get
     End Property
 
@@ -112,6 +123,7 @@ Public Class Recordset
     Public Property CursorLocation As CursorLocationEnum
     Public ReadOnly Property Fields As Fields
     Public ReadOnly Property Source As String
+    Public ReadOnly Property State As ObjectStateEnum
 
     ''' <summary>
     ''' Runs Source on the connection. A statement that returns rows leaves the recordset open on
@@ -159,6 +171,7 @@ Public Class Recordset
             Next
             Rows.Add(values)
         End While
+        _State = ObjectStateEnum.adStateOpen
     End Sub
 
     Public ReadOnly Property EOF As Boolean
@@ -183,6 +196,7 @@ Public Class Recordset
         Names.Clear()
         Rows.Clear()
         Position = 0
+        _State = ObjectStateEnum.adStateClosed
     End Sub
 
     Friend Function Value(index As Integer) As Object
