@@ -226,6 +226,7 @@ Partial Public Class frmPlanif
                     cbSeq.Checked = False
                     dgvSeq.Rows.Clear()
                 End If
+                Rs.Close()
                 Rs = Nothing
             Else
                 ' Any other node resets the planning fields to an empty interval plan.
