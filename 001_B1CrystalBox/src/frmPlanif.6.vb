@@ -165,8 +165,8 @@ Partial Public Class frmPlanif
 
     Private Sub cbDatabase_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbDatabase.SelectedIndexChanged
 
+        Dim rsetCnx As New ADODB.Recordset
         Try
-            Dim rsetCnx As New ADODB.Recordset
             loadExport = True
             ' DI API is connected only when the Cnx row with Code 1 exists. loadExport stays True
             ' while the connection and the user reload run.
@@ -194,6 +194,9 @@ Partial Public Class frmPlanif
 
         Catch ex As Exception
             MsgBox("cbDatabase_SelectedIndexChanged : " & ex.Message & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical)
+        Finally
+            loadExport = False
+            If rsetCnx.State <> ADODB.ObjectStateEnum.adStateClosed Then rsetCnx.Close()
         End Try
 
     End Sub
@@ -304,7 +307,11 @@ Partial Public Class frmPlanif
                     ' cbDatabase_SelectedIndexChanged. That handler connects DI API and rebuilds
                     ' the SAP user list before the rest of the export is loaded.
                     cbDatabase.Text = rowSource("DB")
-                    cbCnxType.Text = cbCnxType.Items(rowSource("CnxType") - 1)
+                    If CInt(rowSource("CnxType")) > 0 Then
+                        cbCnxType.Text = cbCnxType.Items(rowSource("CnxType") - 1)
+                    Else
+                        cbCnxType.SelectedIndex = -1
+                    End If
 
                     SQL = rowSource("ParamsSQL").ToString()
                     sqlEmail = rowSource("EmailsSQL").ToString()
