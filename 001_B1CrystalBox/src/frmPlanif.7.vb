@@ -65,8 +65,10 @@ Partial Public Class frmPlanif
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
                 Catch exOrs As Exception
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+                    Throw
                 End Try
             Catch ex As Exception
+                Throw
             End Try
 
         Catch ex As Exception
@@ -83,7 +85,7 @@ Partial Public Class frmPlanif
 
     ''' <summary>
     ''' External addresses are saved under key -1 and the SAP users grid under key 0. A failure on
-    ''' the second save is not shown, and the confirmation message appears in every case.
+    ''' the second save is shown and skips the confirmation message.
     ''' </summary>
     Private Sub saveEtatDestinataireEmail()
         Try
@@ -98,7 +100,8 @@ Partial Public Class frmPlanif
             Dim Rs As New Recordset
             SaveExternalEmail(0, dgvUsersSAP, AdocnParams, enFormManager.[frmplanif])
         Catch ex As Exception
-
+            MsgBox("SaveUsersSAP : " & ex.Message & vbCrLf & ex.StackTrace)
+            Exit Sub
         End Try
 
         MsgBox("Enregistrement effectuer")
@@ -314,7 +317,7 @@ Partial Public Class frmPlanif
         Dim nTache As Integer = 0
         ' The task number comes from the selected node's Name, with the same "E" prefix as in
         ' bAddEmail_Click.
-        nTache = CInt(tvTache.SelectedNode.Name.Replace("E", ""))
+        If tvTache.SelectedNode Is Nothing OrElse Not Integer.TryParse(tvTache.SelectedNode.Name.Replace("E", ""), nTache) Then Exit Sub
 
         B1_CrystalBox_Tools.B1CrystalBox_Tools.InitErrorsLoop(nTache, enFormManager.[frmplanif])
     End Sub
@@ -323,7 +326,8 @@ Partial Public Class frmPlanif
     Private Sub History_dgvGrid_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles History_dgvGrid.CellClick
         ' Shows the Details cell of the first selected row, so the grid needs a column named
         ' "Details" and a selected row.
-        History_tLog.Text = History_dgvGrid.SelectedRows(0).Cells("Details").Value.ToString()
+        If History_dgvGrid.SelectedRows.Count = 0 Then Exit Sub
+        History_tLog.Text = Convert.ToString(History_dgvGrid.SelectedRows(0).Cells("Details").Value)
     End Sub
 #End Region
 
@@ -442,6 +446,8 @@ Partial Public Class frmPlanif
             End Select
         Catch ex As Exception
             StatutService.Image = ilCnxBase.Images(3)
+        Finally
+            m_service.Dispose()
         End Try
     End Sub
 
