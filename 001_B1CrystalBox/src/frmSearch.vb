@@ -254,7 +254,8 @@ Public Class frmSearch
 
         Catch ex As Exception
 
-            ' Rien
+            ' Affichage de l'erreur
+            MessageBox.Show(ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         End Try
 
