@@ -72,13 +72,14 @@ Partial Public Class frmParams
   Public Shared Function ShowFrmParams() As CrystalBox_Viewer.clsParams
     Dim frm As New frmParams
     frm.ShowDialog()
+    frm.Dispose()
     Return CrystalBox_Viewer.clsParams.load()
   End Function
   Private Sub cReplaceLogin_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cReplaceLogin.CheckedChanged
     If cReplaceLogin.Checked Then
       tServer.Enabled = True
-      tLogin.Enabled = True
-      tPassword.Enabled = True
+      tLogin.Enabled = Not cAuthWin.Checked
+      tPassword.Enabled = Not cAuthWin.Checked
       tBase.Enabled = True
       cAuthWin.Enabled = True
     Else
@@ -126,6 +127,7 @@ Partial Public Class frmParams
             Throw New Exception(Mail.LastErrorString)
           End If
         Catch ex As Exception
+          Mail.Release()
           Throw
         End Try
       End If
