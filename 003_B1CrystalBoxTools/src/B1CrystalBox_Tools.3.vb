@@ -64,6 +64,7 @@ Partial Public Class B1CrystalBox_Tools
                 DuplicationFileRPT(oFileRPT, cnADO, iKeyNewTask)
                 recSet.MoveNext()
             End While
+            recSet.Close()
             Return iKeyNewTask
 
         Catch ex As Exception
@@ -211,6 +212,7 @@ Partial Public Class B1CrystalBox_Tools
                         _Chk.Checked = False
                         _Grd.Rows.Clear()
                     End If
+                    recSet.Close()
                     recSet = Nothing
 
                 Case enFormManager.SAP
@@ -243,6 +245,7 @@ Partial Public Class B1CrystalBox_Tools
                         sbodtGrd.ExecuteQuery(sSQL, AdocnParams)
                         LoadFichiersPlanif(sCodeFichier, _Grd, cnADO, enFormManager.SAP)
                     End If
+                    recSet.Close()
             End Select
         Catch ex As Exception
             MsgBox("LoadSeq (" & pFormManager.ToString & ") : " & ex.Message & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical)
