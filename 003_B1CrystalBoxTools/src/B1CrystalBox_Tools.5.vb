@@ -40,7 +40,7 @@ Partial Public Class B1CrystalBox_Tools
                     ' and its name without "F" is the CRFiles code (for example "F12" gives 12).
                     ' Otherwise the selected node itself is the file node. When the parent name is
                     ' empty, the grid is only cleared.
-                    If GridSelect.SelectedNode.Parent.Name <> "" Then
+                    If GridSelect.SelectedNode.Parent IsNot Nothing AndAlso GridSelect.SelectedNode.Parent.Name <> "" Then
                         If GridSelect.SelectedNode.Parent.Name.Contains("F") Then
                             objRecordset.Open("SELECT * FROM ""CRFiles"" f WHERE f.""Code"" = " & GridSelect.SelectedNode.Parent.Name.Replace("F", ""), cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         Else
@@ -85,9 +85,15 @@ Partial Public Class B1CrystalBox_Tools
                     End If
 
                     objRecordset.Open(strSQLRP, cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-                    Dim rptName As String = objRecordset.Fields("Name").Value.ToString
-
-                    Dim rptDef As IXVINOR_CrystalInterface.ICrystalDefinition.ICrystalReport = ReportDef.loadreport(rptName)
+                    Dim rptName As String
+                    Dim rptDef As IXVINOR_CrystalInterface.ICrystalDefinition.ICrystalReport = Nothing
+                    Try
+                        rptName = objRecordset.Fields("Name").Value.ToString
+                        rptDef = ReportDef.loadreport(rptName)
+                    Catch
+                        objRecordset.Close()
+                        Throw
+                    End Try
                     Try
                         ' The recordset must be closed here because it is opened again for each
                         ' parameter inside the loop.
@@ -439,8 +445,8 @@ Partial Public Class B1CrystalBox_Tools
 
                         DICnx.Add(CnxName, DI)
                     End If
+                    Return DICnx(CnxName)
                 End SyncLock
-                Return DICnx(CnxName)
             Else
                 Throw New Exception("Le nom de la connexion ne peux pas être vide")
             End If
