@@ -138,6 +138,7 @@ Partial Public Class B1CrystalBox_Tools
 
                         rs.MoveNext()
                     End While
+                    rs.Close()
 
                     Dim dtSBO As New LorriNo.SBOTools.UI.DataTable(grid.DataTable)
                     If ReqLoad <> "" Then
@@ -249,13 +250,13 @@ Partial Public Class B1CrystalBox_Tools
                     Dim SCCi As Int16
 
                     Email = dgr.Cells(1).Value
-                    S = dgr.Cells(3).Value
-                    SCC = dgr.Cells(4).Value
-                    SCCi = dgr.Cells(5).Value
+                    S = Math.Abs(CShort(dgr.Cells(3).Value))
+                    SCC = Math.Abs(CShort(dgr.Cells(4).Value))
+                    SCCi = Math.Abs(CShort(dgr.Cells(5).Value))
 
                     ' Each row is deleted and then reinserted, so saving the same address again
                     ' replaces it instead of adding a second row.
-                    rs.Open("DELETE FROM ""CRUsers"" WHERE ""E_Mail"" = '" & Replace(Email, "'", "''") & "'", cnADO, 3, 3)
+                    rs.Open("DELETE FROM ""CRUsers"" WHERE ""CRExportCode"" = " + pExportCode.ToString + " AND ""E_Mail"" = '" & Replace(Email, "'", "''") & "'", cnADO, 3, 3)
                     rs.Open("INSERT INTO ""CRUsers""(""CRExportCode"", ""E_Mail"", ""NotifSAP"", ""NotifE_Mail"", ""NotifE_MailCC"", ""NotifE_MailCCi"") VALUES(" + pExportCode.ToString + ", '" + Replace(Email, "'", "''") + "', 0, " & S & " ," & SCC & " ," & SCCi & ")", cnADO, 3, 3)
                 Else
                     Try
@@ -265,9 +266,9 @@ Partial Public Class B1CrystalBox_Tools
                         Dim SCCi As Int16
 
                         Email = dgr.Cells(0).Value
-                        S = dgr.Cells(1).Value
-                        SCC = dgr.Cells(2).Value
-                        SCCi = dgr.Cells(3).Value
+                        S = Math.Abs(CShort(dgr.Cells(1).Value))
+                        SCC = Math.Abs(CShort(dgr.Cells(2).Value))
+                        SCCi = Math.Abs(CShort(dgr.Cells(3).Value))
 
                         rs.Open("DELETE FROM ""ExternalEmails"" WHERE ""Email"" = '" & Replace(Email, "'", "''") & "'", cnADO, 3, 3)
                         rs.Open("INSERT INTO ""ExternalEmails""(""Email"",""NotifE_Mail"",""NotifE_MailCC"",""NotifE_MailCCi"") VALUES('" & Replace(Email, "'", "''") & "'," & S & "," & SCC & "," & SCCi & ")", cnADO, 3, 3)
