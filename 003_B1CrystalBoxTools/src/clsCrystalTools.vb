@@ -236,6 +236,7 @@ Public Class clsReceivers
             Loop
             rs.Close()
         Catch ex As Exception
+            If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             Throw New Exception("LoadReceivers : " & ex.Message)
         End Try
     End Sub
