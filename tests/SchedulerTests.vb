@@ -256,7 +256,9 @@ Public Class SchedulerTests
             Dim f As clsExport.enExportFormat = i + 1
             NewExport(sFile, "Format " & f.ToString, "ventes_fmt." & names(i), Sub(e) e.ExportFormatType = f)
         Next
-        Dim files = {"pdf", "doc", "xls", "rtf", "html", "2.xlsx", "csv"}.Select(Function(x) InDir("out", "ventes_fmt." & x)).ToArray
+        ' a workbook named without extension gets its own
+        NewExport(sFile, "Classeur sans extension", "ventes_classeur", Sub(e) e.ExportFormatType = clsExport.enExportFormat.ExcelWorkBook)
+        Dim files = {"pdf", "doc", "xls", "rtf", "html", "2.xlsx", "csv"}.Select(Function(x) InDir("out", "ventes_fmt." & x)).Append(InDir("out", "ventes_classeur.xlsx")).ToArray
         For Each sFileName In files.Where(Function(x) File.Exists(x)) : File.Delete(sFileName) : Next
         Sql("UPDATE ""Config"" SET ""ExeInThread"" = 0; INSERT INTO ""Config""(""ExeInThread"") SELECT 0 WHERE NOT EXISTS(SELECT 1 FROM ""Config"")")
         ' Job: as the button (Manual), but a failing task is logged, not shown
@@ -264,6 +266,7 @@ Public Class SchedulerTests
         For Each sFileName In files
             Assert.True(sFileName.EndsWith(".xlsx") OrElse File.ReadAllText(sFileName).Contains("C001"), sFileName)
         Next
+        Assert.True(File.Exists(files.Last))
         Assert.Contains("<META HTTP-EQUIV=""Refresh"" CONTENT=""60"">", File.ReadAllText(files(4)))
     End Sub
 

@@ -460,6 +460,7 @@ Public Class clsExport
                 ' This is the value used by the error loop in Execute.
                 ErrorsCounter = myFields("ErrorsCounter").Value
                 myFields = Nothing
+                rs.Close()
             End If
         Catch ex As Exception
             AddLog(strLogPrefix, "LoadExport n°" & Me.Code & " : " & ex.Message & ex.StackTrace, IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.Errors)
@@ -570,7 +571,7 @@ Public Class clsExport
                         Dim strNameTask As String = ADOTools.QueryToDataTable(AdocnParams, "SELECT t.""Name"" FROM ""CRExports"" e INNER JOIN ""CRFiles"" f ON f.""Code"" = e.""CRFileCode"" INNER JOIN ""Tasks"" t ON t.""Code"" = f.""TaskCode"" WHERE e.""Code"" = " & Me.Code, "").Rows(0)(0)
                         ' The subject includes the company name, the Windows domain and the
                         ' machine name, so alerts from several installations can be told apart.
-                        Dim strSubject As String = "[DEV][B1-CrystalBox][" & oComp.CompanyName & "][" & System.Environment.UserDomainName & "\" & My.Computer.Name & "] Alerte d'erreurs sur la tâche " & strNameTask & " et son export " & Me.Name
+                        Dim strSubject As String = "[DEV][B1-CrystalBox][" & If(oComp Is Nothing, "", oComp.CompanyName) & "][" & System.Environment.UserDomainName & "\" & My.Computer.Name & "] Alerte d'erreurs sur la tâche " & strNameTask & " et son export " & Me.Name
                         Dim strMessage As String = "Le nombre d'erreurs maximum a été atteint (" & Me.ErrorsLoopNbMax.ToString() & ") pour l'export """ & Me.Name & """(n° " & Me.Code & ") avec comme dernier message d'erreur : " & vbCrLf & ex.Message
 
                         ' Without SMTP authentication, empty login and password are passed.
@@ -955,9 +956,14 @@ Public Class clsExport
                 End If
 
                 ' "@[ERROR]" in the error script is replaced by the cleaned error message. Any
-                ' $[x] aliases are then resolved against the current row of recordSetSBO. This
+                ' $[x] aliases are then resolved against the current row of recordSetSBO when
+                ' there is a parameter query, otherwise against the fixed parameters. This
                 ' runs in every mode; only the log line depends on Service mode.
-                Me.ExportAfter(getReqViaParamsRPTSQL(Me.ScriptAfterError.Replace("@[ERROR]", StrClean(ex.Message)), recordSetSBO), Me.oComp)
+                If Me.ParamsRPTSQL <> "" Then
+                    Me.ExportAfter(getReqViaParamsRPTSQL(Me.ScriptAfterError.Replace("@[ERROR]", StrClean(ex.Message)), recordSetSBO), Me.oComp)
+                Else
+                    Me.ExportAfter(getReqViaParamsRPT(Me.ScriptAfterError.Replace("@[ERROR]", StrClean(ex.Message)), hParams), Me.oComp)
+                End If
 
                 If Me.ExecMode = IXVINOR_ClassLib.Objets.enExecMode.Service Then
                     AddLog(strLogPrefix, ex.Message & ex.StackTrace, IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.UserInfo)
@@ -1046,6 +1052,8 @@ Public Class clsExport
                         '   EXCEPTION : si le type de fichier est ExcelWorkBook ("xls2"), le nom du fichier doit se terminer par "xls2"
                         If strNomFichier(strNomFichier.Length - 1).ToUpper.EndsWith(".xls".ToUpper) Then
                             strCmd = strCmd.Replace(".xls", ".xls2")
+                        Else
+                            strCmd += strExt
                         End If
                     Else
                         strCmd += strExt
