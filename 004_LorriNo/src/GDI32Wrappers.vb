@@ -17,7 +17,11 @@ Public Class GDI32Wrappers
 
 
 	<DllImport("gdi32.dll", EntryPoint:="SelectObject")>
+	Private Shared Function SelectObjectNative(hdc As IntPtr, hObject As IntPtr) As IntPtr
+	End Function
+
 	Public Shared Function SelectObject(hdc As Long, hObject As Long) As Long
+		Return SelectObjectNative(New IntPtr(hdc), New IntPtr(hObject)).ToInt64()
 	End Function
 
 	<DllImport("gdi32.dll", EntryPoint:="DeleteObject")>
@@ -25,7 +29,11 @@ Public Class GDI32Wrappers
 	End Function
 
 	<DllImport("gdi32.dll", EntryPoint:="CombineRgn")>
+	Private Shared Function CombineRgnNative(hDestRgn As IntPtr, hSrcRgn1 As IntPtr, hSrcRgn2 As IntPtr, nCombineMode As Integer) As Integer
+	End Function
+
 	Public Shared Function CombineRgn(hDestRgn As Long, hSrcRgn1 As Long, hSrcRgn2 As Long, nCombineMode As Long) As Long
+		Return CombineRgnNative(New IntPtr(hDestRgn), New IntPtr(hSrcRgn1), New IntPtr(hSrcRgn2), CInt(nCombineMode))
 	End Function
 
 	''' <summary>
