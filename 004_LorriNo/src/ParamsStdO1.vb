@@ -285,7 +285,7 @@ Partial Public Class SBOTools
 
                 ' GetByKey needs the numeric FieldID, which is read from CUFD using the table and
                 ' alias.
-                Dim strFieldID As String = SBOTools.GetSelect("SELECT FieldID FROM CUFD WHERE TableID='ORDR' AND AliasID='OPT1_SBOT_TSTZU'")
+                Dim strFieldID As String = SBOTools.GetSelect("SELECT ""FieldID"" FROM ""CUFD"" WHERE ""TableID""='ORDR' AND ""AliasID""='OPT1_SBOT_TSTZU'")
 
                 If strFieldID = "" Then
                     Throw New Exception("Suppression ZU test impossible (" & pTag & ") : ZU introuvable")
@@ -298,6 +298,8 @@ Partial Public Class SBOTools
                 Else
                     Throw New Exception("Suppression ZU test impossible (" & pTag & ") : chargement ZU impossible")
                 End If
+
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(o)
 
             Catch ex As Exception
                 ' Throw without an argument keeps the original stack trace.
