@@ -281,7 +281,10 @@ Partial Public Class SBOTools
       If RS.EoF Then RS.DoQuery("SELECT ""Code"", ""Name"", ""AddrFormat"" FROM OCRY WHERE ""Name""='" & StrClean(Pays, False) & "'")
       If RS.EoF Then RS.DoQuery("SELECT ""Code"", ""Name"", ""AddrFormat"" FROM OCRY WHERE ""Code""='" & StrClean(Pays, False) & "'")
       If RS.EoF Then RS.DoQuery("SELECT ""Code"", ""Name"", ""AddrFormat"" FROM OCRY WHERE ""Name""='" & StrClean(CodePays, False) & "'")
-      If RS.EoF Then Throw New Exception("Country not found.")
+      If RS.EoF Then
+        Marshal.ReleaseComObject(RS) : RS = Nothing
+        Throw New Exception("Country not found.")
+      End If
       Dim sStringFormat As String = GetSelect("SELECT ""Format"" FROM OADF WHERE ""Code""=" & RS.Fields.Item("AddrFormat").Value.ToString)
       ' Code and name come from the found row, so "D" can print a name even when only the code was
       ' given.
@@ -336,6 +339,7 @@ Partial Public Class SBOTools
       Dim Reader As New System.IO.StreamReader(pFileName)
       Dim Line As String
       Dim TempString As String
+      Try
       While Not Reader.EndOfStream
         Line = Reader.ReadLine
         If Line.StartsWith("Events") Then
@@ -351,7 +355,9 @@ Partial Public Class SBOTools
       End While
       ' The whole set read from the file is given to the application in one call.
       lSboApp.SetFilter(FilterS)
-      Reader.Close()
+      Finally
+        Reader.Close()
+      End Try
     End Sub
 
   End Class
