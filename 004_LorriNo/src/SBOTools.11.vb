@@ -50,8 +50,12 @@ Partial Public Class SBOTools
                  Objets.StrClean(frmRead.tSQLServer2.Text, False) & "','" & Objets.StrClean(frmRead.tPort.Text, False) & "','" &
                 Objets.StrClean(frmRead.tSQLLogin2.Text, False) & "','" & Objets.StrClean(Objets.StrCrypt(frmRead.tSQLPassword2.Text, ObjMD5), False) & "')")
 
+            frmRead.Dispose()
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
             Return True
         End If
+        frmRead.Dispose()
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
         Return False
     End Function
 
@@ -89,8 +93,10 @@ Partial Public Class SBOTools
                 Adocn.Execute("SET SCHEMA """ & SBOcomp.CompanyDB & """")
                 Return Adocn
             Catch ex As Exception
+                If Adocn.State <> ObjectStateEnum.adStateClosed Then Adocn.Close()
                 ' Callers get Nothing both for inactive settings and for a failed open, so they
-                ' cannot tell the two apart.
+                ' cannot tell the two apart; the cause is shown in the status bar.
+                SBOTools.SetStatusBarMessage("SBOTools : GetReadingCnx : " & ex.Message, SAPbouiCOM.BoMessageTime.bmt_Long, True)
                 Return Nothing
             End Try
         End If
