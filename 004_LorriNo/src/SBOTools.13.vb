@@ -199,10 +199,10 @@ Partial Public Class SBOTools
                     If Not htSBOBase_FormType.ContainsKey(sFormType) Then
                         Dim oFilters As SAPbouiCOM.EventFilters = SBOApp.GetFilter
 
-                        ' A form type is only added when more than one filter is already set. It
-                        ' is recorded below either way, so a type seen while filters were absent
-                        ' is never added later.
-                        If oFilters.Count > 1 Then
+                        ' A form type is only added when filters are set other than the lone
+                        ' catch-all et_ALL_EVENTS one. It is recorded below either way, so a type
+                        ' seen while filters were absent is never added later.
+                        If oFilters.Count > 1 OrElse (oFilters.Count = 1 AndAlso oFilters.Item(0).EventType <> SAPbouiCOM.BoEventTypes.et_ALL_EVENTS) Then
                             'By SubType => 
                             'Par formType sinon on est au niveau global de l'événement et le filtre est lancé pour tous les forms !
                             oFilters.Add(SAPbouiCOM.BoEventTypes.et_ALL_EVENTS).AddEx(sFormType)
@@ -395,6 +395,7 @@ Partial Public Class SBOTools
                     oDBcnx = GetADOcnx()
                 End If
                 Dim oRs As ADODB.Recordset = oDBcnx.Execute(pReqSql)
+            Try
                 ' With a single column, the value also serves as its description.
                 bMultipleFields = oRs.Fields.Count > 1
 
@@ -416,7 +417,7 @@ Partial Public Class SBOTools
                 sB.Append("<specific><ValidValues><action type=""add"">")
 
                 While Not oRs.EOF
-                    sValue = oRs.Fields.Item(0).Value
+                    sValue = GetStr(oRs.Fields.Item(0).Value, False)
                     If bMultipleFields Then
                         sDesc = GetStr(oRs.Fields.Item(1).Value, False)
                     Else
@@ -424,7 +425,7 @@ Partial Public Class SBOTools
                     End If
                     ' An empty result still sends an empty add action, so without pAppend the
                     ' combo simply ends up empty.
-                    sB.Append("<ValidValue value=""" & StrCleanXML(sValue) & """ description=""" & StrCleanXML(sDesc) & """ />")
+                    If Not IsDBNull(oRs.Fields.Item(0).Value) Then sB.Append("<ValidValue value=""" & StrCleanXML(sValue) & """ description=""" & StrCleanXML(sDesc) & """ />")
                     oRs.MoveNext()
                 End While
                 sB.Append("</action></ValidValues></specific>")
@@ -443,6 +444,9 @@ Partial Public Class SBOTools
                     FileWrite(My.Computer.FileSystem.SpecialDirectories.Temp & "\dbg_LoadValidValues_" & CleanNomChamp(pItemUID) & ".xml", sB.ToString, False, False, Nothing)
                     Throw New Exception("Une erreur s'est produite lors du chargement des valeurs de la combobox " & pItemUID & vbCrLf & vbCrLf & "Détails : " & vbCrLf & sRet)
                 End If
+            Finally
+                oRs.Close()
+            End Try
 
             End Sub
 
