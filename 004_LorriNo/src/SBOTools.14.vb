@@ -34,6 +34,7 @@ Partial Public Class SBOTools
                     pCB.ValidValues.Add(iVal, iDescr)
                     oRs.MoveNext()
                 End While
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
             End Sub
 
             Public Shared Sub LoadUDFValidValuesByInLine(ByVal pCB As SAPbouiCOM.ComboBoxColumn, ByVal pTableID As String, ByVal pZUName As String, Optional ByVal pAppend As Boolean = False)
@@ -271,10 +272,9 @@ Partial Public Class SBOTools
                                         ' culture's decimal separator.
                                         MGXML.Append(Chr(60) & "Cell" & Chr(62) & Chr(60) & "ColumnUid" & Chr(62) & StrCleanXML(colName) & Chr(60) & "/ColumnUid" & Chr(62) & Chr(60) & "Value" & Chr(62) & ValClean(Format(xVal(Val), "0.000000")) & Chr(60) & "/Value" & Chr(62) & Chr(60) & "/Cell" & Chr(62))
                                     Case SAPbouiCOM.BoFieldsType.ft_Integer, SAPbouiCOM.BoFieldsType.ft_ShortNumber
-                                        ' CInt throws an OverflowException for Int64 or UInt32
-                                        ' values above 2147483647, even though those columns are
-                                        ' typed as integers.
-                                        MGXML.Append(Chr(60) & "Cell" & Chr(62) & Chr(60) & "ColumnUid" & Chr(62) & StrCleanXML(colName) & Chr(60) & "/ColumnUid" & Chr(62) & Chr(60) & "Value" & Chr(62) & ValClean(CInt(Val)) & Chr(60) & "/Value" & Chr(62) & Chr(60) & "/Cell" & Chr(62))
+                                        ' Values are converted with CLng, so Int64 and UInt32
+                                        ' values above 2147483647 are written whole.
+                                        MGXML.Append(Chr(60) & "Cell" & Chr(62) & Chr(60) & "ColumnUid" & Chr(62) & StrCleanXML(colName) & Chr(60) & "/ColumnUid" & Chr(62) & Chr(60) & "Value" & Chr(62) & ValClean(CLng(Val)) & Chr(60) & "/Value" & Chr(62) & Chr(60) & "/Cell" & Chr(62))
                                     Case Else
                                         MGXML.Append(Chr(60) & "Cell" & Chr(62) & Chr(60) & "ColumnUid" & Chr(62) & StrCleanXML(colName) & Chr(60) & "/ColumnUid" & Chr(62) & Chr(60) & "Value" & Chr(62) & StrCleanXML(Val) & Chr(60) & "/Value" & Chr(62) & Chr(60) & "/Cell" & Chr(62))
                                 End Select
@@ -385,9 +385,11 @@ Partial Public Class SBOTools
                         ors2 = CType(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
                         ors2.DoQuery("SELECT CAST(11000+""TblNum"" AS VARCHAR(5)) AS ""FormID"" FROM ""OUTB"" WHERE ""TableName""='" & IXVINOR_ClassLib.Objets.StrClean(Form.Substring(1)) & "'")
                         If ors2.EoF Then
+                            System.Runtime.InteropServices.Marshal.ReleaseComObject(ors2)
                             Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
                         End If
                         Form = ors2.Fields.Item(0).Value
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(ors2)
                         Col = Item
                         Item = "3"
                     End If
