@@ -31,12 +31,15 @@ Partial Public Class SBOTools
         Public Shared Sub ReqToCSVfile(ByVal pReqSQL As String, ByVal pFileName As String, Optional ByVal pAppend As Boolean = False, Optional ByVal pSeparator As String = ";", Optional ByVal pEncoding As Encoding = Nothing, Optional ByVal pIncludeFieldName As Boolean = False)
             Dim rsQueryRPT As SAPbobsCOM.Recordset
             rsQueryRPT = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            rsQueryRPT.DoQuery(pReqSQL)
             Dim rDt As DataTable
-            rDt = SBOTools.RecordsetToDatatable(rsQueryRPT)
-            ' The recordset is released as soon as it is in the DataTable, before the file is
-            ' written.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rsQueryRPT)
+            Try
+                rsQueryRPT.DoQuery(pReqSQL)
+                rDt = SBOTools.RecordsetToDatatable(rsQueryRPT)
+            Finally
+                ' The recordset is released as soon as it is in the DataTable, before the file is
+                ' written.
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(rsQueryRPT)
+            End Try
             IXVINOR_ClassLib.Objets.WriteDataTableInFile(rDt, pFileName, pSeparator, pIncludeFieldName, pEncoding, pAppend)
         End Sub
 
@@ -124,7 +127,7 @@ Partial Public Class SBOTools
 lbDoEnumConv:
                             Dim rValueCode As Integer
                             rValueCode = System.Enum.Parse(rPropertyType, pFieldValue, True)
-                            pFieldValue = rSBObob.ConvertEnumValueToValidValue(rPropertyType.ToString, rValueCode)
+                            pFieldValue = rSBObob.ConvertEnumValueToValidValue(rPropertyType.ToString.Replace("SAPbobsCOM.", ""), rValueCode)
 
                         Catch
 
@@ -262,6 +265,7 @@ lbNotConvenumBo:
                 ' This path in the TEMP folder is named after the assembly; a leftover file is
                 ' deleted at the start.
                 Dim rXMLTemp As String = System.Environment.GetEnvironmentVariable("TEMP") & "\" & My.Application.Info.AssemblyName & "_doctmp.xml"
+                Dim rXMLAsString As Boolean = SBOcomp.XMLAsString
 
                 Try
                     If My.Computer.FileSystem.FileExists(rXMLTemp) Then My.Computer.FileSystem.DeleteFile(rXMLTemp)
@@ -269,7 +273,6 @@ lbNotConvenumBo:
                     ' GetBusinessObjectFromXML. The caller's XMLAsString setting is restored right
                     ' after.
                     SBOTools.SBOcomp.XmlExportType = SAPbobsCOM.BoXmlExportTypes.xet_ExportImportMode
-                    Dim rXMLAsString As Boolean = SBOcomp.XMLAsString
                     SBOcomp.XMLAsString = True
                     ' Two independent copies are rebuilt from the document's XML before saving.
                     ' rDocSrc keeps the line values as the caller set them, and rDocDst is later
@@ -301,6 +304,9 @@ lbNotConvenumBo:
                         AddLog(My.Application.Info.ProductName & " : AddOrUpdate : Update : ret=" & rRetSB1rr.ToString, 5)
                     End If
                     If rRetSB1rr <> 0 Then
+                        If rLaunchedTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                        If rDocSrc IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rDocSrc)
+                        If rDocDst IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rDocDst)
                         AddOrUpdate = rRetSB1rr
                         Exit Function
                     End If
@@ -372,6 +378,9 @@ lbNotConvenumBo:
                         rRetSB1rr = rDocDst.Update()
                         If rRetSB1rr <> 0 Then
                             rDocDst.SaveXML(My.Computer.FileSystem.SpecialDirectories.Temp & "\errdoc.xml")
+                            If rLaunchedTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                            If rDocSrc IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rDocSrc)
+                            If rDocDst IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rDocDst)
                             AddOrUpdate = rRetSB1rr
                             Exit Function
                         End If
@@ -391,7 +400,8 @@ lbNotConvenumBo:
                 Catch ex As Exception
                     ' Any exception rolls back the open transaction, even one the caller started,
                     ' and is then rethrown.
-                    SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                    If SBOcomp.InTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                    SBOcomp.XMLAsString = rXMLAsString
                     Throw
                 End Try
 
