@@ -73,7 +73,9 @@ Partial Public Class SBOTools
 
 
                     SBOTools.AddLog("CorrigeDoc : Ligne #" & LgS.ToString & " : DocDest.SetCurrentLine", 6)
-                    DocDest.SetCurrentLine(LgD)
+                    If LgD < DocDest.Count Then
+                        DocDest.SetCurrentLine(LgD)
+                    End If
 
                     ' Destination lines are dropped until one has the same item code as the source
                     ' line, compared case-insensitively, so the destination keeps only lines
@@ -100,6 +102,11 @@ Partial Public Class SBOTools
                         End If
                         HasChanges = True
                     End While
+
+                    ' Aucune ligne destination correspondante : la ligne source n'est pas recopiée.
+                    If LgD >= DocDest.Count Then
+                        Continue For
+                    End If
 
                     ' A sales tree parent is in tree mode only when the company does not price by
                     ' the tree (OADM.TreePricOn = 'N') and OITT does not mark that tree to hide
@@ -252,10 +259,14 @@ NextField:
                 w_ArrEx = pDocDest.SpecialLines
                 w_ArrEx2 = pDocSource.SpecialLines
 
-                ' Runs to the larger of the two counts. When the destination has more special
+                ' Runs to the larger of the two counts, stopping at the end of the destination
+                ' special lines. When the destination has more special
                 ' lines, the source cursor stays on its last line, so the extra destination lines
                 ' take that line's AfterLineNumber.
                 For w_Lg As Integer = 0 To CType(Objets.Max(w_ArrEx.Count, w_ArrEx2.Count), Integer) - 1
+                    If w_Lg >= w_ArrEx.Count Then
+                        Exit For
+                    End If
                     w_ArrEx.SetCurrentLine(w_Lg)
                     If w_Lg < w_ArrEx2.Count Then
                         w_ArrEx2.SetCurrentLine(w_Lg)
