@@ -18,6 +18,7 @@ Partial Public Class SBOTools
                 oUserFieldsMD = SBOcomp.GetBusinessObject(BoObjectTypes.oUserFields)
                 'RECUPERE LA ZU
                 If Not oUserFieldsMD.GetByKey(pTableID, CInt(GetSelect("SELECT ""FieldID"" FROM ""CUFD"" WHERE ""TableID"" = '" & Replace(pTableID, "'", "''") & "' AND ""AliasID"" = '" & Replace(pZUName, "'", "''") & "'"))) Then
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD) : oUserFieldsMD = Nothing
                     Throw New Exception("La ZU " & pTableID & ".U_" & pZUName & " n'est pas accessible pour sa suppression")
                 End If
                 'SUPPRESSION DE LA ZU
@@ -35,6 +36,7 @@ Partial Public Class SBOTools
                 oUserFieldsMD = SBOcomp.GetBusinessObject(BoObjectTypes.oUserFields)
                 'RECUPERE LA ZU
                 If Not oUserFieldsMD.GetByKey(pTableID, CInt(GetSelect("SELECT ""FieldID"" FROM ""CUFD"" WHERE ""TableID"" = '" & Objets.StrClean(pTableID, False) & "' AND ""AliasID"" = '" & Objets.StrClean(pZUName, False) & "'"))) Then
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD) : oUserFieldsMD = Nothing
                     Throw New Exception("La ZU " & pTableID & ".U_" & pZUName & " n'est pas accessible pour l'ajout d'une ValidValue")
                 End If
                 'RECUPERE LA VALID VALUES
@@ -51,7 +53,7 @@ Partial Public Class SBOTools
                     oValidValues.Add()
                     oValidValues.Value = pValidValue
                     oValidValues.Description = pDescription
-                    If oUserFieldsMD.Update <> 0 Then Throw New Exception("L'élément '" & pValidValue & "' n'a pas pu être ajouté dans la ZU " & pTableID & ".U_" & pZUName)
+                    If oUserFieldsMD.Update <> 0 Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD) : oUserFieldsMD = Nothing : Throw New Exception("L'élément '" & pValidValue & "' n'a pas pu être ajouté dans la ZU " & pTableID & ".U_" & pZUName)
                     'FIN DE L'AJOUT D'UNE Valid Values
                     MsgBox("Ajout dans la ZU " & pTableID & ".U_" & pZUName & " de l'élément '" & pValidValue & "'", MsgBoxStyle.Information)
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD) : oUserFieldsMD = Nothing
