@@ -267,6 +267,7 @@ Partial Public Class SBOTools
                         ColumnsList.Add(rs.Fields(0).Value, rs.Fields(0).Value)
                         rs.MoveNext()
                     End While
+                    rs.Close()
                     CachedData.Add(pTableName, ColumnsList)
                     ColumnExists = ColumnsList.ContainsKey(pColumnName)
                 End If
