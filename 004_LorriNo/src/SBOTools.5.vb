@@ -112,6 +112,7 @@ Partial Public Class SBOTools
         Dim oBobRecordSet As Recordset = SBOcomp.GetBusinessObject(BoObjectTypes.BoRecordset)
         Dim oRecordSet As Recordset = oBob.GetItemPrice(pCardCode, pItemCode, pQte, pDateTransaction)
         GetItemPrice = oRecordSet.Fields.Item(0).Value
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(oBobRecordSet)
         System.Runtime.InteropServices.Marshal.ReleaseComObject(oBob)
         System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecordSet)
     End Function
@@ -130,6 +131,7 @@ Partial Public Class SBOTools
         Dim oBobRecordSet As Recordset = SBOcomp.GetBusinessObject(BoObjectTypes.BoRecordset)
         Dim oRecordSet As Recordset = oBob.GetItemPrice(pCardCode, pItemCode, pQte, pDateTransaction)
         GetItemDevise = oRecordSet.Fields.Item(1).Value
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(oBobRecordSet)
         System.Runtime.InteropServices.Marshal.ReleaseComObject(oBob)
         System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecordSet)
     End Function
@@ -199,6 +201,7 @@ Partial Public Class SBOTools
         Else
             GetSelectFromWhere = CStr(oRecordSet.Fields.Item(0).Value.ToString)
         End If
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecordSet)
     End Function
 
     ''' <summary>
@@ -454,8 +457,14 @@ Partial Public Class SBOTools
             ' Link Query
             If Form.StartsWith("@") Then
                 Dim oRSTable As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(BoObjectTypes.BoRecordset) : oRSTable.DoQuery("SELECT CAST(11000+""TblNum"" AS VARCHAR(5)) AS ""FormID"" FROM ""OUTB"" WHERE ""TableName""='" & StrClean(Form.Substring(1), False) & "'")
-                If oRSTable.EoF Then Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
+                If oRSTable.EoF Then
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oRSTable)
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserQueries)
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oRSTmp)
+                    Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
+                End If
                 Form = oRSTable.Fields.Item(0).Value
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRSTable)
                 Col = Item : Item = "3"
             End If
 
