@@ -69,7 +69,9 @@ Partial Public Class SBOTools
         If Not lrs.EoF Then
 
             Dim lcomp As SAPbobsCOM.SBObob = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge)
-            lrs = lcomp.GetSystemPermission(SBOcomp.UserName, "IXVINOR_UDT" & lrs.Fields.Item("TblNum").Value.ToString)
+            Dim lPermRs As SAPbobsCOM.Recordset = lcomp.GetSystemPermission(SBOcomp.UserName, "IXVINOR_UDT" & lrs.Fields.Item("TblNum").Value.ToString)
+            Marshal.ReleaseComObject(lrs)
+            lrs = lPermRs
             HasAuthOnUDT = lcomp.ConvertEnumValueToValidValue("BoPermission", CInt(lrs.Fields.Item(0).Value))
         Else
             ' An unknown table counts as no permission.
@@ -413,9 +415,12 @@ Partial Public Class SBOTools
                     ' A node that cannot be removed is skipped, so the other properties are still
                     ' processed.
                     Try
-                        If pXMLDoc.SelectSingleNode(lRacineTypeObj).SelectSingleNode("//" & pInter.Name) IsNot Nothing Then
-                            pXMLDoc.SelectSingleNode(lRacineTypeObj).RemoveChild(pXMLDoc.SelectSingleNode("//" & pInter.Name))
-                        End If
+                        For Each lRow As Xml.XmlNode In pXMLDoc.SelectNodes(lRacineTypeObj)
+                            Dim lNode As Xml.XmlNode = lRow.SelectSingleNode(pInter.Name)
+                            If lNode IsNot Nothing Then
+                                lRow.RemoveChild(lNode)
+                            End If
+                        Next
 
                     Catch ex As Exception
 
