@@ -211,6 +211,9 @@ Partial Public Class SBOTools
                             oConcorDst = pConcordanceDst("PriceList")
 
                             LibSrc = oConcorSrc(oType.GetProperty("PriceList").GetValue(pObjectSource, Nothing).ToString)
+                            If LibSrc Is Nothing Then
+                                GoTo LigneSuivante
+                            End If
 
                             Dim idxLineDest As Integer = oConcorDst(LibSrc.ToString)
 
@@ -287,6 +290,9 @@ Partial Public Class SBOTools
 
                                             If oProperty.GetValue(pObjectSource, Nothing).ToString <> "" Then
                                                 LibSrc = oConcorSrc(oProperty.GetValue(pObjectSource, Nothing).ToString)
+                                                If LibSrc Is Nothing Then
+                                                    Throw New Exception("Index")
+                                                End If
                                                 oValueFieldDst = oConcorDst(LibSrc.ToString)
 
                                                 If oValueFieldDst Is Nothing Then
