@@ -78,7 +78,7 @@ Partial Public Class SBOTools
                             Try
                                 Dim ObjectSource = type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing)
                                 Dim ObjectDest = type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing)
-                                If Not CompareSboObjectFromAnother(ObjectSource, ObjectDest, oProp.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst) Then
+                                If Not CompareSboObjectFromAnother(ObjectSource, ObjectDest, oProp.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst, pConcordanceDstReverse) Then
                                     If ofileLog IsNot Nothing Then
                                         compareresult = False
                                     Else
@@ -114,7 +114,7 @@ Partial Public Class SBOTools
                                 oconcordanceFldDstReverse = CType(pConcordanceDstReverse(oProp.Name), Collections.Hashtable)
                                 key = oconcordanceFld(type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString)
                                 key_Reverse = oconcordanceFldDstReverse(type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString)
-                                OBJvalDst = oconcordanceFldDst(key)
+                                OBJvalDst = If(key Is Nothing, Nothing, oconcordanceFldDst(key))
                                 ' If the source key has no entry in the destination table, that
                                 ' counts as a difference and is reported as "Index introuvable".
                                 If OBJvalDst IsNot Nothing Then
@@ -129,7 +129,7 @@ Partial Public Class SBOTools
                                     End If
                                 Else
                                     If ofileLog IsNot Nothing Then
-                                        ofileLog.WriteLine(oProp.Name & ";" & key.ToString & ";Index introuvable (Valeur Actuelle : " & key_Reverse & ");'")
+                                        ofileLog.WriteLine(oProp.Name & ";" & key & ";Index introuvable (Valeur Actuelle : " & key_Reverse & ");'")
                                         compareresult = False
                                     Else
                                         Return False
@@ -199,7 +199,7 @@ Partial Public Class SBOTools
                                         If Not exclusions.Contains(oProp.Name) Then
                                             Dim ObjectSource = type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing)
                                             Dim ObjectDest = type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing)
-                                            If Not CompareSboObjectFromAnother(ObjectSource, ObjectDest, oProp.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst) Then
+                                            If Not CompareSboObjectFromAnother(ObjectSource, ObjectDest, oProp.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst, pConcordanceDstReverse) Then
                                                 If ofileLog IsNot Nothing Then
                                                     compareresult = False
                                                 Else
@@ -227,7 +227,7 @@ Partial Public Class SBOTools
                                             oconcordanceFldDstReverse = CType(pConcordanceDstReverse(oProp.Name), Collections.Hashtable)
                                             key = oconcordanceFld(type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString)
                                             key_Reverse = oconcordanceFldDstReverse(type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString)
-                                            OBJvalDst = oconcordanceFldDst(key)
+                                            OBJvalDst = If(key Is Nothing, Nothing, oconcordanceFldDst(key))
                                             If OBJvalDst IsNot Nothing Then
                                                 If type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString <> OBJvalDst Then
                                                     If ofileLog IsNot Nothing Then
@@ -239,7 +239,7 @@ Partial Public Class SBOTools
                                                 End If
                                             Else
                                                 If ofileLog IsNot Nothing Then
-                                                    ofileLog.WriteLine(oProp.Name & " (Ligne " & no_line.ToString & ");" & key.ToString & ";Index introuvable (Valeur Actuelle : " & key_Reverse & ");'")
+                                                    ofileLog.WriteLine(oProp.Name & " (Ligne " & no_line.ToString & ");" & key & ";Index introuvable (Valeur Actuelle : " & key_Reverse & ");'")
                                                     compareresult = False
                                                 Else
                                                     Return False
