@@ -20,6 +20,7 @@ Partial Public Class SBOTools
         '-- Fonction permettant d'effectuer la copie d'un partenaire
         Dim oXMLDoc = New Xml.XmlDocument()
         Try
+            LastErrorNum = 0
             If pSBOCompSource Is Nothing Then pSBOCompSource = SBOcomp
             If pSBOCompDestination Is Nothing Then pSBOCompDestination = pSBOCompSource
             Dim loBusinessPartners As SAPbobsCOM.BusinessPartners
@@ -31,8 +32,8 @@ Partial Public Class SBOTools
             Call XMLRemoveReadOnly(oXMLDoc, "BusinessPartners", "/BOM/BO", Nothing)
             '--Suppression de la référence à l'élement series
             If pSBOCompDestination.Version > 882000 Then oXMLDoc.SelectSingleNode("//BOM/BO/BusinessPartners/row").RemoveChild(oXMLDoc.SelectSingleNode("//BOM/BO/BusinessPartners/row/Series"))
-            ' This function never resets LastErrorNum. A nonzero value left by an earlier call
-            ' also skips the import, and the empty object is returned.
+            ' LastErrorNum is reset at the start of this function. A nonzero value set since then
+            ' skips the import, and the empty object is returned.
             If LastErrorNum = 0 Then
                 oXMLDoc.Save(My.Computer.FileSystem.SpecialDirectories.Temp & "\tmp_import.xml")
                 '--Import de l'objet XML pour le créer dans l soc destination
@@ -48,7 +49,7 @@ Partial Public Class SBOTools
             Return loBusinessPartners
         Catch ex As Exception
             ' Keeps the XML as it stood at the failure, for inspection.
-            oXMLDoc.Save(My.Computer.FileSystem.SpecialDirectories.Temp & "\CopyFailed.xml")
+            If oXMLDoc.DocumentElement IsNot Nothing Then oXMLDoc.Save(My.Computer.FileSystem.SpecialDirectories.Temp & "\CopyFailed.xml")
             LastErrorNum = -1
             LastErrorString = ex.Message
             LastErrorSource = ex.StackTrace
@@ -265,6 +266,7 @@ Partial Public Class SBOTools
                 SBOcomp.GetLastError(LastErrorNum, LastErrorString)
                 LastErrorSource = "UnLinkServiceContract"
                 SBOTools.AddLog("SBOTools:UnLinkServiceContract(" & pContractID.ToString & ") FAILED : " & LastErrorString, 0)
+                colBackupLinkServiceContract.Remove(pContractID.ToString)
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(oServiceContract)
                 Return False
@@ -298,7 +300,11 @@ Partial Public Class SBOTools
                 Return False
             End If
             'First we check if the service contract is simple before relinking it
-            If oServiceContract.ContractType <> SAPbobsCOM.BoContractTypes.ct_ItemGroup Then Return True
+            If oServiceContract.ContractType <> SAPbobsCOM.BoContractTypes.ct_ItemGroup Then
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oServiceContract)
+                Return True
+            End If
 
             oBackupLinkServiceContract = colBackupLinkServiceContract.Item(pContractID.ToString)
             oServiceContract.ContractType = oBackupLinkServiceContract.ContractType
