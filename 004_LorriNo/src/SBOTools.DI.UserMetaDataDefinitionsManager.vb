@@ -35,6 +35,7 @@ Partial Public Class SBOTools
                     End If
                 End If
 
+                Try
                 If UseB1ProgBar Then
                     b1bar = SBOapp.StatusBar.CreateProgressBar("Mise à jour de la structure de la base de données...", NbTransactions, False)
                 End If
@@ -162,7 +163,8 @@ Partial Public Class SBOTools
                     If pWinFormProgressBar IsNot Nothing Then pWinFormProgressBar.Value = CountTransactions
                 Next
 
-                If UseB1ProgBar Then
+                Finally
+                If b1bar IsNot Nothing Then
                     b1bar.Stop()
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(b1bar)
                 End If
@@ -172,6 +174,7 @@ Partial Public Class SBOTools
                         SBOapp.MetadataAutoRefresh = oldMetadataAutoRefresh
                     End If
                 End If
+                End Try
 
             End Sub
 
@@ -263,6 +266,7 @@ Partial Public Class SBOTools
                             Return CStr(RunQuery_Tb.Fields.Item(0).Value)
                         End If
                     Else
+                        If RunQuery_ADOTb.State <> ADODB.ObjectStateEnum.adStateClosed Then RunQuery_ADOTb.Close()
                         RunQuery_ADOTb.Open(pReqSql, RunQuery_ADOcnSBO)
                         If RunQuery_ADOTb.EOF Then
                             Return ""
