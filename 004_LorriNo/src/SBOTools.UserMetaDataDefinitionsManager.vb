@@ -183,7 +183,7 @@ Partial Public Class SBOTools
             ''' </summary>
             Public Sub LoadDefs(pFileName As String)
 
-                Dim rstream As New StreamReader(pFileName, System.Text.Encoding.UTF8)
+                Using rstream As New StreamReader(pFileName, System.Text.Encoding.UTF8)
                 Dim line() As String
                 Dim colFields As Hashtable = Nothing
 
@@ -292,7 +292,7 @@ Partial Public Class SBOTools
                         End Select
                     End If
                 Loop
-                rstream.Close()
+                End Using
 
             End Sub
 
@@ -352,6 +352,7 @@ Partial Public Class SBOTools
                                 ' markers, the form both the check below and the fallback rely on.
                                 pStrFields = lrsInfos.GetAsXML.Replace("/>", ">")
                             Catch ex As Exception
+                                pStrFields = ""
                                 For J = 0 To lrsInfos.Fields.Count - 1
                                     pStrFields = pStrFields & "<" & lrsInfos.Fields.Item(J).Name & ">"
                                 Next
@@ -391,7 +392,7 @@ Partial Public Class SBOTools
             ''' </summary>
             Public Function GetUserConfirmation(Optional pExitAddOnIfNot As Boolean = False) As Boolean
 
-                Dim frm As New frmConfirmeMetaData
+                Using frm As New frmConfirmeMetaData
 
                 For Each strTable As String In ColTablesToCreate
                     frm.lvElts.Items.Add("Table").SubItems.Add(strTable)
@@ -421,6 +422,7 @@ Partial Public Class SBOTools
                 End If
 
                 Return (frm.Result = MsgBoxResult.Ok)
+                End Using
 
             End Function
 
