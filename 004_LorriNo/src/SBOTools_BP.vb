@@ -89,8 +89,8 @@ Partial Public Class SBOTools
                     LastErrorNum = 0
 
 
-                    ' Exceptions in this block are swallowed. Only a non-zero LastErrorNum stops
-                    ' the loop.
+                    ' Exceptions in this block are recorded in LastErrorNum. Only a non-zero
+                    ' LastErrorNum stops the loop.
                     Try
 
                         ' Each processed sub-object is added here so the final main-field copy
@@ -186,6 +186,8 @@ Partial Public Class SBOTools
 
 
                     Catch exc As Exception
+                        LastErrorNum = -1
+                        LastErrorString = "Une exception s'est produite lors de la copie du sous objet " & propBP1.Name & " : " & exc.Message
 
                     End Try
 
