@@ -39,16 +39,20 @@ Partial Public Class SBOTools
                     ' Keyed by contract number, so a contract listed twice for this card raises an
                     ' exception on Add and ends in the Catch.
                     mBackup.colContractID.Add(ObjRs.Fields.Item(0).Value, ObjRs.Fields.Item(0).Value.ToString)
-                    ' Returning here skips storing the backup, so contracts unlinked earlier in
-                    ' this loop are not recorded for relinking.
+                    ' On failure, the contracts unlinked earlier in this loop are recorded for
+                    ' relinking before returning.
                     If Not UnLinkServiceContract(ObjRs.Fields.Item(0).Value) Then
+                        mBackup.colContractID.Remove(ObjRs.Fields.Item(0).Value.ToString)
+                        If mBackup.colContractID.Count > 0 Then colBackupLinkCustomerEquipmentCard.Add(mBackup, pInsID.ToString)
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(ObjRs)
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(objContract)
                         Return False
                     End If
                 End If
                 ObjRs.MoveNext()
             End While
 
-            ' Stored only after every contract is unlinked. If an entry already exists for this
+            ' Stored here once every contract is unlinked. If an entry already exists for this
             ' card, the exception is raised here, after the unlinking is done.
             colBackupLinkCustomerEquipmentCard.Add(mBackup, pInsID.ToString)
             AddLog("SBOTools:UnLinkCustomerEquipmentCard(" & pInsID.ToString & ") Ok", 5)
@@ -155,6 +159,8 @@ Partial Public Class SBOTools
             ' code. Callers must test the empty return, not the number.
             LastErrorNum = 0
             LastErrorString = "Devis " & pDocEntry & " inaccessible."
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(objQuote)
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(objNewQuote)
             Return ""
         End If
 
@@ -167,18 +173,18 @@ Partial Public Class SBOTools
         If Not pForceNouveauDevis Then
             If mMemeClient Then
                 If pNewSouche = -1 OrElse pNewSouche = objQuote.Series Then
-                    ' These dates, like the ship-to, are saved only when pShipTo is given. With
-                    ' "<N/A>" no Update runs and the existing DocEntry is returned as it was. On
-                    ' this path the first custom field is also written only together with a
-                    ' ship-to.
+                    ' These dates, the ship-to and the custom fields are saved by one Update,
+                    ' which runs only when at least one of them is requested. Otherwise the
+                    ' existing DocEntry is returned as it was.
                     If pInitDate Then
                         objQuote.DocDate = VB.Now
                         objQuote.DocDueDate = VB.Now
                         objQuote.TaxDate = VB.Now
                     End If
-                    If pShipTo <> "<N/A>" Then
-                        objQuote.ShipToCode = pShipTo
+                    If pShipTo <> "<N/A>" OrElse pInitDate OrElse pUDFname <> "" OrElse pUDF2name <> "" Then
+                        If pShipTo <> "<N/A>" Then objQuote.ShipToCode = pShipTo
                         If pUDFname <> "" Then objQuote.UserFields.Fields.Item(pUDFname).Value = pUDFvalue
+                        If pUDF2name <> "" Then objQuote.UserFields.Fields.Item(pUDF2name).Value = pUDF2value
                         If objQuote.Update <> 0 Then
                             SBOTools.SBOcomp.GetLastError(SBOTools.LastErrorNum, SBOTools.LastErrorString)
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objQuote)
@@ -350,12 +356,12 @@ Partial Public Class SBOTools
             Return ""
         End If
 
-        ' On this path the sales person and payment method are always kept when the customer
-        ' changes.
+        ' The keep flags decide whether the sales person and payment method are kept when the
+        ' customer changes.
         mstring = QuotationSuperUpdate_ByDocEntry(ObjRs.Fields.Item("DocEntry").Value.ToString() _
                                                   , pNewCardCode _
-                                                  , True _
-                                                  , True _
+                                                  , pKeepSalesPerson _
+                                                  , pKeepPaymentMethod _
                                                   , pShipTo _
                                                   , pUDFname _
                                                   , pUDFvalue _
@@ -409,6 +415,8 @@ Partial Public Class SBOTools
             ' callers must test the empty return.
             LastErrorNum = 0
             LastErrorString = "Devis " & pDocEntry & " inaccessible."
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(objQuote)
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(objNewQuote)
             Return ""
         End If
 
@@ -515,9 +523,9 @@ Partial Public Class SBOTools
         Try
             ObjRs = SBOTools.SBOcomp.GetBusinessObject(SAP.BoObjectTypes.BoRecordset)
             ' Sets the next key to one past the largest ContractID: with 57 as the largest,
-            ' AutoKey becomes 58. With no contracts, MAX gives NULL and AutoKey is set to NULL.
+            ' AutoKey becomes 58. With no contracts, MAX gives NULL and AutoKey keeps its value.
             ' Only the row with ObjectCode '190' is touched.
-            ObjRs.DoQuery("UPDATE ""ONNM"" SET ""AutoKey""=(SELECT MAX(""ContractID"")+1 FROM ""OCTR"") WHERE ""ObjectCode""='190'")
+            ObjRs.DoQuery("UPDATE ""ONNM"" SET ""AutoKey""=COALESCE((SELECT MAX(""ContractID"")+1 FROM ""OCTR""), ""AutoKey"") WHERE ""ObjectCode""='190'")
             ' On success, LastErrorNum and LastErrorString keep their previous values.
             CorrectServiceContractNextKey = True
             System.Runtime.InteropServices.Marshal.ReleaseComObject(ObjRs)
