@@ -331,6 +331,9 @@ Public Class LorriNoUITests
         oDoc.Lines.BatchNumbers.BatchNumber = "LOT1" : oDoc.Lines.BatchNumbers.Quantity = "2"
         oDoc.Lines.Add()
         oDoc.Lines.SetProp("ItemCode", "A2") : oDoc.Lines.SetProp("Quantity", "1")
+        ' a deleted line leaves the line before it current
+        oDoc.Lines.Add() : oDoc.Lines.SetProp("ItemCode", "A3") : oDoc.Lines.Delete()
+        Assert.Equal("A2", oDoc.Lines.GetProp("ItemCode"))
         oDoc.Expenses.ExpenseCode = 1 : oDoc.Expenses.LineTotal = 12.5
         Assert.Equal(0, oDoc.Add())
         Dim sEntry As String = SBOTools.SBOcomp.GetNewObjectKey

@@ -94,6 +94,7 @@ Public Class XMLHelper
                 XMLDoc.SelectSingleNode("/BOM/BO").AppendChild(XMLDoc.CreateNode(Xml.XmlNodeType.Element, "BatchNumbers", ""))
             End If
             Lines_BatchNumbers = New clsGlobalBatchNumbers(Me)
+            Lines.GlobalBatchNumbers = Lines_BatchNumbers
         End Sub
 
         ''' <summary>
@@ -318,13 +319,16 @@ Public Class XMLHelper
             ' quantities just copied into NewDoc.
             If CorrigeDoc(NewDoc) Then ToUpdate = True
 
-            If ToUpdate Then
-                AddLog(My.Application.Info.ProductName & " : SBOTools : XMLHelper.clsDocument : VerifUpdate : Adresses ou quantités incorrectes. Correction automatique.", AddLogLevels.Warning)
-                If NewDoc.Update <> 0 Then
-                    Throw New Exception("Document enregistré, mais adresses ou quantités incorrectes et la correction automatique a échouée !" & vbNewLine & "Veuillez corriger manuellement l'adresse dans SAP Business One." & vbNewLine & vbNewLine & "Détail=" & SBOcomp.GetLastErrorDescription)
+            Try
+                If ToUpdate Then
+                    AddLog(My.Application.Info.ProductName & " : SBOTools : XMLHelper.clsDocument : VerifUpdate : Adresses ou quantités incorrectes. Correction automatique.", AddLogLevels.Warning)
+                    If NewDoc.Update <> 0 Then
+                        Throw New Exception("Document enregistré, mais adresses ou quantités incorrectes et la correction automatique a échouée !" & vbNewLine & "Veuillez corriger manuellement l'adresse dans SAP Business One." & vbNewLine & vbNewLine & "Détail=" & SBOcomp.GetLastErrorDescription)
+                    End If
                 End If
-            End If
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
+            Finally
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(NewDoc)
+            End Try
         End Sub
         ''' <summary>
         ''' Only lines whose U_IXVINOR_BDT_TYPE is "std" or "alt" are compared. Values are compared
@@ -491,6 +495,7 @@ Public Class XMLHelper
         ''' relevance flag, so CorrigeDoc ignores them until they are set again.
         ''' </summary>
         Public Function GetByKey(pDocEntry As Integer) As Boolean
+            Dispose()
             oDoc = SBOcomp.GetBusinessObject(DocType)
             GetByKey = oDoc.GetByKey(pDocEntry)
             If GetByKey Then
@@ -502,7 +507,7 @@ Public Class XMLHelper
                 _DocEntry = pDocEntry
                 InitObjetsFromXML()
             Else
-                oDoc = Nothing
+                Dispose()
             End If
         End Function
         ''' <summary>
@@ -966,6 +971,7 @@ Public Class XMLHelper
             ' For example, with 3 rows, deleting index 2 moves CurrentLine to 1. Deleting index 0
             ' keeps 0, which is now the former second row.
             CurrentLine = CInt(Min(_CurrentLine, Count() - 1))
+            _Row = _Rows.SelectNodes("row").Item(_CurrentLine)
         End Sub
 
         Public Overridable Sub SetCurrentLine(ByVal pIndex As Integer)
