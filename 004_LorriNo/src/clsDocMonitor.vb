@@ -221,7 +221,7 @@ Partial Public Class clsDocMonitor
             ' Type of the UDF. string, numeric, float, date, memo 
             oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             ' The Size of the UDF 
-            oUserFieldsMD.Size = 250
+            oUserFieldsMD.EditSize = 250
             ' Add the UDF to the table.
             If oUserFieldsMD.Add <> 0 Then
                 Throw New Exception("Impossible de créer le champ 'FirstSeen' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
@@ -242,7 +242,7 @@ Partial Public Class clsDocMonitor
             ' Type of the UDF. string, numeric, float, date, memo 
             oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             ' The Size of the UDF 
-            oUserFieldsMD.Size = 250
+            oUserFieldsMD.EditSize = 250
             ' Add the UDF to the table.
             If oUserFieldsMD.Add <> 0 Then
                 Throw New Exception("Impossible de créer le champ 'LastSeen' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
@@ -294,7 +294,7 @@ Partial Public Class clsDocMonitor
                 ' the insert fail.
                 Dim ReqSql As String = "begin tran" & vbCrLf &
                                         "declare @NextCode as varchar(8) ;" & vbCrLf &
-                                        "select @NextCode=cast(coalesce(Max(cast(Code as int)),0)+1 as varchar(8)) " & "FROM [@IXVINOR_DocOuverts] updlock ; " & vbCrLf &
+                                        "select @NextCode=cast(coalesce(Max(cast(Code as int)),0)+1 as varchar(8)) " & "FROM [@IXVINOR_DocOuverts] with (updlock, holdlock) ; " & vbCrLf &
                                         "select @NextCode=stuff('00000000',9-len(@NextCode),len(@NextCode),@NextCode) ; " & vbCrLf &
                                         "insert into [@IXVINOR_DocOuverts] (Code,Name, U_AppName, U_HostName," &
                                         "U_ProcessID, U_LoginWin, U_LoginSBO, U_Series, U_DocNum, U_FirstSeen, U_LastSeen) VALUES (@NextCode, @NextCode" &
@@ -377,11 +377,12 @@ Partial Public Class clsDocMonitor
     End Sub
 
     ''' <summary>
-    ''' Deletes every row carrying this process ID. An empty pOnlyAppName matches all applications.
+    ''' Deletes every row carrying this process ID on this workstation. An empty pOnlyAppName matches all applications.
     ''' </summary>
     Public Shared Sub ClearForProcess(pID As Long, Optional pOnlyAppName As String = "")
         If Enabled Then
-            Dim ReqSql As String = "DELETE FROM ""@IXVINOR_DOCOUVERTS"" WHERE ""U_ProcessID""='" & pID.ToString() & "'"
+            Dim ReqSql As String = "DELETE FROM ""@IXVINOR_DOCOUVERTS"" WHERE ""U_ProcessID""='" & pID.ToString() & "'" &
+                                   " AND ""U_HostName""='" & Objets.StrClean(System.Environment.MachineName, False) & "'"
             If pOnlyAppName <> "" Then
                 ReqSql = ReqSql & " AND ""U_AppName""='" & Objets.StrClean(pOnlyAppName, False) & "'"
             End If
@@ -445,6 +446,7 @@ Partial Public Class clsDocMonitor
                     End If
                     oRs.MoveNext()
                 End While
+                oRs.Close()
             Else
                 Dim oRs As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRs.DoQuery(ReqSql)
@@ -563,6 +565,7 @@ Partial Public Class clsDocMonitor
                 If UseADOcnx Then
                     Dim oRs As New ADODB.Recordset()
                     oRs.Open(ReqSql, ADOcnx)
+                    Try
                     If oRs.EOF Then
                         Return ""
                     Else
@@ -571,10 +574,14 @@ Partial Public Class clsDocMonitor
                            " avec le login '" + oRs.Fields("U_LoginSBO").Value +
                            "' sur le poste '" + oRs.Fields("U_HostName").Value + "'"
                     End If
+                    Finally
+                        oRs.Close()
+                    End Try
                 Else
                     If SBOcomp Is Nothing Then SBOcomp = SBOTools.SBOcomp
                     Dim oRs As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                     oRs.DoQuery(ReqSql)
+                    Try
                     If oRs.EoF Then
                         Return ""
                     Else
@@ -583,6 +590,9 @@ Partial Public Class clsDocMonitor
                            " avec le login '" + oRs.Fields.Item("U_LoginSBO").Value +
                            "' sur le poste '" + oRs.Fields.Item("U_HostName").Value + "'"
                     End If
+                    Finally
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+                    End Try
                 End If
             End If
         Else
