@@ -120,7 +120,7 @@ Public Class clsEcotaxe
                         ' Same size as the object's Code column, so any rule code fits in the
                         ' item field.
                         oUDF.Size = ColumnSize(ADO.ADOcnSBO, SBOcomp.CompanyDB, "@OPT1_ECOTAXE", "Code", SBOcomp.DbServerType)
-                        ' The link to the object is set only above version 920000; older
+                        ' The link to the object is set only above version 920000; other
                         ' versions get the manual warning below instead.
                         If SBOcomp.Version > 920000 Then oUDF.LinkedUDO = "OPT1_ECOTAXE"
                         If oUDF.Add <> 0 Then Throw New Exception("Impossible de créer le champ '" & CategoryFMS & i.ToString & "' pour la table 'OITM' : " & SBOcomp.GetLastErrorDescription)
@@ -130,7 +130,7 @@ Public Class clsEcotaxe
                     End If
                 Next
 
-                If MetaDataModified AndAlso SBOcomp.Version < 920000 Then
+                If MetaDataModified AndAlso SBOcomp.Version <= 920000 Then
                     'Si ADDON et V5 B1 : L'ajout de OITM.U_OPT1_Ecotaxe1 (2 et 3) n'est pas initié
                     IXVINOR_ClassLib.frmMessageBoxOO.ShowMsg("ATTENTION : Pour les ZUs OITM.U_OPT1_Ecotaxe1 (2 et 3), vous devez faire le lien avec l'UDO OPT1_ECOTAXE", 1, "OK", Nothing, Nothing, "Installation manuelle", IXVINOR_ClassLib.frmMessageBoxOO.en_TypeMsg.Warning)
                 End If
@@ -148,6 +148,7 @@ Public Class clsEcotaxe
     Public Shared Function CheckInstallUDO() As Boolean
 
         Try
+            Dim MetaDataModified As Boolean = False
             Dim oUDO As UserObjectsMD
             oUDO = CType(SBOcomp.GetBusinessObject(BoObjectTypes.oUserObjectsMD), UserObjectsMD)
 
@@ -168,6 +169,7 @@ Public Class clsEcotaxe
                 oUDO = CType(SBOcomp.GetBusinessObjectFromXML(xml.InnerXml, 0), UserObjectsMD)
 
                 If oUDO.Add <> 0 Then Throw New Exception("Impossible de créer l'UDO OPT1_ECOTAXE : " & SBOcomp.GetLastErrorDescription)
+                MetaDataModified = True
             End If
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oUDO)
             oUDO = Nothing
@@ -185,6 +187,8 @@ Public Class clsEcotaxe
             If CheckFormatedSearch(CategoryFMS, s, My.Resources.resEcotaxes.FMS_UDOExpnsName, "UDO_FT_OPT1_ECOTAXE", "19_U_E", "-1", Nothing, True) <> 0 Then
                 Throw New Exception("Erreur sur " & s & " : " & SBOcomp.GetLastErrorDescription)
             End If
+
+            Return MetaDataModified
 
         Catch ex As Exception
             Throw New Exception("Erreur lors de l'installation de l'UDO : " & ex.Message & vbNewLine & ex.StackTrace, ex)
@@ -402,7 +406,7 @@ Public Class clsEcotaxe
                     'Si version < VELSAVIO X, pas d'option PriceType F dans les paramètres de la fonction, donc utilisation de la version actuelle
                     Dim strDef = ADOTools.ObjectDefinition(pADOComp, SBOcomp.CompanyDB, ObjName, SBOcomp.DbServerType)
                     sOldFunctionName = ObjName & "_" & Format(Now, "yyyyMMdd")
-                    pADOComp.Execute(strDef.Replace(ObjName, ObjName & "_" & Format(Now, "yyyyMMdd")).Replace(sNewFunctionName, sOldFunctionName))
+                    pADOComp.Execute(strDef.Replace(ObjName, sOldFunctionName))
                     ADOTools.DropFunction(pADOComp, SBOcomp.CompanyDB, ObjName, ADOTools.en_DataServerTypes.adscMSSQL2000orOLDER)
                     pADOComp.Execute(IIf(IsB1HVersion, My.Resources.resEcotaxes.SQL_fnGetUnitPrice_HANA, My.Resources.resEcotaxes.SQL_fnGetUnitPrice_MSSQL))
                 End If
