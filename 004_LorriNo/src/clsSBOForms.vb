@@ -209,7 +209,7 @@ Public MustInherit Class clsSBOForms
 			If KeyField <> "Code" Then pCode = SBOTools.GetSelect("SELECT ""Code"" FROM ""@" & UserTable & """ WHERE ""U_" & KeyField & """='" & StrClean(pCode, False) & "'")
 
 			If Not tb.GetByKey(pCode) Then
-				Throw New Exception("Impossible d'accéder à l'enregistrement " & pKeyVal & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
+				Throw New Exception("Impossible d'accéder à l'enregistrement " & If(pKeyVal <> "", pKeyVal, ds.Item(KeyField).ValueEx) & " : " & SBOTools.SBOcomp.GetLastErrorDescription)
 			End If
 			CheckhtChampsTable()
 			' The freeze is released only after OnAutoManageLoad, so the subclass can adjust the
