@@ -25,7 +25,9 @@ Public Class frmEcotaxePromptManagement
 #Region "Methods"
     Private Sub bOK_Click(sender As Object, e As EventArgs) Handles bOK.Click
         ' The item is an enum name from the list, so Parse maps it back to its value.
-        _ReturnValue = System.Enum.Parse(GetType(clsEcotaxe.en_EcotaxeManagement), cb_EcotaxeManagement.SelectedItem)
+        If cb_EcotaxeManagement.SelectedItem IsNot Nothing Then
+            _ReturnValue = System.Enum.Parse(GetType(clsEcotaxe.en_EcotaxeManagement), cb_EcotaxeManagement.SelectedItem)
+        End If
 
         Me.Close()
     End Sub
