@@ -90,7 +90,7 @@ Public Class frmSearch
             .Add("Like", "Contient")
         End With
 
-        CType(Form.Items.Item("cMethode").Specific, SAPbouiCOM.ComboBox).Select(LocalGetSetting(My.Application.Info.ProductName, "Search", "LastMet", "Egale"), BoSearchKey.psk_Index)
+        CType(Form.Items.Item("cMethode").Specific, SAPbouiCOM.ComboBox).Select(LocalGetSetting(My.Application.Info.ProductName, "Search", "LastMet", "Egale"), BoSearchKey.psk_ByValue)
         ' The default of "" means no column is preselected.
         Dim LastCol As String = CStr(LocalGetSetting(My.Application.Info.ProductName, "Search", "LastCol", ""))
 
@@ -108,7 +108,7 @@ Public Class frmSearch
                     ColUids.Add(col.UniqueID, col.Type)
                     CType(Form.Items.Item("cColUid").Specific, SAPbouiCOM.ComboBox).ValidValues.Add(col.UniqueID, col.TitleObject.Caption)
                     If LastCol = col.UniqueID Then
-                        CType(Form.Items.Item("cColUid").Specific, SAPbouiCOM.ComboBox).Select(col.UniqueID, BoSearchKey.psk_Index)
+                        CType(Form.Items.Item("cColUid").Specific, SAPbouiCOM.ComboBox).Select(col.UniqueID, BoSearchKey.psk_ByValue)
                     End If
 
                 End If
