@@ -50,6 +50,7 @@ Public Class frmSelect
         Set(value As String)
             _SQL_Select = value
             _multiselect = multiSelect
+            _Adocn = pAdocn
             sboform.Freeze(True)
             If Not pAdocn Is Nothing Then
                 Dim sbo_dt As New SBOTools.UI.DataTable(ZeGrid.DataTable)
@@ -83,7 +84,7 @@ Public Class frmSelect
                     ' With Fin, "SELECT CardCode FROM OCRD" becomes: Select *, 'N' as
                     ' "Sélectionné" from(SELECT CardCode FROM OCRD)V. The nested call already
                     ' applied the settings below, hence the Exit.
-                    SQL_Select(True) = "Select " & IIf(SelectColumnPosition = ColumnPosition.Debut, "'N' as ""Sélectionné"", *", "*, 'N' as ""Sélectionné""") & " from(" & value & ")V"
+                    SQL_Select(True, pAdocn) = "Select " & IIf(SelectColumnPosition = ColumnPosition.Debut, "'N' as ""Sélectionné"", *", "*, 'N' as ""Sélectionné""") & " from(" & value & ")V"
                     Exit Property
                 End If
             End If
@@ -266,6 +267,7 @@ Public Class frmSelect
                                         Exit Sub
                                     End If
                                     newEv.sboform.Freeze(True)
+                                    Try
                                     ' Clicking the same column again flips the direction; a new
                                     ' column starts ascending.
                                     If newEv.lastorderby = pevent.ColUID Then
@@ -276,6 +278,15 @@ Public Class frmSelect
                                     End If
 
 
+                                    ' Ticked rows are remembered by key so they can be ticked again after the query.
+                                    Dim keptKeys As New Collection
+                                    If newEv._multiselect Then
+                                        For i As Integer = 0 To newEv.ZeGrid.DataTable.Rows.Count - 1
+                                            If newEv.ZeGrid.DataTable.GetValue("Sélectionné", i).ToString = "Y" Then
+                                                keptKeys.Add(newEv.ZeGrid.DataTable.GetValue(newEv.KeyColumn, i))
+                                            End If
+                                        Next
+                                    End If
                                     If Not newEv._Adocn Is Nothing Then
                                         Dim sbo_dt As New SBOTools.UI.DataTable(newEv.ZeGrid.DataTable)
                                         ' Sorting re-runs the stored query with ORDER BY on the
@@ -301,6 +312,13 @@ Public Class frmSelect
                                             mycol.Editable = False
                                         End If
                                     Next
+                                    For Each keptKey As Object In keptKeys
+                                        newEv.AddSelectedValue(keptKey)
+                                    Next
+                                    Catch
+                                        newEv.sboform.Freeze(False)
+                                        Throw
+                                    End Try
                                 End If
 
 
