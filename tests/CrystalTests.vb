@@ -75,6 +75,15 @@ Query=SELECT ""Name"" FROM ""OCPR"" WHERE ""CardCode"" LIKE {?CardType} || '%'"
         Assert.Contains("42", sContent)
     End Sub
 
+    <Fact>
+    Public Sub ExportToABareFileNameWritesInTheCurrentFolder()
+        Dim oRpt As ICrystalReport = Load("Title=Facture")
+        Dim sName As String = "facture_" & Guid.NewGuid.ToString("N") & ".pdf"
+        oRpt.ExportToFile(sName)
+        Assert.True(File.Exists(sName))
+        File.Delete(sName)
+    End Sub
+
     <Theory>
     <InlineData("facture.csv")>
     <InlineData("facture.xlsx")>

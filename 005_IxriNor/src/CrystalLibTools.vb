@@ -194,7 +194,7 @@ Public Class CrystalLibTools
             End If
 
             Try
-                Dim frmCRV As New frmCRWViewer
+                Using frmCRV As New frmCRWViewer
                 frmCRV.AppName = AppName
                 frmCRV.QuantiteCopie = pQtCopy
                 frmCRV.Text = IIf(report.SummaryInfo.ReportTitle = "", report.FileName, report.SummaryInfo.ReportTitle)
@@ -216,6 +216,7 @@ Public Class CrystalLibTools
                     ' of showing the "no data" message.
                     frmCRV.ShowDialog()
                 End Try
+                End Using
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Exclamation)
             End Try
@@ -266,9 +267,9 @@ Public Class CrystalLibTools
 
             AddLog("Export du rapport """ & report.FileName & """ vers le fichier """ & pExportFileName & """", 5)
             ' The directory is everything before the last "/" or "\". A bare file name with no
-            ' separator makes LastIndexOfAny return -1, and Substring then throws.
-            Dim pRep As String = pExportFileName.Substring(0, pExportFileName.LastIndexOfAny("/\"))
-            If Not My.Computer.FileSystem.DirectoryExists(pRep) Then My.Computer.FileSystem.CreateDirectory(pRep)
+            ' separator gives an empty directory, and the file is written to the current directory.
+            Dim pRep As String = pExportFileName.Substring(0, Math.Max(0, pExportFileName.LastIndexOfAny("/\")))
+            If pRep <> "" AndAlso Not My.Computer.FileSystem.DirectoryExists(pRep) Then My.Computer.FileSystem.CreateDirectory(pRep)
             ' The extension is the text after the last dot, compared in lower case. For
             ' example, "C:\out\a.b.PDF" gives "pdf". A name without a dot yields the whole
             ' path, which then falls into the unsupported case.
@@ -398,10 +399,10 @@ Public Class CrystalLibTools
                     If _replaceConType = ICrystalDefinition.ICrystalReport.en_ReplaceConType.all OrElse (_replaceConType = ICrystalDefinition.ICrystalReport.en_ReplaceConType.opti1 And c.ServerName.ToUpper().StartsWith("DRIVER=")) OrElse (_replaceConType = ICrystalDefinition.ICrystalReport.en_ReplaceConType.sld1 And Not c.ServerName.ToUpper().StartsWith("DRIVER=")) Then
                         ' An empty server or database keeps the value already stored in the
                         ' report connection.
-                        If Server = "" Then Server = c.ServerName
-                        If Db = "" Then Db = c.DatabaseName
+                        Dim cServer As String = If(Server = "", c.ServerName, Server)
+                        Dim cDb As String = If(Db = "", c.DatabaseName, Db)
                         If UseTrusted Then
-                            c.SetConnection(Server, Db, True)
+                            c.SetConnection(cServer, cDb, True)
                         Else
                             ' Credentials are applied only when both login and password are
                             ' non-empty. Otherwise the connection is set without integrated
@@ -409,9 +410,9 @@ Public Class CrystalLibTools
                             If Login <> "" AndAlso Pass <> "" Then
                                 'ajout seulement dans le cas de l'authentification ODBC et si oui connexion SaP il convient de redemander une autentificaiton
                                 If pMode = ICrystalDefinition.ICrystalReport.en_ModeCnx.ODBC Then c.IntegratedSecurity = False
-                                c.SetConnection(Server, Db, Login, Pass)
+                                c.SetConnection(cServer, cDb, Login, Pass)
                             Else
-                                c.SetConnection(Server, Db, False)
+                                c.SetConnection(cServer, cDb, False)
                             End If
                         End If
                     End If
