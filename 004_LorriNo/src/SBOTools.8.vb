@@ -15,7 +15,7 @@ Partial Public Class SBOTools
                  Optional ByVal pConcordanceDstReverse As System.Collections.Hashtable = Nothing) As Boolean
 
         Try
-            Dim type__1 As Type
+            Dim oType As Type
             Dim oProp As System.Reflection.PropertyInfo
             Dim values As Object = New Object
 
@@ -39,25 +39,25 @@ Partial Public Class SBOTools
             If pConcordanceDstReverse Is Nothing Then pConcordanceDstReverse = New System.Collections.Hashtable
 
             ' bind type
-            type__1 = Type.GetType("SAPbobsCOM." + pTypeObjSBO + ",Interop.SAPbobsCOM", False, True)
+            oType = Type.GetType("SAPbobsCOM." + pTypeObjSBO + ",Interop.SAPbobsCOM", False, True)
             ' Types with no Count property are compared as single objects, property by property.
             ' Types with Count are line collections and go to the Else branch. If the type name
             ' does not resolve, GetType returns Nothing, the call here throws, and the outer
             ' handler returns False.
-            If type__1.GetInterface("I" + pTypeObjSBO).GetProperty("Count") Is Nothing Then
-                For Each oProp In type__1.GetInterface("I" + pTypeObjSBO).GetProperties
+            If oType.GetInterface("I" + pTypeObjSBO).GetProperty("Count") Is Nothing Then
+                For Each oProp In oType.GetInterface("I" + pTypeObjSBO).GetProperties
                     ' "Properties" is an indexed property, read here for indices 1 through 64 on
                     ' both objects.
                     If oProp.Name = "Properties" AndAlso Not exclusions.Contains(oProp.Name) Then
                         For i As Integer = 1 To 64
                             values = New Object(0) {}
                             values(0) = i
-                            If type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, values) <> type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, values) Then
+                            If oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, values) <> oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, values) Then
                                 ' This pattern repeats throughout. With a log writer, each
                                 ' difference is written and comparison continues. Without one, the
                                 ' first difference ends the call with False.
                                 If ofileLog IsNot Nothing Then
-                                    ofileLog.WriteLine(oProp.Name & "(" & i.ToString & ");'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, values).ToString.Replace(vbCr, " ") & "';'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, values).ToString.Replace(vbCr, " ") & "'")
+                                    ofileLog.WriteLine(oProp.Name & "(" & i.ToString & ");'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, values).ToString.Replace(vbCr, " ") & "';'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, values).ToString.Replace(vbCr, " ") & "'")
                                     compareresult = False
                                 Else
                                     Return False
@@ -76,8 +76,8 @@ Partial Public Class SBOTools
                         ' sub-object is swallowed, and that property is left out of the result.
                         If oProp.Name <> "Browser" AndAlso Not exclusions.Contains(oProp.Name) Then
                             Try
-                                Dim ObjectSource = type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing)
-                                Dim ObjectDest = type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing)
+                                Dim ObjectSource = oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing)
+                                Dim ObjectDest = oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing)
                                 If Not CompareSboObjectFromAnother(ObjectSource, ObjectDest, oProp.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst, pConcordanceDstReverse) Then
                                     If ofileLog IsNot Nothing Then
                                         compareresult = False
@@ -94,9 +94,9 @@ Partial Public Class SBOTools
                             ' The mapping is used only when all three tables have an entry under
                             ' this property name. Otherwise the raw values are compared directly.
                             If pConcordanceSrc(oProp.Name) Is Nothing OrElse pConcordanceDst(oProp.Name) Is Nothing OrElse pConcordanceDstReverse(oProp.Name) Is Nothing Then
-                                If type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing) <> type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing) Then
+                                If oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing) <> oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing) Then
                                     If ofileLog IsNot Nothing Then
-                                        ofileLog.WriteLine(oProp.Name & ";" & "'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString.Replace(vbCr, " ") & "';" & "'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "'")
+                                        ofileLog.WriteLine(oProp.Name & ";" & "'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString.Replace(vbCr, " ") & "';" & "'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "'")
                                         compareresult = False
                                     Else
                                         Return False
@@ -112,16 +112,16 @@ Partial Public Class SBOTools
                                 oconcordanceFld = CType(pConcordanceSrc(oProp.Name), Collections.Hashtable)
                                 oconcordanceFldDst = CType(pConcordanceDst(oProp.Name), Collections.Hashtable)
                                 oconcordanceFldDstReverse = CType(pConcordanceDstReverse(oProp.Name), Collections.Hashtable)
-                                key = oconcordanceFld(type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString)
-                                key_Reverse = oconcordanceFldDstReverse(type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString)
+                                key = oconcordanceFld(oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString)
+                                key_Reverse = oconcordanceFldDstReverse(oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString)
                                 OBJvalDst = If(key Is Nothing, Nothing, oconcordanceFldDst(key))
                                 ' If the source key has no entry in the destination table, that
                                 ' counts as a difference and is reported as "Index introuvable".
                                 If OBJvalDst IsNot Nothing Then
-                                    If type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString = OBJvalDst.ToString Then
+                                    If oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString = OBJvalDst.ToString Then
                                     Else
                                         If ofileLog IsNot Nothing Then
-                                            ofileLog.WriteLine(oProp.Name & ";" & "'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString.Replace(vbCr, " ") & "' (" & key & ");" & "'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "' (" & key_Reverse & ");" & "'")
+                                            ofileLog.WriteLine(oProp.Name & ";" & "'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString.Replace(vbCr, " ") & "' (" & key & ");" & "'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "' (" & key_Reverse & ");" & "'")
                                             compareresult = False
                                         Else
                                             Return False
@@ -145,7 +145,7 @@ Partial Public Class SBOTools
                 ' User-field collections (type names ending in "Fields") are compared in the Else
                 ' branch, field by field by name instead of by line.
                 If Not pTypeObjSBO.EndsWith("Fields") Then
-                    If type__1.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectSource, Nothing) <> type__1.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectDest, Nothing) Then
+                    If oType.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectSource, Nothing) <> oType.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectDest, Nothing) Then
                         If ofileLog IsNot Nothing Then
                             ofileLog.WriteLine(pTypeObjSBO & ";" & "nombre d'éléments différents" & ";" & "nombre d'éléments différents")
                             compareresult = False
@@ -154,15 +154,15 @@ Partial Public Class SBOTools
                         End If
                         Return False
                     End If
-                    For no_line As Integer = 1 To CType(type__1.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectSource, Nothing), Integer)
+                    For no_line As Integer = 1 To CType(oType.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectSource, Nothing), Integer)
                         values = New Object
                         values = New Object(0) {}
                         values(0) = no_line - 1
-                        type__1.GetInterface("I" + pTypeObjSBO).GetMethod("SetCurrentLine").Invoke(pObjectSource, values)
+                        oType.GetInterface("I" + pTypeObjSBO).GetMethod("SetCurrentLine").Invoke(pObjectSource, values)
                         If pTypeObjSBO.EndsWith("Items_Prices") AndAlso pConcordanceSrc("PriceList") IsNot Nothing AndAlso pConcordanceDst("PriceList") IsNot Nothing Then
                             oconcordanceFld = CType(pConcordanceSrc("PriceList"), Collections.Hashtable)
                             oconcordanceFldDst = CType(pConcordanceDst("PriceList"), Collections.Hashtable)
-                            key = oconcordanceFld(type__1.GetInterface("I" + pTypeObjSBO).GetProperty("PriceList").GetValue(pObjectSource, Nothing))
+                            key = oconcordanceFld(oType.GetInterface("I" + pTypeObjSBO).GetProperty("PriceList").GetValue(pObjectSource, Nothing))
                             values(0) = oconcordanceFldDst(key) - 1
                         Else
 
@@ -181,8 +181,8 @@ Partial Public Class SBOTools
                             ' This must come after checkAllLines, because that function moves the
                             ' destination's current line while searching and leaves it on the last
                             ' line it tried.
-                            type__1.GetInterface("I" + pTypeObjSBO).GetMethod("SetCurrentLine").Invoke(pObjectDest, values)
-                            For Each oProp In type__1.GetInterface("I" + pTypeObjSBO).GetProperties
+                            oType.GetInterface("I" + pTypeObjSBO).GetMethod("SetCurrentLine").Invoke(pObjectDest, values)
+                            For Each oProp In oType.GetInterface("I" + pTypeObjSBO).GetProperties
                                 ' Properties typed in SAPbobsCOM, other than the Bo... enums and
                                 ' the enums listed here, are treated as sub-objects and compared
                                 ' by a recursive call. Everything else falls to the writable-value
@@ -197,8 +197,8 @@ Partial Public Class SBOTools
                         oProp.PropertyType.ToString.Substring("SAPbobsCOM.".Length) <> "AssesseeTypeEnum" Then
                                     Try
                                         If Not exclusions.Contains(oProp.Name) Then
-                                            Dim ObjectSource = type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing)
-                                            Dim ObjectDest = type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing)
+                                            Dim ObjectSource = oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing)
+                                            Dim ObjectDest = oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing)
                                             If Not CompareSboObjectFromAnother(ObjectSource, ObjectDest, oProp.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst, pConcordanceDstReverse) Then
                                                 If ofileLog IsNot Nothing Then
                                                     compareresult = False
@@ -213,9 +213,9 @@ Partial Public Class SBOTools
                                 ElseIf oProp.CanWrite AndAlso Not exclusions.Contains(oProp.Name) Then
                                     Try
                                         If pConcordanceSrc(oProp.Name) Is Nothing OrElse pConcordanceDst(oProp.Name) Is Nothing OrElse pConcordanceDstReverse(oProp.Name) Is Nothing Then
-                                            If type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing) <> type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing) Then
+                                            If oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing) <> oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing) Then
                                                 If ofileLog IsNot Nothing Then
-                                                    ofileLog.WriteLine(oProp.Name & " (Ligne " & no_line.ToString & ");" & "'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString.Replace(vbCr, " ") & "';" & "'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "'")
+                                                    ofileLog.WriteLine(oProp.Name & " (Ligne " & no_line.ToString & ");" & "'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString.Replace(vbCr, " ") & "';" & "'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "'")
                                                     compareresult = False
                                                 Else
                                                     Return False
@@ -225,13 +225,13 @@ Partial Public Class SBOTools
                                             oconcordanceFld = CType(pConcordanceSrc(oProp.Name), Collections.Hashtable)
                                             oconcordanceFldDst = CType(pConcordanceDst(oProp.Name), Collections.Hashtable)
                                             oconcordanceFldDstReverse = CType(pConcordanceDstReverse(oProp.Name), Collections.Hashtable)
-                                            key = oconcordanceFld(type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString)
-                                            key_Reverse = oconcordanceFldDstReverse(type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString)
+                                            key = oconcordanceFld(oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString)
+                                            key_Reverse = oconcordanceFldDstReverse(oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString)
                                             OBJvalDst = If(key Is Nothing, Nothing, oconcordanceFldDst(key))
                                             If OBJvalDst IsNot Nothing Then
-                                                If type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString <> OBJvalDst Then
+                                                If oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString <> OBJvalDst Then
                                                     If ofileLog IsNot Nothing Then
-                                                        ofileLog.WriteLine(oProp.Name & " (Ligne " & no_line.ToString & ");" & "'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString & "'(" & key & ");" & "'" & type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "'(" & key_Reverse & ")")
+                                                        ofileLog.WriteLine(oProp.Name & " (Ligne " & no_line.ToString & ");" & "'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing).ToString & "'(" & key & ");" & "'" & oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "'(" & key_Reverse & ")")
                                                         compareresult = False
                                                     Else
                                                         Return False
@@ -268,17 +268,17 @@ Partial Public Class SBOTools
                     ' name, so field order may differ. Only positions up to the destination's
                     ' Count are visited. With 5 source fields and 3 destination fields, source
                     ' fields 4 and 5 are not checked.
-                    For no_line As Integer = 1 To CType(type__1.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectSource, Nothing), Integer)
+                    For no_line As Integer = 1 To CType(oType.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectSource, Nothing), Integer)
                         values = New Object
                         values = New Object(0) {}
                         values(0) = no_line - 1
-                        If type__1.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectDest, Nothing) >= no_line Then
-                            ofield = CType(type__1.GetInterface("I" + pTypeObjSBO).GetMethod("Item").Invoke(pObjectSource, values), SAPbobsCOM.Field)
+                        If oType.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectDest, Nothing) >= no_line Then
+                            ofield = CType(oType.GetInterface("I" + pTypeObjSBO).GetMethod("Item").Invoke(pObjectSource, values), SAPbobsCOM.Field)
                             values = New Object
                             values = New Object(0) {}
                             values(0) = ofield.Name
                             Try
-                                ofieldDst = CType(type__1.GetInterface("I" + pTypeObjSBO).GetMethod("Item").Invoke(pObjectDest, values), SAPbobsCOM.Field)
+                                ofieldDst = CType(oType.GetInterface("I" + pTypeObjSBO).GetMethod("Item").Invoke(pObjectDest, values), SAPbobsCOM.Field)
                                 ' Exclusions are matched against the field name here, not against
                                 ' a property name.
                                 If ofieldDst.Value <> ofield.Value AndAlso Not exclusions.Contains(ofield.Name) Then
@@ -322,27 +322,27 @@ Partial Public Class SBOTools
     ''' not excluded. The destination is left on the last line visited.
     ''' </summary>
     Public Shared Function checkAllLines(ByRef pObjectSource As Object, ByRef pObjectDest As Object, ByVal pTypeObjSBO As String, ByVal exlusions As ArrayList) As Integer
-        Dim type__1 As Type
+        Dim oType As Type
         Dim oProp As System.Reflection.PropertyInfo
         Dim values As Object = New Object
         values = New Object(0) {}
 
-        type__1 = Type.GetType("SAPbobsCOM." + pTypeObjSBO + ",Interop.SAPbobsCOM", False, True)
-        If type__1.GetInterface("I" + pTypeObjSBO).GetProperty("Count") Is Nothing Then
+        oType = Type.GetType("SAPbobsCOM." + pTypeObjSBO + ",Interop.SAPbobsCOM", False, True)
+        If oType.GetInterface("I" + pTypeObjSBO).GetProperty("Count") Is Nothing Then
             Return -1
         Else
-            For no_line As Integer = 1 To CType(type__1.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectDest, Nothing), Integer)
+            For no_line As Integer = 1 To CType(oType.GetInterface("I" + pTypeObjSBO).GetProperty("Count").GetValue(pObjectDest, Nothing), Integer)
                 values(0) = no_line - 1
                 Dim compareOK As Boolean = True
-                type__1.GetInterface("I" + pTypeObjSBO).GetMethod("SetCurrentLine").Invoke(pObjectDest, values)
-                For Each oProp In type__1.GetInterface("I" + pTypeObjSBO).GetProperties
+                oType.GetInterface("I" + pTypeObjSBO).GetMethod("SetCurrentLine").Invoke(pObjectDest, values)
+                For Each oProp In oType.GetInterface("I" + pTypeObjSBO).GetProperties
                     ' And evaluates all operands, unlike AndAlso, so every test here runs for each
                     ' property.
                     If (Not oProp.PropertyType.ToString.StartsWith("SAPbobsCOM") OrElse oProp.PropertyType.ToString.StartsWith("SAPbobsCOM.Bo")) And oProp.CanWrite And Not exlusions.Contains(oProp.Name) Then
                         Try
                             ' A property that throws when read is ignored and does not prevent the
                             ' line from matching.
-                            If type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing) <> type__1.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing) Then
+                            If oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectDest, Nothing) <> oType.GetInterface("I" + pTypeObjSBO).GetProperty(oProp.Name).GetValue(pObjectSource, Nothing) Then
                                 compareOK = False
                             End If
                         Catch
