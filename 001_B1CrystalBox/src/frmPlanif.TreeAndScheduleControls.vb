@@ -42,104 +42,104 @@ Partial Public Class frmPlanif
         isAfter = bIsAfter
 
         Try
-        rs.Open("SELECT 'T' AS ""Type"" , ""Code"" AS ""CodeTache"" , ""Name"" AS ""Tache"" , " & _
-                             "NULL AS ""Planif"" , NULL AS ""CRFileCode"" , NULL AS ""CRFile"" , NULL AS ""CRExportCode"" , NULL AS ""CRExport"" " & _
-                             "FROM ""Tasks"" t " & _
-                             "UNION ALL " & _
-                             "SELECT 'P' AS ""Type"" , t.""Code"" , t.""Name"" , CAST(p.""Code"" AS VARCHAR(10)) , NULL , NULL , NULL , NULL " & _
-                             "FROM ""Tasks"" t " & _
-                             "INNER JOIN ""Planifications"" p ON p.""TaskCode"" = t.""Code"" " & _
-                             "UNION ALL " & _
-                             "SELECT 'F' AS ""Type"" , t.""Code"" , t.""Name"" , NULL , f.""Code"" , f.""Name"" , NULL , NULL " & _
-                             "FROM ""Tasks"" t " & _
-                             "INNER JOIN ""CRFiles"" f ON f.""TaskCode""= t.""Code"" " & _
-                             "UNION ALL " & _
-                             "SELECT 'E' AS ""Type"" , t.""Code"" , t.""Name"" , NULL , f.""Code"" , f.""Name"" , e.""Code"" , e.""Name"" " & _
-                             "FROM ""Tasks"" t " & _
-                             "INNER JOIN ""CRFiles"" f ON f.""TaskCode"" = t.""Code"" " & _
-                             "INNER JOIN ""CRExports"" e ON e.""CRFileCode"" = f.""Code""", _
-                             B1CrystalBox_Tools.AdocnParams, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+            rs.Open("SELECT 'T' AS ""Type"" , ""Code"" AS ""CodeTache"" , ""Name"" AS ""Tache"" , " & _
+                                 "NULL AS ""Planif"" , NULL AS ""CRFileCode"" , NULL AS ""CRFile"" , NULL AS ""CRExportCode"" , NULL AS ""CRExport"" " & _
+                                 "FROM ""Tasks"" t " & _
+                                 "UNION ALL " & _
+                                 "SELECT 'P' AS ""Type"" , t.""Code"" , t.""Name"" , CAST(p.""Code"" AS VARCHAR(10)) , NULL , NULL , NULL , NULL " & _
+                                 "FROM ""Tasks"" t " & _
+                                 "INNER JOIN ""Planifications"" p ON p.""TaskCode"" = t.""Code"" " & _
+                                 "UNION ALL " & _
+                                 "SELECT 'F' AS ""Type"" , t.""Code"" , t.""Name"" , NULL , f.""Code"" , f.""Name"" , NULL , NULL " & _
+                                 "FROM ""Tasks"" t " & _
+                                 "INNER JOIN ""CRFiles"" f ON f.""TaskCode""= t.""Code"" " & _
+                                 "UNION ALL " & _
+                                 "SELECT 'E' AS ""Type"" , t.""Code"" , t.""Name"" , NULL , f.""Code"" , f.""Name"" , e.""Code"" , e.""Name"" " & _
+                                 "FROM ""Tasks"" t " & _
+                                 "INNER JOIN ""CRFiles"" f ON f.""TaskCode"" = t.""Code"" " & _
+                                 "INNER JOIN ""CRExports"" e ON e.""CRFileCode"" = f.""Code""", _
+                                 B1CrystalBox_Tools.AdocnParams, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
-        ' Child rows find their parent node by key. The task row, and for E rows also the file
-        ' row, must already have been added when the row is read. A missing parent gives Nothing
-        ' and the Add call throws.
-        While Not rs.EOF
+            ' Child rows find their parent node by key. The task row, and for E rows also the file
+            ' row, must already have been added when the row is read. A missing parent gives Nothing
+            ' and the Add call throws.
+            While Not rs.EOF
 
-            Select Case rs.Fields("Type").Value
-                Case "T"
-                    ' Node keys are the type letter plus the code, e.g. task 12 gives "T12" and
-                    ' file 5 gives "F5". AfterSelect, selectedTache and getLastExportNode all rely
-                    ' on this format. The image index (0 task, 1 planif, 2 file, 3 export) is what
-                    ' tells planifs from files at level 1.
-                    tvTache.Nodes.Add("T" & rs.Fields("CodeTache").Value.ToString, rs.Fields("Tache").Value, CInt(0), CInt(0))
-                Case "P"
-                    Dim tn As TreeNode = tvTache.Nodes("T" & rs.Fields("CodeTache").Value.ToString)
-                    ' Reads the full schedule row for this planif. When no row comes back, no node
-                    ' is added, but rs2 is still closed so it can be reopened for the next P row.
-                    rs2.Open("SELECT p.* " & _
-                                  "FROM ""Planifications"" p " & _
-                                  "INNER JOIN ""Tasks"" t ON t.""Code"" = p.""TaskCode"" AND p.""Code"" = " & _
-                                  rs.Fields("Planif").Value.ToString & " AND t.""Code"" = " & StrClean(rs.Fields("CodeTache").Value.ToString, False), _
-                                  B1CrystalBox_Tools.AdocnParams)
-                    Dim sCaption As String = ""
-                    If Not rs2.EOF Then
-                        Select Case rs2.Fields("ExecMode").Value
-                            Case "1"
-                                ' Interval mode caption, e.g. Value1 15 with UnitValue1 "minutes"
-                                ' gives "Toutes les 15 minutes".
-                                sCaption = sCaption & "Toutes les " & rs2.Fields("Value1").Value.ToString & " " & rs2.Fields("UnitValue1").Value.ToString
-                            Case "2"
-                                Select Case rs2.Fields("EachMode").Value
-                                    Case "0"
-                                        ' Hour and minute are padded to two digits, e.g. 9:05
-                                        ' becomes "09h05". EachMode 0 is a one-off date, 1 daily,
-                                        ' 2 weekly and 3 monthly on day Value2.
-                                        sCaption = sCaption + "Le " & Date.ParseExact(rs2.Fields("Value2").Value, "dd/MM/yyyy", Nothing).ToShortDateString() & " à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
-                                    Case "1"
-                                        sCaption = sCaption + "Tous les jours à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
-                                    Case "2"
-                                        sCaption = sCaption + "Toutes les semaines à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
-                                    Case "3"
-                                        sCaption = sCaption + "Tous les mois le " + rs2.Fields("Value2").Value & " à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
-                                End Select
-                        End Select
-                        tn.Nodes.Add("P" & rs2.Fields("Code").Value.ToString, sCaption, CInt(1), CInt(1))
-                    End If
-                    rs2.Close()
-                Case "F"
-                    Dim tn As TreeNode = tvTache.Nodes("T" & rs.Fields("CodeTache").Value.ToString)
-                    ' Keeps only the text after the last backslash, e.g. "C:\Rep\Ventes.rpt" shows
-                    ' as "Ventes.rpt". A name with no backslash is shown whole.
-                    Dim sCaption As String = rs.Fields("CRFile").Value.ToString.Split(CChar("\"))(rs.Fields("CRFile").Value.ToString.Split(CChar("\")).Length - 1)
-                    tn.Nodes.Add("F" & rs.Fields("CRFileCode").Value.ToString, sCaption, CInt(2), CInt(2))
-                Case "E"
-                    Dim sCode As String = rs.Fields("CRExportCode").Value.ToString
-                    Dim tnf As TreeNode = tvTache.Nodes("T" & rs.Fields("CodeTache").Value.ToString).Nodes("F" & rs.Fields("CRFileCode").Value.ToString)
-                    Dim sCaption As String = rs.Fields("CRExport").Value
-                    Dim tn As TreeNode = tnf.Nodes.Add("E" & sCode, sCaption, CInt(3), CInt(3))
-                    ' Exports that clsExport reports as blocked by an error loop are drawn in red.
-                    If clsExport.IsErrorsLoopBlocked(sCode) Then
-                        tn.ForeColor = Color.Red
-                    End If
-            End Select
+                Select Case rs.Fields("Type").Value
+                    Case "T"
+                        ' Node keys are the type letter plus the code, e.g. task 12 gives "T12" and
+                        ' file 5 gives "F5". AfterSelect, selectedTache and getLastExportNode all rely
+                        ' on this format. The image index (0 task, 1 planif, 2 file, 3 export) is what
+                        ' tells planifs from files at level 1.
+                        tvTache.Nodes.Add("T" & rs.Fields("CodeTache").Value.ToString, rs.Fields("Tache").Value, CInt(0), CInt(0))
+                    Case "P"
+                        Dim tn As TreeNode = tvTache.Nodes("T" & rs.Fields("CodeTache").Value.ToString)
+                        ' Reads the full schedule row for this planif. When no row comes back, no node
+                        ' is added, but rs2 is still closed so it can be reopened for the next P row.
+                        rs2.Open("SELECT p.* " & _
+                                      "FROM ""Planifications"" p " & _
+                                      "INNER JOIN ""Tasks"" t ON t.""Code"" = p.""TaskCode"" AND p.""Code"" = " & _
+                                      rs.Fields("Planif").Value.ToString & " AND t.""Code"" = " & StrClean(rs.Fields("CodeTache").Value.ToString, False), _
+                                      B1CrystalBox_Tools.AdocnParams)
+                        Dim sCaption As String = ""
+                        If Not rs2.EOF Then
+                            Select Case rs2.Fields("ExecMode").Value
+                                Case "1"
+                                    ' Interval mode caption, e.g. Value1 15 with UnitValue1 "minutes"
+                                    ' gives "Toutes les 15 minutes".
+                                    sCaption = sCaption & "Toutes les " & rs2.Fields("Value1").Value.ToString & " " & rs2.Fields("UnitValue1").Value.ToString
+                                Case "2"
+                                    Select Case rs2.Fields("EachMode").Value
+                                        Case "0"
+                                            ' Hour and minute are padded to two digits, e.g. 9:05
+                                            ' becomes "09h05". EachMode 0 is a one-off date, 1 daily,
+                                            ' 2 weekly and 3 monthly on day Value2.
+                                            sCaption = sCaption + "Le " & Date.ParseExact(rs2.Fields("Value2").Value, "dd/MM/yyyy", Nothing).ToShortDateString() & " à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
+                                        Case "1"
+                                            sCaption = sCaption + "Tous les jours à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
+                                        Case "2"
+                                            sCaption = sCaption + "Toutes les semaines à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
+                                        Case "3"
+                                            sCaption = sCaption + "Tous les mois le " + rs2.Fields("Value2").Value & " à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
+                                    End Select
+                            End Select
+                            tn.Nodes.Add("P" & rs2.Fields("Code").Value.ToString, sCaption, CInt(1), CInt(1))
+                        End If
+                        rs2.Close()
+                    Case "F"
+                        Dim tn As TreeNode = tvTache.Nodes("T" & rs.Fields("CodeTache").Value.ToString)
+                        ' Keeps only the text after the last backslash, e.g. "C:\Rep\Ventes.rpt" shows
+                        ' as "Ventes.rpt". A name with no backslash is shown whole.
+                        Dim sCaption As String = rs.Fields("CRFile").Value.ToString.Split(CChar("\"))(rs.Fields("CRFile").Value.ToString.Split(CChar("\")).Length - 1)
+                        tn.Nodes.Add("F" & rs.Fields("CRFileCode").Value.ToString, sCaption, CInt(2), CInt(2))
+                    Case "E"
+                        Dim sCode As String = rs.Fields("CRExportCode").Value.ToString
+                        Dim tnf As TreeNode = tvTache.Nodes("T" & rs.Fields("CodeTache").Value.ToString).Nodes("F" & rs.Fields("CRFileCode").Value.ToString)
+                        Dim sCaption As String = rs.Fields("CRExport").Value
+                        Dim tn As TreeNode = tnf.Nodes.Add("E" & sCode, sCaption, CInt(3), CInt(3))
+                        ' Exports that clsExport reports as blocked by an error loop are drawn in red.
+                        If clsExport.IsErrorsLoopBlocked(sCode) Then
+                            tn.ForeColor = Color.Red
+                        End If
+                End Select
 
-            rs.MoveNext()
+                rs.MoveNext()
 
-        End While
+            End While
 
-        ' The rebuilt tree always starts fully collapsed.
-        tvTache.CollapseAll()
+            ' The rebuilt tree always starts fully collapsed.
+            tvTache.CollapseAll()
 
         Finally
-        tvTache.Visible = True
-        tvTache.Dock = DockStyle.Fill
+            tvTache.Visible = True
+            tvTache.Dock = DockStyle.Fill
 
-        tvTacheWait.Visible = False
-        tvTacheWait.Dock = DockStyle.None
+            tvTacheWait.Visible = False
+            tvTacheWait.Dock = DockStyle.None
 
-        If rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
-        If rs2.State = ObjectStateEnum.adStateOpen Then rs2.Close()
-        rs = Nothing
+            If rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
+            If rs2.State = ObjectStateEnum.adStateOpen Then rs2.Close()
+            rs = Nothing
         End Try
 
     End Sub

@@ -36,144 +36,144 @@ Partial Public Class SBOTools
                 End If
 
                 Try
-                If UseB1ProgBar Then
-                    b1bar = SBOapp.StatusBar.CreateProgressBar("Mise à jour de la structure de la base de données...", NbTransactions, False)
-                End If
-                If pWinFormProgressBar IsNot Nothing Then
-                    pWinFormProgressBar.Maximum = NbTransactions
-                End If
-
-                DT_OUTB = ds.Tables("OUTB")
-                For Each CheckTableToCreate As String In ColTablesToCreate
-                    StatusBarText = "Création de la table utilisateur " & CheckTableToCreate
-                    If UseB1StatBar Then SBOapp.StatusBar.SetText(StatusBarText, SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
-                    If pWinFormLabel IsNot Nothing Then pWinFormLabel.Text = StatusBarText
-                    dr = DT_OUTB.Select("TableName='" & IXVINOR_ClassLib.Objets.StrClean(CheckTableToCreate, False) & "'")(0)
-                    MyTable = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
-                    MyTable.TableName = CType(dr("TableName"), String)
-                    MyTable.TableDescription = CType(dr("Descr"), String)
-                    MyTable.TableType = CType(dr("ObjectType"), BoUTBTableType)
-                    MyTable.Archivable = CType(IIf(dr("Archivable") = "Y", 1, 0), BoYesNoEnum)
-                    If MyTable.Add <> 0 Then
-                        Throw New Exception("Impossible de créer la table " & CheckTableToCreate & " : " & SBOcomp.GetLastErrorDescription)
+                    If UseB1ProgBar Then
+                        b1bar = SBOapp.StatusBar.CreateProgressBar("Mise à jour de la structure de la base de données...", NbTransactions, False)
                     End If
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(MyTable)
-                    CountTransactions += 1
-                    If UseB1ProgBar Then b1bar.Value = CountTransactions
-                    If pWinFormProgressBar IsNot Nothing Then pWinFormProgressBar.Value = CountTransactions
-                Next
+                    If pWinFormProgressBar IsNot Nothing Then
+                        pWinFormProgressBar.Maximum = NbTransactions
+                    End If
 
-                DT_CUFD = ds.Tables("CUFD")
-                DT_UFD1 = ds.Tables("UFD1")
-                DT_UFD1.DefaultView.Sort = "TableID, FieldID, IndexID"
-                For Each CheckFieldToCreate As String In ColFieldsToCreate
-                    StatusBarText = "Création du champ utilisateur " & CheckFieldToCreate
-                    If UseB1StatBar Then StatusBarSetText(StatusBarText, SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
-                    If pWinFormLabel IsNot Nothing Then pWinFormLabel.Text = StatusBarText
-                    TableName = CheckFieldToCreate.Substring(0, CheckFieldToCreate.IndexOf("."))
-                    FieldName = CheckFieldToCreate.Substring(CheckFieldToCreate.IndexOf(".") + 1)
-                    dr = DT_CUFD.Select("TableID='" & TableName & "' AND AliasID='" & FieldName & "'")(0)
-                    MyField = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-                    MyField.TableName = CType(dr("TableID"), String)
-                    MyField.Name = CType(dr("AliasID"), String)
-                    MyField.Description = CType(dr("Descr"), String)
-                    Select Case dr("TypeID")
-                        Case "A"
-                            MyField.Type = BoFieldTypes.db_Alpha
-                        Case "D"
-                            MyField.Type = BoFieldTypes.db_Date
-                        Case "B"
-                            MyField.Type = BoFieldTypes.db_Float
-                        Case "M"
-                            MyField.Type = BoFieldTypes.db_Memo
-                        Case "N"
-                            MyField.Type = BoFieldTypes.db_Numeric
-                    End Select
-                    Select Case IXVINOR_ClassLib.Objets.GetStr(dr("EditType"), False)
-                        Case ""
-                            MyField.SubType = BoFldSubTypes.st_None
-                        Case "?"
-                            MyField.SubType = BoFldSubTypes.st_Address
-                        Case "Q"
-                            MyField.SubType = BoFldSubTypes.st_Quantity
-                        Case "%"
-                            MyField.SubType = BoFldSubTypes.st_Percentage
-                        Case "I"
-                            MyField.SubType = BoFldSubTypes.st_Image
-                        Case "B"
-                            MyField.SubType = BoFldSubTypes.st_Link
-                        Case "M"
-                            MyField.SubType = BoFldSubTypes.st_Measurement
-                        Case "#"
-                            MyField.SubType = BoFldSubTypes.st_Phone
-                        Case "P"
-                            MyField.SubType = BoFldSubTypes.st_Price
-                        Case "T"
-                            MyField.SubType = BoFldSubTypes.st_Time
-                        Case "R"
-                            MyField.SubType = BoFldSubTypes.st_Rate
-                        Case "S"
-                            MyField.SubType = BoFldSubTypes.st_Sum
-                    End Select
-                    MyField.Size = CInt(IXVINOR_ClassLib.Objets.GetVal(dr("SizeID"), 0))
-                    MyField.EditSize = CInt(IXVINOR_ClassLib.Objets.GetVal(dr("EditSize"), 0))
-                    If IXVINOR_ClassLib.Objets.GetStr(dr("Dflt"), False) <> "" Then MyField.DefaultValue = IXVINOR_ClassLib.Objets.GetStr(dr("Dflt"), False)
-                    If IXVINOR_ClassLib.Objets.GetStr(dr("NotNull"), False) <> "N" Then MyField.Mandatory = BoYesNoEnum.tYES
-                    If IXVINOR_ClassLib.Objets.GetStr(dr("RTable"), False) <> "" Then MyField.LinkedTable = IXVINOR_ClassLib.Objets.GetStr(dr("RTable"), False)
-                    drChilds = DT_UFD1.Select("TableID='" + dr("TableID") + "' AND FieldID=" + IXVINOR_ClassLib.Objets.GetVal(dr("FieldID"), 0).ToString)
-                    For cpt As Integer = 0 To drChilds.Length - 1
-                        MyField.ValidValues.Value = CStr(drChilds(cpt)("FldValue"))
-                        MyField.ValidValues.Description = CStr(drChilds(cpt)("Descr"))
-                        If cpt < drChilds.Length - 1 Then MyField.ValidValues.Add()
+                    DT_OUTB = ds.Tables("OUTB")
+                    For Each CheckTableToCreate As String In ColTablesToCreate
+                        StatusBarText = "Création de la table utilisateur " & CheckTableToCreate
+                        If UseB1StatBar Then SBOapp.StatusBar.SetText(StatusBarText, SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                        If pWinFormLabel IsNot Nothing Then pWinFormLabel.Text = StatusBarText
+                        dr = DT_OUTB.Select("TableName='" & IXVINOR_ClassLib.Objets.StrClean(CheckTableToCreate, False) & "'")(0)
+                        MyTable = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
+                        MyTable.TableName = CType(dr("TableName"), String)
+                        MyTable.TableDescription = CType(dr("Descr"), String)
+                        MyTable.TableType = CType(dr("ObjectType"), BoUTBTableType)
+                        MyTable.Archivable = CType(IIf(dr("Archivable") = "Y", 1, 0), BoYesNoEnum)
+                        If MyTable.Add <> 0 Then
+                            Throw New Exception("Impossible de créer la table " & CheckTableToCreate & " : " & SBOcomp.GetLastErrorDescription)
+                        End If
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(MyTable)
+                        CountTransactions += 1
+                        If UseB1ProgBar Then b1bar.Value = CountTransactions
+                        If pWinFormProgressBar IsNot Nothing Then pWinFormProgressBar.Value = CountTransactions
                     Next
-                    If MyField.Add <> 0 Then
-                        Throw New Exception("Impossible de créer le champ " & CheckFieldToCreate & " : " & SBOcomp.GetLastErrorDescription)
-                    End If
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(MyField)
-                    CountTransactions += 1
-                    If UseB1ProgBar Then b1bar.Value = CountTransactions
-                    If pWinFormProgressBar IsNot Nothing Then pWinFormProgressBar.Value = CountTransactions
-                Next
 
-                DT_OUKD = ds.Tables("OUKD")
-                DT_UKD1 = ds.Tables("UKD1")
-                DT_UKD1.DefaultView.Sort = "TableName, KeyID, SubKeyID"
-                For Each CheckIndexToCreate As String In ColIndexsToCreate
-                    StatusBarText = "Création de l'index utilisateur " & CheckIndexToCreate
-                    If UseB1StatBar Then StatusBarSetText(StatusBarText, SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
-                    If pWinFormLabel IsNot Nothing Then pWinFormLabel.Text = StatusBarText
-                    TableName = CheckIndexToCreate.Substring(0, CheckIndexToCreate.IndexOf("."))
-                    IndexName = CheckIndexToCreate.Substring(CheckIndexToCreate.IndexOf(".") + 1)
-                    dr = DT_OUKD.Select("TableName='" & TableName & "' AND KeyName='" & IndexName & "'")(0)
-                    MyKey = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
-                    MyKey.TableName = TableName.ToUpper
-                    MyKey.KeyName = IndexName
-                    MyKey.Unique = CType(IIf(dr("UniqueKey") = "Y", BoYesNoEnum.tYES, BoYesNoEnum.tNO), BoYesNoEnum)
-                    drChilds = DT_UKD1.Select("TableName='" + dr("TableName") + "' AND KeyID=" + IXVINOR_ClassLib.Objets.GetVal(dr("KeyID"), 0).ToString)
-                    For cpt As Integer = 0 To drChilds.Length - 1
-                        MyKey.Elements.ColumnAlias = CStr(drChilds(cpt)("ColAlias"))
-                        If cpt < drChilds.Length - 1 Then MyKey.Elements.Add()
+                    DT_CUFD = ds.Tables("CUFD")
+                    DT_UFD1 = ds.Tables("UFD1")
+                    DT_UFD1.DefaultView.Sort = "TableID, FieldID, IndexID"
+                    For Each CheckFieldToCreate As String In ColFieldsToCreate
+                        StatusBarText = "Création du champ utilisateur " & CheckFieldToCreate
+                        If UseB1StatBar Then StatusBarSetText(StatusBarText, SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                        If pWinFormLabel IsNot Nothing Then pWinFormLabel.Text = StatusBarText
+                        TableName = CheckFieldToCreate.Substring(0, CheckFieldToCreate.IndexOf("."))
+                        FieldName = CheckFieldToCreate.Substring(CheckFieldToCreate.IndexOf(".") + 1)
+                        dr = DT_CUFD.Select("TableID='" & TableName & "' AND AliasID='" & FieldName & "'")(0)
+                        MyField = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+                        MyField.TableName = CType(dr("TableID"), String)
+                        MyField.Name = CType(dr("AliasID"), String)
+                        MyField.Description = CType(dr("Descr"), String)
+                        Select Case dr("TypeID")
+                            Case "A"
+                                MyField.Type = BoFieldTypes.db_Alpha
+                            Case "D"
+                                MyField.Type = BoFieldTypes.db_Date
+                            Case "B"
+                                MyField.Type = BoFieldTypes.db_Float
+                            Case "M"
+                                MyField.Type = BoFieldTypes.db_Memo
+                            Case "N"
+                                MyField.Type = BoFieldTypes.db_Numeric
+                        End Select
+                        Select Case IXVINOR_ClassLib.Objets.GetStr(dr("EditType"), False)
+                            Case ""
+                                MyField.SubType = BoFldSubTypes.st_None
+                            Case "?"
+                                MyField.SubType = BoFldSubTypes.st_Address
+                            Case "Q"
+                                MyField.SubType = BoFldSubTypes.st_Quantity
+                            Case "%"
+                                MyField.SubType = BoFldSubTypes.st_Percentage
+                            Case "I"
+                                MyField.SubType = BoFldSubTypes.st_Image
+                            Case "B"
+                                MyField.SubType = BoFldSubTypes.st_Link
+                            Case "M"
+                                MyField.SubType = BoFldSubTypes.st_Measurement
+                            Case "#"
+                                MyField.SubType = BoFldSubTypes.st_Phone
+                            Case "P"
+                                MyField.SubType = BoFldSubTypes.st_Price
+                            Case "T"
+                                MyField.SubType = BoFldSubTypes.st_Time
+                            Case "R"
+                                MyField.SubType = BoFldSubTypes.st_Rate
+                            Case "S"
+                                MyField.SubType = BoFldSubTypes.st_Sum
+                        End Select
+                        MyField.Size = CInt(IXVINOR_ClassLib.Objets.GetVal(dr("SizeID"), 0))
+                        MyField.EditSize = CInt(IXVINOR_ClassLib.Objets.GetVal(dr("EditSize"), 0))
+                        If IXVINOR_ClassLib.Objets.GetStr(dr("Dflt"), False) <> "" Then MyField.DefaultValue = IXVINOR_ClassLib.Objets.GetStr(dr("Dflt"), False)
+                        If IXVINOR_ClassLib.Objets.GetStr(dr("NotNull"), False) <> "N" Then MyField.Mandatory = BoYesNoEnum.tYES
+                        If IXVINOR_ClassLib.Objets.GetStr(dr("RTable"), False) <> "" Then MyField.LinkedTable = IXVINOR_ClassLib.Objets.GetStr(dr("RTable"), False)
+                        drChilds = DT_UFD1.Select("TableID='" + dr("TableID") + "' AND FieldID=" + IXVINOR_ClassLib.Objets.GetVal(dr("FieldID"), 0).ToString)
+                        For cpt As Integer = 0 To drChilds.Length - 1
+                            MyField.ValidValues.Value = CStr(drChilds(cpt)("FldValue"))
+                            MyField.ValidValues.Description = CStr(drChilds(cpt)("Descr"))
+                            If cpt < drChilds.Length - 1 Then MyField.ValidValues.Add()
+                        Next
+                        If MyField.Add <> 0 Then
+                            Throw New Exception("Impossible de créer le champ " & CheckFieldToCreate & " : " & SBOcomp.GetLastErrorDescription)
+                        End If
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(MyField)
+                        CountTransactions += 1
+                        If UseB1ProgBar Then b1bar.Value = CountTransactions
+                        If pWinFormProgressBar IsNot Nothing Then pWinFormProgressBar.Value = CountTransactions
                     Next
-                    If MyKey.Add <> 0 Then
-                        Throw New Exception("Impossible de créer l'index " & CheckIndexToCreate & " : " & SBOcomp.GetLastErrorDescription)
-                    End If
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(MyKey)
-                    CountTransactions += 1
-                    If UseB1ProgBar Then b1bar.Value = CountTransactions
-                    If pWinFormProgressBar IsNot Nothing Then pWinFormProgressBar.Value = CountTransactions
-                Next
+
+                    DT_OUKD = ds.Tables("OUKD")
+                    DT_UKD1 = ds.Tables("UKD1")
+                    DT_UKD1.DefaultView.Sort = "TableName, KeyID, SubKeyID"
+                    For Each CheckIndexToCreate As String In ColIndexsToCreate
+                        StatusBarText = "Création de l'index utilisateur " & CheckIndexToCreate
+                        If UseB1StatBar Then StatusBarSetText(StatusBarText, SAPbouiCOM.BoMessageTime.bmt_Medium, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                        If pWinFormLabel IsNot Nothing Then pWinFormLabel.Text = StatusBarText
+                        TableName = CheckIndexToCreate.Substring(0, CheckIndexToCreate.IndexOf("."))
+                        IndexName = CheckIndexToCreate.Substring(CheckIndexToCreate.IndexOf(".") + 1)
+                        dr = DT_OUKD.Select("TableName='" & TableName & "' AND KeyName='" & IndexName & "'")(0)
+                        MyKey = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserKeys)
+                        MyKey.TableName = TableName.ToUpper
+                        MyKey.KeyName = IndexName
+                        MyKey.Unique = CType(IIf(dr("UniqueKey") = "Y", BoYesNoEnum.tYES, BoYesNoEnum.tNO), BoYesNoEnum)
+                        drChilds = DT_UKD1.Select("TableName='" + dr("TableName") + "' AND KeyID=" + IXVINOR_ClassLib.Objets.GetVal(dr("KeyID"), 0).ToString)
+                        For cpt As Integer = 0 To drChilds.Length - 1
+                            MyKey.Elements.ColumnAlias = CStr(drChilds(cpt)("ColAlias"))
+                            If cpt < drChilds.Length - 1 Then MyKey.Elements.Add()
+                        Next
+                        If MyKey.Add <> 0 Then
+                            Throw New Exception("Impossible de créer l'index " & CheckIndexToCreate & " : " & SBOcomp.GetLastErrorDescription)
+                        End If
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(MyKey)
+                        CountTransactions += 1
+                        If UseB1ProgBar Then b1bar.Value = CountTransactions
+                        If pWinFormProgressBar IsNot Nothing Then pWinFormProgressBar.Value = CountTransactions
+                    Next
 
                 Finally
-                If b1bar IsNot Nothing Then
-                    b1bar.Stop()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(b1bar)
-                End If
-
-                If Not (SBOapp Is Nothing) Then
-                    If oldMetadataAutoRefresh Then
-                        SBOapp.MetadataAutoRefresh = oldMetadataAutoRefresh
+                    If b1bar IsNot Nothing Then
+                        b1bar.Stop()
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(b1bar)
                     End If
-                End If
+
+                    If Not (SBOapp Is Nothing) Then
+                        If oldMetadataAutoRefresh Then
+                            SBOapp.MetadataAutoRefresh = oldMetadataAutoRefresh
+                        End If
+                    End If
                 End Try
 
             End Sub

@@ -340,21 +340,21 @@ Partial Public Class SBOTools
       Dim Line As String
       Dim TempString As String
       Try
-      While Not Reader.EndOfStream
-        Line = Reader.ReadLine
-        If Line.StartsWith("Events") Then
-          ' An "Events" line carries the event number after its second space. For example, "Events
-          ' Foo 3" adds a filter for event type 3.
-          TempString = Line.Substring(Line.IndexOf(" ") + 1)
-          Filter = FilterS.Add(CType(CInt(TempString.Substring(TempString.IndexOf(" "))), SAPbouiCOM.BoEventTypes))
-        ElseIf Not (Filter Is Nothing) Then
-          ' Other lines add the text after ">" as a form type to the latest filter. The whole line
-          ' is used when there is no ">". Lines before any "Events" line are ignored.
-          Filter.AddEx(Line.Substring(Line.IndexOf(">") + 1))
-        End If
-      End While
-      ' The whole set read from the file is given to the application in one call.
-      lSboApp.SetFilter(FilterS)
+        While Not Reader.EndOfStream
+          Line = Reader.ReadLine
+          If Line.StartsWith("Events") Then
+            ' An "Events" line carries the event number after its second space. For example, "Events
+            ' Foo 3" adds a filter for event type 3.
+            TempString = Line.Substring(Line.IndexOf(" ") + 1)
+            Filter = FilterS.Add(CType(CInt(TempString.Substring(TempString.IndexOf(" "))), SAPbouiCOM.BoEventTypes))
+          ElseIf Not (Filter Is Nothing) Then
+            ' Other lines add the text after ">" as a form type to the latest filter. The whole line
+            ' is used when there is no ">". Lines before any "Events" line are ignored.
+            Filter.AddEx(Line.Substring(Line.IndexOf(">") + 1))
+          End If
+        End While
+        ' The whole set read from the file is given to the application in one call.
+        lSboApp.SetFilter(FilterS)
       Finally
         Reader.Close()
       End Try

@@ -395,58 +395,58 @@ Partial Public Class SBOTools
                     oDBcnx = GetADOcnx()
                 End If
                 Dim oRs As ADODB.Recordset = oDBcnx.Execute(pReqSql)
-            Try
-                ' With a single column, the value also serves as its description.
-                bMultipleFields = oRs.Fields.Count > 1
+                Try
+                    ' With a single column, the value also serves as its description.
+                    bMultipleFields = oRs.Fields.Count > 1
 
-                Dim sValue As String
-                Dim sDesc As String
-                If Not pAppend Then
-                    ' The existing values are cleared through the live combo before the batch is
-                    ' sent. With pAppend they are kept.
-                    Clear(SBOTools.SBOforms.Item(pFormUID).Items.Item(pItemUID).Specific)
-                End If
-
-                Dim sB As New System.Text.StringBuilder("<?xml version=""1.0"" encoding=""UTF-16"" ?><Application>")
-                sB.Append("<forms><action type=""update"">")
-                ' pFormUID and pItemUID are inserted without XML escaping, so they must not
-                ' contain quotes or markup characters.
-                sB.Append("<form uid=""" & pFormUID & """>")
-                sB.Append("<items><action type=""update"">")
-                sB.Append("<item uid=""" & pItemUID & """>")
-                sB.Append("<specific><ValidValues><action type=""add"">")
-
-                While Not oRs.EOF
-                    sValue = GetStr(oRs.Fields.Item(0).Value, False)
-                    If bMultipleFields Then
-                        sDesc = GetStr(oRs.Fields.Item(1).Value, False)
-                    Else
-                        sDesc = GetStr(oRs.Fields.Item(0).Value, False)
+                    Dim sValue As String
+                    Dim sDesc As String
+                    If Not pAppend Then
+                        ' The existing values are cleared through the live combo before the batch is
+                        ' sent. With pAppend they are kept.
+                        Clear(SBOTools.SBOforms.Item(pFormUID).Items.Item(pItemUID).Specific)
                     End If
-                    ' An empty result still sends an empty add action, so without pAppend the
-                    ' combo simply ends up empty.
-                    If Not IsDBNull(oRs.Fields.Item(0).Value) Then sB.Append("<ValidValue value=""" & StrCleanXML(sValue) & """ description=""" & StrCleanXML(sDesc) & """ />")
-                    oRs.MoveNext()
-                End While
-                sB.Append("</action></ValidValues></specific>")
-                sB.Append("</item>")
-                sB.Append("</action></items>")
-                sB.Append("</form>")
-                sB.Append("</action></forms>")
-                sB.Append("</Application>")
 
-                SBOApp.LoadBatchActions(sB.ToString)
-                Dim sRet As String = SBOApp.GetLastBatchResults
-                ' Spaces are removed before comparing, so "<result> <errors /> </result>" also
-                ' counts as success. On any other result the generated XML is written to the temp
-                ' folder and an exception carries the batch result.
-                If Not sRet.Replace(" ", "").Contains("<result><errors/></result>") Then
-                    FileWrite(My.Computer.FileSystem.SpecialDirectories.Temp & "\dbg_LoadValidValues_" & CleanNomChamp(pItemUID) & ".xml", sB.ToString, False, False, Nothing)
-                    Throw New Exception("Une erreur s'est produite lors du chargement des valeurs de la combobox " & pItemUID & vbCrLf & vbCrLf & "Détails : " & vbCrLf & sRet)
-                End If
-            Finally
-                oRs.Close()
-            End Try
+                    Dim sB As New System.Text.StringBuilder("<?xml version=""1.0"" encoding=""UTF-16"" ?><Application>")
+                    sB.Append("<forms><action type=""update"">")
+                    ' pFormUID and pItemUID are inserted without XML escaping, so they must not
+                    ' contain quotes or markup characters.
+                    sB.Append("<form uid=""" & pFormUID & """>")
+                    sB.Append("<items><action type=""update"">")
+                    sB.Append("<item uid=""" & pItemUID & """>")
+                    sB.Append("<specific><ValidValues><action type=""add"">")
+
+                    While Not oRs.EOF
+                        sValue = GetStr(oRs.Fields.Item(0).Value, False)
+                        If bMultipleFields Then
+                            sDesc = GetStr(oRs.Fields.Item(1).Value, False)
+                        Else
+                            sDesc = GetStr(oRs.Fields.Item(0).Value, False)
+                        End If
+                        ' An empty result still sends an empty add action, so without pAppend the
+                        ' combo simply ends up empty.
+                        If Not IsDBNull(oRs.Fields.Item(0).Value) Then sB.Append("<ValidValue value=""" & StrCleanXML(sValue) & """ description=""" & StrCleanXML(sDesc) & """ />")
+                        oRs.MoveNext()
+                    End While
+                    sB.Append("</action></ValidValues></specific>")
+                    sB.Append("</item>")
+                    sB.Append("</action></items>")
+                    sB.Append("</form>")
+                    sB.Append("</action></forms>")
+                    sB.Append("</Application>")
+
+                    SBOApp.LoadBatchActions(sB.ToString)
+                    Dim sRet As String = SBOApp.GetLastBatchResults
+                    ' Spaces are removed before comparing, so "<result> <errors /> </result>" also
+                    ' counts as success. On any other result the generated XML is written to the temp
+                    ' folder and an exception carries the batch result.
+                    If Not sRet.Replace(" ", "").Contains("<result><errors/></result>") Then
+                        FileWrite(My.Computer.FileSystem.SpecialDirectories.Temp & "\dbg_LoadValidValues_" & CleanNomChamp(pItemUID) & ".xml", sB.ToString, False, False, Nothing)
+                        Throw New Exception("Une erreur s'est produite lors du chargement des valeurs de la combobox " & pItemUID & vbCrLf & vbCrLf & "Détails : " & vbCrLf & sRet)
+                    End If
+                Finally
+                    oRs.Close()
+                End Try
 
             End Sub
 

@@ -184,114 +184,114 @@ Partial Public Class SBOTools
             Public Sub LoadDefs(pFileName As String)
 
                 Using rstream As New StreamReader(pFileName, System.Text.Encoding.UTF8)
-                Dim line() As String
-                Dim colFields As Hashtable = Nothing
+                    Dim line() As String
+                    Dim colFields As Hashtable = Nothing
 
-                Do Until rstream.EndOfStream
-                    line = StrSplitWithDblQuote(rstream.ReadLine, ";")
-                    ' Lines with fewer than five fields are skipped, TABLE lines included. A data
-                    ' line must follow a TABLE line, which maps positions 1..n to column names
-                    ' until the next TABLE line. Before the first one, colFields is Nothing.
-                    If line.Length > 4 Then
-                        Dim loopTo As Integer
-                        Dim i As Integer
-                        Dim dt1 As DataTable
-                        Dim dr1 As DataRow
-                        Select Case line(0)
-                            Case "TABLE"
-                                colFields = New Hashtable
-                                loopTo = line.Length - 1
-                                i = 1
-                                While i <= loopTo
-                                    colFields.Add(i.ToString, line(i))
-                                    i += 1
-                                End While
-                            Case "OUTB"
+                    Do Until rstream.EndOfStream
+                        line = StrSplitWithDblQuote(rstream.ReadLine, ";")
+                        ' Lines with fewer than five fields are skipped, TABLE lines included. A data
+                        ' line must follow a TABLE line, which maps positions 1..n to column names
+                        ' until the next TABLE line. Before the first one, colFields is Nothing.
+                        If line.Length > 4 Then
+                            Dim loopTo As Integer
+                            Dim i As Integer
+                            Dim dt1 As DataTable
+                            Dim dr1 As DataRow
+                            Select Case line(0)
+                                Case "TABLE"
+                                    colFields = New Hashtable
+                                    loopTo = line.Length - 1
+                                    i = 1
+                                    While i <= loopTo
+                                        colFields.Add(i.ToString, line(i))
+                                        i += 1
+                                    End While
+                                Case "OUTB"
 
-                                dt1 = ds.Tables("OUTB")
-                                dr1 = dt1.Rows.Add()
-                                loopTo = line.Length - 1
-                                i = 1
-                                While i <= loopTo
-                                    ' Columns named in the header but absent from the table are
-                                    ' ignored. Date columns go through Str2DateFr, and other
-                                    ' values are stored as text and converted by the column type.
-                                    If dt1.Columns.Contains(colFields(i.ToString)) Then
-                                        If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
-                                            dr1(colFields(i.ToString)) = Str2DateFr(line(i))
-                                        Else
-                                            dr1(colFields(i.ToString)) = line(i)
+                                    dt1 = ds.Tables("OUTB")
+                                    dr1 = dt1.Rows.Add()
+                                    loopTo = line.Length - 1
+                                    i = 1
+                                    While i <= loopTo
+                                        ' Columns named in the header but absent from the table are
+                                        ' ignored. Date columns go through Str2DateFr, and other
+                                        ' values are stored as text and converted by the column type.
+                                        If dt1.Columns.Contains(colFields(i.ToString)) Then
+                                            If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
+                                                dr1(colFields(i.ToString)) = Str2DateFr(line(i))
+                                            Else
+                                                dr1(colFields(i.ToString)) = line(i)
+                                            End If
                                         End If
-                                    End If
-                                    i += 1
-                                End While
-                            Case "CUFD"
+                                        i += 1
+                                    End While
+                                Case "CUFD"
 
-                                dt1 = ds.Tables("CUFD")
-                                dr1 = dt1.Rows.Add()
-                                loopTo = line.Length - 1
-                                i = 1
-                                While i <= loopTo
-                                    If dt1.Columns.Contains(colFields(i.ToString)) Then
-                                        If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
-                                            dr1(colFields(i.ToString)) = Str2DateFr(line(i))
-                                        Else
-                                            dr1(colFields(i.ToString)) = line(i)
+                                    dt1 = ds.Tables("CUFD")
+                                    dr1 = dt1.Rows.Add()
+                                    loopTo = line.Length - 1
+                                    i = 1
+                                    While i <= loopTo
+                                        If dt1.Columns.Contains(colFields(i.ToString)) Then
+                                            If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
+                                                dr1(colFields(i.ToString)) = Str2DateFr(line(i))
+                                            Else
+                                                dr1(colFields(i.ToString)) = line(i)
+                                            End If
                                         End If
-                                    End If
-                                    i += 1
-                                End While
-                            Case "UFD1"
+                                        i += 1
+                                    End While
+                                Case "UFD1"
 
-                                dt1 = ds.Tables("UFD1")
-                                dr1 = dt1.Rows.Add()
-                                loopTo = line.Length - 1
-                                i = 1
-                                While i <= loopTo
-                                    If dt1.Columns.Contains(colFields(i.ToString)) Then
-                                        If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
-                                            dr1(colFields(i.ToString)) = Str2DateFr(line(i))
-                                        Else
-                                            dr1(colFields(i.ToString)) = line(i)
+                                    dt1 = ds.Tables("UFD1")
+                                    dr1 = dt1.Rows.Add()
+                                    loopTo = line.Length - 1
+                                    i = 1
+                                    While i <= loopTo
+                                        If dt1.Columns.Contains(colFields(i.ToString)) Then
+                                            If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
+                                                dr1(colFields(i.ToString)) = Str2DateFr(line(i))
+                                            Else
+                                                dr1(colFields(i.ToString)) = line(i)
+                                            End If
                                         End If
-                                    End If
-                                    i += 1
-                                End While
-                            Case "OUKD"
+                                        i += 1
+                                    End While
+                                Case "OUKD"
 
-                                dt1 = ds.Tables("OUKD")
-                                dr1 = dt1.Rows.Add()
-                                loopTo = line.Length - 1
-                                i = 1
-                                While i <= loopTo
-                                    If dt1.Columns.Contains(colFields(i.ToString)) Then
-                                        If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
-                                            dr1(colFields(i.ToString)) = Str2DateFr(line(i))
-                                        Else
-                                            dr1(colFields(i.ToString)) = line(i)
+                                    dt1 = ds.Tables("OUKD")
+                                    dr1 = dt1.Rows.Add()
+                                    loopTo = line.Length - 1
+                                    i = 1
+                                    While i <= loopTo
+                                        If dt1.Columns.Contains(colFields(i.ToString)) Then
+                                            If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
+                                                dr1(colFields(i.ToString)) = Str2DateFr(line(i))
+                                            Else
+                                                dr1(colFields(i.ToString)) = line(i)
+                                            End If
                                         End If
-                                    End If
-                                    i += 1
-                                End While
-                            Case "UKD1"
+                                        i += 1
+                                    End While
+                                Case "UKD1"
 
-                                dt1 = ds.Tables("UKD1")
-                                dr1 = dt1.Rows.Add()
-                                loopTo = line.Length - 1
-                                i = 1
-                                While i <= loopTo
-                                    If dt1.Columns.Contains(colFields(i.ToString)) Then
-                                        If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
-                                            dr1(colFields(i.ToString)) = Str2DateFr(line(i))
-                                        Else
-                                            dr1(colFields(i.ToString)) = line(i)
+                                    dt1 = ds.Tables("UKD1")
+                                    dr1 = dt1.Rows.Add()
+                                    loopTo = line.Length - 1
+                                    i = 1
+                                    While i <= loopTo
+                                        If dt1.Columns.Contains(colFields(i.ToString)) Then
+                                            If dt1.Columns(colFields(i.ToString)).DataType Is GetType(Date) Then
+                                                dr1(colFields(i.ToString)) = Str2DateFr(line(i))
+                                            Else
+                                                dr1(colFields(i.ToString)) = line(i)
+                                            End If
                                         End If
-                                    End If
-                                    i += 1
-                                End While
-                        End Select
-                    End If
-                Loop
+                                        i += 1
+                                    End While
+                            End Select
+                        End If
+                    Loop
                 End Using
 
             End Sub
@@ -394,34 +394,34 @@ Partial Public Class SBOTools
 
                 Using frm As New frmConfirmeMetaData
 
-                For Each strTable As String In ColTablesToCreate
-                    frm.lvElts.Items.Add("Table").SubItems.Add(strTable)
-                Next
+                    For Each strTable As String In ColTablesToCreate
+                        frm.lvElts.Items.Add("Table").SubItems.Add(strTable)
+                    Next
 
-                For Each strTable As String In ColIndexsToCreate
-                    ' Indexes and fields of a table already listed for creation are not shown. The
-                    ' same '@' stripping as in SearchWhatToDo matches them to table names. Every
-                    ' entry holds a "." because SearchWhatToDo builds them as table.name.
-                    If Not ColTablesToCreate.Contains(strTable.Substring(0, strTable.IndexOf(".")).Replace("@", "")) Then
-                        frm.lvElts.Items.Add("Index").SubItems.Add(strTable)
+                    For Each strTable As String In ColIndexsToCreate
+                        ' Indexes and fields of a table already listed for creation are not shown. The
+                        ' same '@' stripping as in SearchWhatToDo matches them to table names. Every
+                        ' entry holds a "." because SearchWhatToDo builds them as table.name.
+                        If Not ColTablesToCreate.Contains(strTable.Substring(0, strTable.IndexOf(".")).Replace("@", "")) Then
+                            frm.lvElts.Items.Add("Index").SubItems.Add(strTable)
+                        End If
+                    Next
+
+                    For Each strTable As String In ColFieldsToCreate
+                        If Not ColTablesToCreate.Contains(strTable.Substring(0, strTable.IndexOf(".")).Replace("@", "")) Then
+                            frm.lvElts.Items.Add("Champs").SubItems.Add(strTable)
+                        End If
+                    Next
+
+                    frm.ShowDialog()
+                    ' Exits only when the caller asks for it and the dialog did not return Ok.
+                    ' Application.Exit returns, so False is still returned below.
+                    If pExitAddOnIfNot AndAlso frm.Result <> MsgBoxResult.Ok Then
+                        MsgBox("Impossible de continuer si la structure de la base n'est pas modifiée." & Chr(13) & Chr(10) & "L'add-on va se terminer.", MsgBoxStyle.Information)
+                        Application.Exit()
                     End If
-                Next
 
-                For Each strTable As String In ColFieldsToCreate
-                    If Not ColTablesToCreate.Contains(strTable.Substring(0, strTable.IndexOf(".")).Replace("@", "")) Then
-                        frm.lvElts.Items.Add("Champs").SubItems.Add(strTable)
-                    End If
-                Next
-
-                frm.ShowDialog()
-                ' Exits only when the caller asks for it and the dialog did not return Ok.
-                ' Application.Exit returns, so False is still returned below.
-                If pExitAddOnIfNot AndAlso frm.Result <> MsgBoxResult.Ok Then
-                    MsgBox("Impossible de continuer si la structure de la base n'est pas modifiée." & Chr(13) & Chr(10) & "L'add-on va se terminer.", MsgBoxStyle.Information)
-                    Application.Exit()
-                End If
-
-                Return (frm.Result = MsgBoxResult.Ok)
+                    Return (frm.Result = MsgBoxResult.Ok)
                 End Using
 
             End Function

@@ -566,14 +566,14 @@ Partial Public Class clsDocMonitor
                     Dim oRs As New ADODB.Recordset()
                     oRs.Open(ReqSql, ADOcnx)
                     Try
-                    If oRs.EOF Then
-                        Return ""
-                    Else
-                        Return "Ce document est déjà ouvert par '" + oRs.Fields("U_LoginWin").Value +
-                           "' dans " + oRs.Fields("U_AppName").Value +
-                           " avec le login '" + oRs.Fields("U_LoginSBO").Value +
-                           "' sur le poste '" + oRs.Fields("U_HostName").Value + "'"
-                    End If
+                        If oRs.EOF Then
+                            Return ""
+                        Else
+                            Return "Ce document est déjà ouvert par '" + oRs.Fields("U_LoginWin").Value +
+                               "' dans " + oRs.Fields("U_AppName").Value +
+                               " avec le login '" + oRs.Fields("U_LoginSBO").Value +
+                               "' sur le poste '" + oRs.Fields("U_HostName").Value + "'"
+                        End If
                     Finally
                         oRs.Close()
                     End Try
@@ -582,14 +582,14 @@ Partial Public Class clsDocMonitor
                     Dim oRs As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                     oRs.DoQuery(ReqSql)
                     Try
-                    If oRs.EoF Then
-                        Return ""
-                    Else
-                        Return "Ce document est déjà ouvert par '" + oRs.Fields.Item("U_LoginWin").Value +
-                           "' dans " + oRs.Fields.Item("U_AppName").Value +
-                           " avec le login '" + oRs.Fields.Item("U_LoginSBO").Value +
-                           "' sur le poste '" + oRs.Fields.Item("U_HostName").Value + "'"
-                    End If
+                        If oRs.EoF Then
+                            Return ""
+                        Else
+                            Return "Ce document est déjà ouvert par '" + oRs.Fields.Item("U_LoginWin").Value +
+                               "' dans " + oRs.Fields.Item("U_AppName").Value +
+                               " avec le login '" + oRs.Fields.Item("U_LoginSBO").Value +
+                               "' sur le poste '" + oRs.Fields.Item("U_HostName").Value + "'"
+                        End If
                     Finally
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
                     End Try

@@ -268,53 +268,53 @@ Public Class frmSelect
                                     End If
                                     newEv.sboform.Freeze(True)
                                     Try
-                                    ' Clicking the same column again flips the direction; a new
-                                    ' column starts ascending.
-                                    If newEv.lastorderby = pevent.ColUID Then
-                                        newEv.LastOrderByDesc = Not newEv.LastOrderByDesc
-                                    Else
-                                        newEv.lastorderby = pevent.ColUID
-                                        newEv.LastOrderByDesc = False
-                                    End If
+                                        ' Clicking the same column again flips the direction; a new
+                                        ' column starts ascending.
+                                        If newEv.lastorderby = pevent.ColUID Then
+                                            newEv.LastOrderByDesc = Not newEv.LastOrderByDesc
+                                        Else
+                                            newEv.lastorderby = pevent.ColUID
+                                            newEv.LastOrderByDesc = False
+                                        End If
 
 
-                                    ' Ticked rows are remembered by key so they can be ticked again after the query.
-                                    Dim keptKeys As New Collection
-                                    If newEv._multiselect Then
-                                        For i As Integer = 0 To newEv.ZeGrid.DataTable.Rows.Count - 1
-                                            If newEv.ZeGrid.DataTable.GetValue("Sélectionné", i).ToString = "Y" Then
-                                                keptKeys.Add(newEv.ZeGrid.DataTable.GetValue(newEv.KeyColumn, i))
+                                        ' Ticked rows are remembered by key so they can be ticked again after the query.
+                                        Dim keptKeys As New Collection
+                                        If newEv._multiselect Then
+                                            For i As Integer = 0 To newEv.ZeGrid.DataTable.Rows.Count - 1
+                                                If newEv.ZeGrid.DataTable.GetValue("Sélectionné", i).ToString = "Y" Then
+                                                    keptKeys.Add(newEv.ZeGrid.DataTable.GetValue(newEv.KeyColumn, i))
+                                                End If
+                                            Next
+                                        End If
+                                        If Not newEv._Adocn Is Nothing Then
+                                            Dim sbo_dt As New SBOTools.UI.DataTable(newEv.ZeGrid.DataTable)
+                                            ' Sorting re-runs the stored query with ORDER BY on the
+                                            ' quoted column UID. In multi-select this is the wrapped
+                                            ' query.
+                                            sbo_dt.ExecuteQuery(newEv._SQL_Select & vbCrLf & " ORDER BY """ & newEv.lastorderby & """" & IIf(newEv.LastOrderByDesc, " DESC", ""), newEv._Adocn)
+                                        Else
+                                            newEv.ZeGrid.DataTable.ExecuteQuery(newEv._SQL_Select & vbCrLf & " ORDER BY """ & newEv.lastorderby & """" & IIf(newEv.LastOrderByDesc, " DESC", ""))
+                                        End If
+
+
+                                        newEv.sboform.Settings.MatrixUID = "ZeGrid"
+                                        newEv.sboform.Settings.Enabled = True
+                                        ' Re-running the query rebuilds the columns, so the checkbox
+                                        ' and read-only setup is applied again.
+                                        For Each mycol As SAPbouiCOM.GridColumn In newEv.ZeGrid.Columns
+                                            If mycol.UniqueID = "Sélectionné" Then
+                                                mycol.Editable = True
+                                                mycol.Type = SAPbouiCOM.BoGridColumnType.gct_CheckBox
+                                                mycol.Visible = newEv._multiselect
+                                            Else
+
+                                                mycol.Editable = False
                                             End If
                                         Next
-                                    End If
-                                    If Not newEv._Adocn Is Nothing Then
-                                        Dim sbo_dt As New SBOTools.UI.DataTable(newEv.ZeGrid.DataTable)
-                                        ' Sorting re-runs the stored query with ORDER BY on the
-                                        ' quoted column UID. In multi-select this is the wrapped
-                                        ' query.
-                                        sbo_dt.ExecuteQuery(newEv._SQL_Select & vbCrLf & " ORDER BY """ & newEv.lastorderby & """" & IIf(newEv.LastOrderByDesc, " DESC", ""), newEv._Adocn)
-                                    Else
-                                        newEv.ZeGrid.DataTable.ExecuteQuery(newEv._SQL_Select & vbCrLf & " ORDER BY """ & newEv.lastorderby & """" & IIf(newEv.LastOrderByDesc, " DESC", ""))
-                                    End If
-
-
-                                    newEv.sboform.Settings.MatrixUID = "ZeGrid"
-                                    newEv.sboform.Settings.Enabled = True
-                                    ' Re-running the query rebuilds the columns, so the checkbox
-                                    ' and read-only setup is applied again.
-                                    For Each mycol As SAPbouiCOM.GridColumn In newEv.ZeGrid.Columns
-                                        If mycol.UniqueID = "Sélectionné" Then
-                                            mycol.Editable = True
-                                            mycol.Type = SAPbouiCOM.BoGridColumnType.gct_CheckBox
-                                            mycol.Visible = newEv._multiselect
-                                        Else
-
-                                            mycol.Editable = False
-                                        End If
-                                    Next
-                                    For Each keptKey As Object In keptKeys
-                                        newEv.AddSelectedValue(keptKey)
-                                    Next
+                                        For Each keptKey As Object In keptKeys
+                                            newEv.AddSelectedValue(keptKey)
+                                        Next
                                     Catch
                                         newEv.sboform.Freeze(False)
                                         Throw

@@ -195,27 +195,27 @@ Public Class CrystalLibTools
 
             Try
                 Using frmCRV As New frmCRWViewer
-                frmCRV.AppName = AppName
-                frmCRV.QuantiteCopie = pQtCopy
-                frmCRV.Text = IIf(report.SummaryInfo.ReportTitle = "", report.FileName, report.SummaryInfo.ReportTitle)
-                frmCRV.TopMost = True
-                Try
+                    frmCRV.AppName = AppName
+                    frmCRV.QuantiteCopie = pQtCopy
+                    frmCRV.Text = IIf(report.SummaryInfo.ReportTitle = "", report.FileName, report.SummaryInfo.ReportTitle)
+                    frmCRV.TopMost = True
+                    Try
 
-                    frmCRV.report = report
-                    report.Rows.Refresh()
+                        frmCRV.report = report
+                        report.Rows.Refresh()
 
-                    ' The viewer opens if there are rows or if the report has subreports,
-                    ' because subreports may carry data even when the main report has no rows.
-                    If report.Subreports.Count <> 0 Or report.Rows.Count <> 0 Then
+                        ' The viewer opens if there are rows or if the report has subreports,
+                        ' because subreports may carry data even when the main report has no rows.
+                        If report.Subreports.Count <> 0 Or report.Rows.Count <> 0 Then
+                            frmCRV.ShowDialog()
+                        Else
+                            MsgBox("Aucune donnée trouvée", MsgBoxStyle.Information)
+                        End If
+                    Catch ex As Exception
+                        ' If refreshing or counting rows fails, the viewer is still opened instead
+                        ' of showing the "no data" message.
                         frmCRV.ShowDialog()
-                    Else
-                        MsgBox("Aucune donnée trouvée", MsgBoxStyle.Information)
-                    End If
-                Catch ex As Exception
-                    ' If refreshing or counting rows fails, the viewer is still opened instead
-                    ' of showing the "no data" message.
-                    frmCRV.ShowDialog()
-                End Try
+                    End Try
                 End Using
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Exclamation)
