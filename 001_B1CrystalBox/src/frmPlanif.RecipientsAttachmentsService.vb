@@ -416,9 +416,8 @@ Partial Public Class frmPlanif
             Else
                 sSQL = "INSERT INTO ""Config""(""EmailSupport"", ""EmailExp"") VALUES('" & StrClean(oPromptMail.tSupportMail.Text, False) & "', '" & StrClean(oPromptMail.tExpMail.Text, False) & "')"
             End If
-            ' In ADODB the values 3, 3 are adOpenStatic and adLockOptimistic. Here they only carry
-            ' the statement to the database.
-            oRs.Open(sSQL, AdocnParams, 3, 3)
+            ' The statement returns no rows, so the recordset only carries it to the database.
+            oRs.Open(sSQL, AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         End If
     End Sub
 
@@ -472,7 +471,7 @@ Partial Public Class frmPlanif
         Else
             sSQL = "INSERT INTO ""Config""(""ExeInThread"") VALUES(" + IIf(cbService_ExeInThread.Checked, "1", "0") + ")"
         End If
-        oRs.Open(sSQL, AdocnParams, 3, 3)
+        oRs.Open(sSQL, AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
     End Sub
 
 End Class

@@ -134,7 +134,7 @@ Partial Public Class frmPlanif
                 Dim Rs As New Recordset
                 Dim RQ As String = "SELECT * FROM ""Planifications"" WHERE ""Code"" = " & CLng(tvTache.SelectedNode.Name.Replace("P", ""))
                 ' Cursor type 3 is a static cursor and lock type 3 is optimistic locking.
-                Rs.Open(RQ, AdocnParams, 3, 3)
+                Rs.Open(RQ, AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 'Planif
                 Select Case Rs.Fields("ExecMode").Value
@@ -204,7 +204,7 @@ Partial Public Class frmPlanif
                 dgvSeq.Rows.Clear()
                 ' The planning filter sits in the join condition, so only sequences of this
                 ' planning are returned, each with its export and file names.
-                Rs.Open("SELECT s.*, e.""CRFileCode"", e.""Name"" AS ""NameExport"", f.""Name"" AS ""NameFile"" FROM ""Sequences"" s INNER JOIN ""CRExports"" e ON e.""Code"" = s.""CRExportCode"" AND s.""PlanifCode"" = " & CLng(tvTache.SelectedNode.Name.Replace("P", "")) & " INNER JOIN ""CRFiles"" f ON f.""Code"" = e.""CRFileCode""", AdocnParams, 3, -1)
+                Rs.Open("SELECT s.*, e.""CRFileCode"", e.""Name"" AS ""NameExport"", f.""Name"" AS ""NameFile"" FROM ""Sequences"" s INNER JOIN ""CRExports"" e ON e.""Code"" = s.""CRExportCode"" AND s.""PlanifCode"" = " & CLng(tvTache.SelectedNode.Name.Replace("P", "")) & " INNER JOIN ""CRFiles"" f ON f.""Code"" = e.""CRFileCode""", AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
 
                 If Not Rs.EOF Then
                     cbSeq.Checked = True
@@ -358,7 +358,7 @@ Partial Public Class frmPlanif
                     If tvTache.SelectedNode.ImageIndex = 2 Then
                         'CRFile
                         Dim RQ As String = "SELECT f.* FROM ""CRFiles"" f INNER JOIN ""Tasks"" t ON t.""Code"" = f.""TaskCode"" AND f.""Code"" = " & CLng(tvTache.SelectedNode.Name.Replace("F", "")) & " AND t.""Code"" = " & CLng(tvTache.SelectedNode.Parent.Name.Replace("T", ""))
-                        Rs.Open(RQ, AdocnParams, 3, 3)
+                        Rs.Open(RQ, AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                         tbCRFile.Text = Rs.Fields("Name").Value
                         Rs.Close()
@@ -366,7 +366,7 @@ Partial Public Class frmPlanif
                 Case 2
                     'Planif
                     Dim RQ As String = "SELECT f.* FROM ""CRFiles"" f INNER JOIN ""Tasks"" t ON t.""Code"" = f.""TaskCode"" AND f.""Code""= " & CLng(tvTache.SelectedNode.Parent.Name.Replace("F", "")) & " AND t.""Code"" = " & CLng(tvTache.SelectedNode.Parent.Parent.Name.Replace("T", ""))
-                    Rs.Open(RQ, AdocnParams, 3, 3)
+                    Rs.Open(RQ, AdocnParams, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                     tbCRFile.Text = Rs.Fields("Name").Value
                     Rs.Close()

@@ -23,8 +23,7 @@ Partial Public Class B1CrystalBox_Tools
                     ' The grid is cleared first so that reloading does not duplicate rows.
                     dg.Rows.Clear()
 
-                    ' The 3, 3 arguments are ADO's adOpenStatic cursor and adLockOptimistic lock.
-                    rs.Open("SELECT * FROM ""ExternalEmails""", cnADO, 3, 3)
+                    rs.Open("SELECT * FROM ""ExternalEmails""", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     While rs.EOF = False
                         Dim i As Integer = dg.Rows.Add
                         dg.Rows.Item(i).Cells(0).Value = rs.Fields("Email").Value
@@ -91,7 +90,7 @@ Partial Public Class B1CrystalBox_Tools
                 Case B1CrystalBox_Tools.enFormManager.SAP
                     Dim grid As SAPbouiCOM.Grid = pExternalEmail
                     grid.DataTable.Rows.Clear()
-                    rs.Open("SELECT * FROM ""ExternalEmails""", cnADO, 3, 3)
+                    rs.Open("SELECT * FROM ""ExternalEmails""", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                     Dim ReqLoad As String = ""
                     While rs.EOF = False
@@ -102,7 +101,7 @@ Partial Public Class B1CrystalBox_Tools
                         ReqLoad = ReqLoad + "SELECT '" + Replace(rs.Fields("Email").Value.ToString, "'", "''") + "' AS ""Email"", "
 
                         If pExportCode > -1 Then
-                            rsDET.Open("SELECT * FROM ""CRUsers"" WHERE ""UserSAP"" IS NULL AND ""CRExportCode"" = " + pExportCode.ToString + " AND ""E_Mail"" = '" + Replace(rs.Fields("Email").Value.ToString, "'", "''") + "'", cnADO, 3, 3)
+                            rsDET.Open("SELECT * FROM ""CRUsers"" WHERE ""UserSAP"" IS NULL AND ""CRExportCode"" = " + pExportCode.ToString + " AND ""E_Mail"" = '" + Replace(rs.Fields("Email").Value.ToString, "'", "''") + "'", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                             ' An address with no CRUsers row for this export shows all three boxes
                             ' as 'N'.
                             If rsDET.EOF = True Then
@@ -256,8 +255,8 @@ Partial Public Class B1CrystalBox_Tools
 
                     ' Each row is deleted and then reinserted, so saving the same address again
                     ' replaces it instead of adding a second row.
-                    rs.Open("DELETE FROM ""CRUsers"" WHERE ""CRExportCode"" = " + pExportCode.ToString + " AND ""E_Mail"" = '" & Replace(Email, "'", "''") & "'", cnADO, 3, 3)
-                    rs.Open("INSERT INTO ""CRUsers""(""CRExportCode"", ""E_Mail"", ""NotifSAP"", ""NotifE_Mail"", ""NotifE_MailCC"", ""NotifE_MailCCi"") VALUES(" + pExportCode.ToString + ", '" + Replace(Email, "'", "''") + "', 0, " & S & " ," & SCC & " ," & SCCi & ")", cnADO, 3, 3)
+                    rs.Open("DELETE FROM ""CRUsers"" WHERE ""CRExportCode"" = " + pExportCode.ToString + " AND ""E_Mail"" = '" & Replace(Email, "'", "''") & "'", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                    rs.Open("INSERT INTO ""CRUsers""(""CRExportCode"", ""E_Mail"", ""NotifSAP"", ""NotifE_Mail"", ""NotifE_MailCC"", ""NotifE_MailCCi"") VALUES(" + pExportCode.ToString + ", '" + Replace(Email, "'", "''") + "', 0, " & S & " ," & SCC & " ," & SCCi & ")", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 Else
                     Try
                         Dim Email As String
@@ -270,8 +269,8 @@ Partial Public Class B1CrystalBox_Tools
                         SCC = Math.Abs(CShort(dgr.Cells(2).Value))
                         SCCi = Math.Abs(CShort(dgr.Cells(3).Value))
 
-                        rs.Open("DELETE FROM ""ExternalEmails"" WHERE ""Email"" = '" & Replace(Email, "'", "''") & "'", cnADO, 3, 3)
-                        rs.Open("INSERT INTO ""ExternalEmails""(""Email"",""NotifE_Mail"",""NotifE_MailCC"",""NotifE_MailCCi"") VALUES('" & Replace(Email, "'", "''") & "'," & S & "," & SCC & "," & SCCi & ")", cnADO, 3, 3)
+                        rs.Open("DELETE FROM ""ExternalEmails"" WHERE ""Email"" = '" & Replace(Email, "'", "''") & "'", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                        rs.Open("INSERT INTO ""ExternalEmails""(""Email"",""NotifE_Mail"",""NotifE_MailCC"",""NotifE_MailCCi"") VALUES('" & Replace(Email, "'", "''") & "'," & S & "," & SCC & "," & SCCi & ")", cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     Catch ex As Exception
                         ' A duplicate-key error is replaced by a generic message. Either way the
                         ' outer handler shows it and stops the loop, and rows saved before the

@@ -219,15 +219,14 @@ Public Class clsExport
 
                     AddLogForQuery(strLogPrefix, strReq, "IXVINOR_CrystalParams")
                     AddLog(strLogPrefix, "Execution de la requête d'INSERT", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.VeryVerbose)
-                    ' 3, 3 are adOpenStatic and adLockOptimistic.
-                    rs.Open(strReq, cnADO, 3, 3)
+                    rs.Open(strReq, cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                     AddLog(strLogPrefix, "Récupération du nouveau code du nouvel export", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.VeryVerbose)
 
                     ' The new export's code is taken as the highest Code in CRExports.
                     strReq = "SELECT MAX(""Code"") AS ""Code"" FROM ""CRExports"""
                     AddLogForQuery(strLogPrefix, strReq, "IXVINOR_CrystalParams")
-                    rs.Open(strReq, cnADO, 3, 3)
+                    rs.Open(strReq, cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     Dim newCode As String = rs.Fields("Code").Value.ToString()
 
                     AddLog(strLogPrefix, "Nouveau code => " & newCode, IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.VeryVerbose)
@@ -317,7 +316,7 @@ Public Class clsExport
 
             AddLogForQuery(strLogPrefix, strReq, "IXVINOR_CrystalParams")
             AddLog(strLogPrefix, "Execution de la requête d'UPDATE", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.VeryVerbose)
-            rs.Open(strReq, cnADO, 3, 3)
+            rs.Open(strReq, cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
             AddLog(strLogPrefix, "Sauvegarde des paramètres RPT", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.VeryVerbose)
             Me.ParamsRPT.Save()
@@ -352,7 +351,7 @@ Public Class clsExport
 
                 AddLogForQuery(strLogPrefix, strReq, "IXVINOR_CrystalParams")
                 AddLog(strLogPrefix, "Execution de la requête de DELETE", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.VeryVerbose)
-                rs.Open(strReq, cnADO, 3, 3)
+                rs.Open(strReq, cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             Else
                 Throw New Exception("Le code de l'export est vide !")
             End If
@@ -376,7 +375,7 @@ Public Class clsExport
             Dim strReq As String = "SELECT *, CAST(""IfRow"" AS INTEGER) ""IfRowInt"" FROM ""CRExports"" WHERE ""Code"" = " & Me.Code
             AddLogForQuery(strLogPrefix, strReq, "IXVINOR_CrystalParams")
             AddLog(strLogPrefix, "Execution de la requête de récyupération des informations de l'export", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.VeryVerbose)
-            rs.Open(strReq, cnADO, 3, 3)
+            rs.Open(strReq, cnADO, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF Then
                 rs.Close()
                 Throw New Exception("L'export n'existe pas dans la base de données !")
