@@ -50,8 +50,8 @@ Partial Public Class frmPlanif
 
             'Destinataires
             Dim pReceivers As New B1_CrystalBox_Tools.clsReceivers(.Code, AdocnParams)
-            B1CrystalBox_Tools.UsersSAPToClsReceivers(dgvUsersSAP, pReceivers, 1)
-            B1CrystalBox_Tools.ExternalEmailsToClsReceivers(dgvemail, pReceivers, 1)
+            B1CrystalBox_Tools.UsersSAPToClsReceivers(dgvUsersSAP, pReceivers, enFormManager.[frmplanif])
+            B1CrystalBox_Tools.ExternalEmailsToClsReceivers(dgvemail, pReceivers, enFormManager.[frmplanif])
             .Receivers = pReceivers
 
             'SQL Email
@@ -477,7 +477,7 @@ Partial Public Class frmPlanif
                 End Try
 
                 Try
-                    LoadExternalEmail(ExportCode, dgvemail, AdocnParams, 1)
+                    LoadExternalEmail(ExportCode, dgvemail, AdocnParams, enFormManager.[frmplanif])
                 Catch ex As Exception
                     Throw New Exception("Erreur lors du chargement des emails externes : " & ex.Message, ex)
                 End Try
