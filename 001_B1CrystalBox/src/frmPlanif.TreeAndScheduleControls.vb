@@ -71,7 +71,7 @@ Partial Public Class frmPlanif
                         ' file 5 gives "F5". AfterSelect, selectedTache and getLastExportNode all rely
                         ' on this format. The image index (0 task, 1 planif, 2 file, 3 export) is what
                         ' tells planifs from files at level 1.
-                        tvTache.Nodes.Add("T" & rs.Fields("CodeTache").Value.ToString, rs.Fields("Tache").Value, CInt(0), CInt(0))
+                        tvTache.Nodes.Add("T" & rs.Fields("CodeTache").Value.ToString, rs.Fields("Tache").Value, 0, 0)
                     Case "P"
                         Dim tn As TreeNode = tvTache.Nodes("T" & rs.Fields("CodeTache").Value.ToString)
                         ' Reads the full schedule row for this planif. When no row comes back, no node
@@ -103,7 +103,7 @@ Partial Public Class frmPlanif
                                             sCaption = sCaption + "Tous les mois le " + rs2.Fields("Value2").Value & " à " & IIf(CDate(rs2.Fields("Hour2").Value).Hour.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Hour.ToString + "h" & IIf(CDate(rs2.Fields("Hour2").Value).Minute.ToString.Length = 1, "0", "") & CDate(rs2.Fields("Hour2").Value).Minute.ToString
                                     End Select
                             End Select
-                            tn.Nodes.Add("P" & rs2.Fields("Code").Value.ToString, sCaption, CInt(1), CInt(1))
+                            tn.Nodes.Add("P" & rs2.Fields("Code").Value.ToString, sCaption, 1, 1)
                         End If
                         rs2.Close()
                     Case "F"
@@ -111,12 +111,12 @@ Partial Public Class frmPlanif
                         ' Keeps only the text after the last backslash, e.g. "C:\Rep\Ventes.rpt" shows
                         ' as "Ventes.rpt". A name with no backslash is shown whole.
                         Dim sCaption As String = rs.Fields("CRFile").Value.ToString.Split(CChar("\"))(rs.Fields("CRFile").Value.ToString.Split(CChar("\")).Length - 1)
-                        tn.Nodes.Add("F" & rs.Fields("CRFileCode").Value.ToString, sCaption, CInt(2), CInt(2))
+                        tn.Nodes.Add("F" & rs.Fields("CRFileCode").Value.ToString, sCaption, 2, 2)
                     Case "E"
                         Dim sCode As String = rs.Fields("CRExportCode").Value.ToString
                         Dim tnf As TreeNode = tvTache.Nodes("T" & rs.Fields("CodeTache").Value.ToString).Nodes("F" & rs.Fields("CRFileCode").Value.ToString)
                         Dim sCaption As String = rs.Fields("CRExport").Value
-                        Dim tn As TreeNode = tnf.Nodes.Add("E" & sCode, sCaption, CInt(3), CInt(3))
+                        Dim tn As TreeNode = tnf.Nodes.Add("E" & sCode, sCaption, 3, 3)
                         ' Exports that clsExport reports as blocked by an error loop are drawn in red.
                         If clsExport.IsErrorsLoopBlocked(sCode) Then
                             tn.ForeColor = Color.Red
@@ -218,7 +218,7 @@ Partial Public Class frmPlanif
 
                         ' At level 1 both planifs and report files appear, so the image index set
                         ' in refreshTree decides which panel to show.
-                        If tvTache.SelectedNode.ImageIndex = CLng(1) Then
+                        If tvTache.SelectedNode.ImageIndex = 1 Then
                             'Planification : affichage des planifications
                             Try
                                 jetonEnCours = True
@@ -341,7 +341,7 @@ Partial Public Class frmPlanif
 
             Select Case tvTache.SelectedNode.Level
 
-                Case CLng(0)
+                Case 0
                     ' Strips the prefix from the node key, e.g. "T12" gives "12".
                     Dim sCodeTache As String = tvTache.SelectedNode.Name.Replace("T", "")
                     Dim myTask As New clsTask(sCodeTache, B1CrystalBox_Tools.AdocnParams, enExecMode.byCode)

@@ -207,7 +207,7 @@ Partial Public Class SBOTools
             UDFParamdt.Description = "LogLevel"
             UDFParamdt.Type = SAPbobsCOM.BoFieldTypes.db_Numeric
             ' LogLevel and LogAutoType both default to -1.
-            UDFParamdt.DefaultValue = CStr(-1)
+            UDFParamdt.DefaultValue = "-1"
             RetCode = UDFParamdt.Add()
             System.Runtime.InteropServices.Marshal.ReleaseComObject(UDFParamdt)
             If RetCode <> 0 Then
@@ -219,7 +219,7 @@ Partial Public Class SBOTools
             UDFParamdt.Name = "LogAutoType"
             UDFParamdt.Description = "LogAutoType"
             UDFParamdt.Type = SAPbobsCOM.BoFieldTypes.db_Numeric
-            UDFParamdt.DefaultValue = CStr(-1)
+            UDFParamdt.DefaultValue = "-1"
             RetCode = UDFParamdt.Add()
             System.Runtime.InteropServices.Marshal.ReleaseComObject(UDFParamdt)
             If RetCode <> 0 Then

@@ -66,12 +66,12 @@ Partial Public Class SBOTools
       ' Any failure here, including an unknown type or a flag other than 0 or 1, ends in the Catch
       ' below and is reported as "not defined".
       Select Case sTabExcelToKeys(pStrObjectString).ToString.Split("|")(1)
-        Case CStr(1) ' Document => A partir d'un DocNum on recherche le DocEntry
+        Case "1" ' Document => A partir d'un DocNum on recherche le DocEntry
           ' Column 2 is the table name without its leading "O". For example, ABC with DocNum "125"
           ' runs SELECT "DocEntry" FROM "OABC" WHERE "DocNum" = 125. Val turns a non-numeric key
           ' into 0.
           Return GetSelect("SELECT ""DocEntry"" FROM ""O" & sTabExcelToKeys(pStrObjectString).ToString.Split("|")(0) & """ WHERE ""DocNum"" = " & Val(pStrObjectKey).ToString(CultureInfo.InvariantCulture))
-        Case CStr(0) ' Autre
+        Case "0" ' Autre
           Return pStrObjectKey
         Case Else
           Throw New Exception("GetObjectKeyFromStrings : L'objType " & pStrObjectString & " n'a pas de statut de document (0 ou 1) dans le fichier.")
