@@ -180,6 +180,9 @@ Public Class SchedulerTests
             Assert.Empty(ProgramTests.Messages)
         End Using
         Assert.Equal(exports(0) & "/5 " & exports(1) & "/0", shown)
+        ' A schedule read back without a sequence is saved again as it is
+        Dim oMonth As New clsPlanif(codes(3), Cn(), Manual)
+        oMonth.Load() : oMonth.Save()
         Dim read = Function(c As String)
                        Dim p As New clsPlanif(c, Cn(), Manual)
                        p.Load()

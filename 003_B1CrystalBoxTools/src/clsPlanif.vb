@@ -176,7 +176,7 @@ Public Class clsPlanif
             ' The sequence is rebuilt from scratch, so a Seq that is Nothing or empty leaves
             ' the schedule with no sequence.
             oRecordSet.Open(sql, cnADO, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-            If Not Seq Is Nothing AndAlso Seq.Rows.Count > 0 And Seq.Columns.Count > 2 Then
+            If Not Seq Is Nothing AndAlso Seq.Rows.Count > 0 AndAlso Seq.Columns.Count > 2 Then
                 For i As Integer = 0 To Seq.Rows.Count - 1
                     sql = "INSERT INTO ""Sequences""(""PlanifCode"", ""CRExportCode"", ""Delays"") "
                     sql &= "VALUES(" & SqlNumber(Code) & ", " & SqlNumber(Seq.Rows(i).Item("Export")) & ", " & SqlNumber(Seq.Rows(i).Item("Delais")) & ")"
