@@ -164,6 +164,9 @@ Public Class LorriNoDataTests
         Assert.True(m.SearchWhatToDo() AndAlso m.ColTablesToCreate.Count + m.ColIndexsToCreate.Count = 0)
         Assert.Equal({"@LRN_UMD.Stock"}, m.ColFieldsToCreate.Cast(Of String))
         m.DoWhatToDo() : Assert.True(T.UDFExists("@LRN_UMD", "Stock"))
+        ' A field of the SQL settings table that is missing is added even though the table exists
+        T.RemoveUDF("IXVINOR_SBOTSQL", "SQLPass")
+        Assert.True(T.InitIXVINOR_SBOTSQL() AndAlso T.UDFExists("IXVINOR_SBOTSQL", "SQLPass"))
     End Sub
 
     <Fact>

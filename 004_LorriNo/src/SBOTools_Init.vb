@@ -88,7 +88,9 @@ Partial Public Class SBOTools
             iRet = oUserTablesMD.Add()
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTablesMD)
             If iRet <> 0 Then Return False
+        End If
 
+        If Not UDFExists(sTableName, "SQLLogin") Then
             Dim oUserFieldLoginMD As SAPbobsCOM.UserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             oUserFieldLoginMD.TableName = sTableName
             oUserFieldLoginMD.Name = "SQLLogin"
@@ -98,7 +100,9 @@ Partial Public Class SBOTools
             iRet = oUserFieldLoginMD.Add()
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldLoginMD)
             If iRet <> 0 Then Return False
+        End If
 
+        If Not UDFExists(sTableName, "SQLPass") Then
             Dim oUserFieldPassMD As SAPbobsCOM.UserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             oUserFieldPassMD.TableName = sTableName
             oUserFieldPassMD.Name = "SQLPass"
