@@ -258,13 +258,13 @@ Partial Public Class frmPlanif
 
             For i = 0 To tvTache.Nodes(KeyTache).Nodes.Count - 1
                 If tvTache.Nodes(KeyTache).Nodes(i).ImageIndex = 2 Then
-                    ' Returns the node just before the first child with image 2. When the first
-                    ' child already has image 2, index -1 raises and the catch returns Nothing.
-                    Return tvTache.Nodes(KeyTache).Nodes(i - 1)
+                    ' Returns the node just before the first child with image 2, or Nothing
+                    ' when the task has no planning before its files.
+                    Return If(i = 0, Nothing, tvTache.Nodes(KeyTache).Nodes(i - 1))
                 End If
             Next
 
-            Return tvTache.Nodes(KeyTache).Nodes(tvTache.Nodes(KeyTache).Nodes.Count - 1)
+            Return tvTache.Nodes(KeyTache).LastNode
         Catch ex As Exception
             MsgBox("getLastPlanifNode : " & ex.Message, MsgBoxStyle.Critical)
             Return Nothing
